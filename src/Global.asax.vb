@@ -2,8 +2,8 @@ Imports System.Web
 Imports System.Web.SessionState
 
 ''' <summary>
-''' Application class for the site. Every event handler below is empty, so no setup happens at
-''' start, per session or per request. Session values such as DBConnection are not set here.
+''' Application class for the site. Session_Start sets Session("DBConnection") to the appSettings
+''' key of the database connection string, which every handler reads; the other handlers are empty.
 ''' </summary>
 Public Class [Global]
     Inherits System.Web.HttpApplication
@@ -37,7 +37,8 @@ Public Class [Global]
 	End Sub
 
 	Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
-		' Fires when the session is started
+		' Fires when the session is started: names the appSettings key of the connection string
+		Session("DBConnection") = "DBConnection"
 	End Sub
 
 	Sub Application_BeginRequest(ByVal sender As Object, ByVal e As EventArgs)

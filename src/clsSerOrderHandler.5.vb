@@ -76,7 +76,7 @@ Partial Public Class clsSerOrderHandler
             ' turns the row count into True for any non-zero value. A procedure with NOCOUNT on
             ' returns -1, which still gives True, so True does not prove a row was written. Only 0
             ' gives False.
-            Return CBool(SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "spr_Rec_Insert_SO_Estimate", sqlParam))
+            Return CBool(SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "spr_Rec_Insert_SO_Estimate", sqlParam))
 
         Catch ex As Exception
             Dim objErr As New fccException
@@ -150,7 +150,7 @@ Partial Public Class clsSerOrderHandler
 
             ' The return value follows the same CBool rule as the Rec method: non-zero, including
             ' -1, gives True.
-            Return CBool(SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "spr_Insert_SO_Estimate_Level2", sqlParam))
+            Return CBool(SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "spr_Insert_SO_Estimate_Level2", sqlParam))
 
         Catch ex As Exception
             Dim objErr As New fccException
@@ -220,7 +220,7 @@ Partial Public Class clsSerOrderHandler
 
             sqlParam(42) = New SqlParameter("@mobile_slno", sMobileSrNo)
 
-            Return CBool(SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "spr_Rec_Insert_SO_Estimate_Level2", sqlParam))
+            Return CBool(SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "spr_Rec_Insert_SO_Estimate_Level2", sqlParam))
 
         Catch ex As Exception
             Dim objErr As New fccException
@@ -290,7 +290,7 @@ Partial Public Class clsSerOrderHandler
 
             sqlParam(42) = New SqlParameter("@mobile_slno", sMobileSrNo)
 
-            Return CBool(SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "spr_Insert_SO_Estimate_Level2_", sqlParam))
+            Return CBool(SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "spr_Insert_SO_Estimate_Level2_", sqlParam))
 
         Catch ex As Exception
             Dim objErr As New fccException
@@ -340,7 +340,7 @@ Partial Public Class clsSerOrderHandler
                     ' line_no comes from the slot position, not from a running count. If only
                     ' slots 0 and 2 are filled, the lines are 1 and 3. A Nothing order or location
                     ' is sent as "".
-                    Call SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, Sql, _
+                    Call SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, Sql, _
                         New SqlParameter("@line_no", i + 1), _
                         New SqlParameter("@ord_no", If(ord_no, "")), _
                         New SqlParameter("@sympt_code", RepairPartsArray(0)), _
@@ -374,7 +374,7 @@ Partial Public Class clsSerOrderHandler
 
             ' This uses the same session-based connection lookup as the estimate methods, so it
             ' also needs a live HttpContext and session entry.
-            Call SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, Sql, New SqlParameter("@ord_no", If(ord_no, "")))
+            Call SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, Sql, New SqlParameter("@ord_no", If(ord_no, "")))
 
 
         Catch ex As Exception

@@ -40,7 +40,7 @@ Public Class clsStoreAcc_Trn
             ' live HttpContext with session state. With no session value, ToString on Nothing
             ' throws NullReferenceException. Every call in this class resolves its connection the
             ' same way.
-            Return SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_check_serial_spare", params)
+            Return SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_check_serial_spare", params)
         Catch ex As Exception
             Throw ex
         End Try
@@ -53,7 +53,7 @@ Public Class clsStoreAcc_Trn
 
             ' Checks by serial alone, through spr_str_check_spare_serial. The DataSet is detached
             ' when returned.
-            Return SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_str_check_spare_serial", params)
+            Return SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_str_check_spare_serial", params)
         Catch ex As Exception
             Throw ex
         End Try
@@ -84,7 +84,7 @@ Public Class clsStoreAcc_Trn
             param(7) = New SqlClient.SqlParameter("@strUserName", SqlDbType.VarChar, 50)
             param(7).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_GetTransferNo_hdr_info", param)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_GetTransferNo_hdr_info", param)
 
             Dim sttrans As New structStrTransferNoDetail
             ' CDate of DBNull throws InvalidCastException. If the procedure leaves @strTrn_dt
@@ -116,7 +116,7 @@ Public Class clsStoreAcc_Trn
             Dim reader As SqlClient.SqlDataReader
             ' The reader is returned open. The caller owns it and must close it, which also
             ' releases the connection SqlHelper opened for it.
-            reader = SqlHelper.ExecuteReader(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_GetTransferNo_details", param)
+            reader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_GetTransferNo_details", param)
             Return reader
 
         Catch ex As Exception
@@ -143,7 +143,7 @@ Public Class clsStoreAcc_Trn
             params(1) = New SqlClient.SqlParameter("@trf_no", If(strTransNo, ""))
 
             Dim reader As SqlClient.SqlDataReader
-            reader = SqlHelper.ExecuteReader(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, params)
+            reader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, params)
 
         Catch ex As Exception
             Dim fccEx As New fccException
@@ -189,7 +189,7 @@ Public Class clsStoreAcc_Trn
 
             Dim blnError As Integer
 
-            blnError = SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNo", params)
+            blnError = SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNo", params)
             Dim structOut As New StructStrTransResult
             ' ExecuteNonQuery returns the number of rows the procedure reports as affected, not
             ' the procedure's return value, and -1 when SET NOCOUNT is on. This branch therefore
@@ -253,7 +253,7 @@ Public Class clsStoreAcc_Trn
 
             ' The brackets make this a quoted identifier. The procedure called is
             ' spr_Generate_transferNo_with_serial_spare.
-            blnError = SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "[spr_Generate_transferNo_with_serial_spare]", params)
+            blnError = SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "[spr_Generate_transferNo_with_serial_spare]", params)
             Dim structOut As New StructStrTransResult
             ' Same rows-affected test as in GenerateTransferNo. A count of exactly 2 gives empty
             ' result lists and "-2", whatever the outputs hold.
@@ -318,7 +318,7 @@ Public Class clsStoreAcc_Trn
             params(18) = New SqlClient.SqlParameter("@strSpareSerialNos", spareSerials)
 
             Dim blnError As Integer
-            blnError = SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNo3thParty_with_serials", params)
+            blnError = SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNo3thParty_with_serials", params)
             Dim structOut As New StructStrTransResult
             ' Same rows-affected test. A count of exactly 2 from
             ' spr_Generate_transferNo3thParty_with_serials gives "-2" and empty lists.
@@ -381,7 +381,7 @@ Public Class clsStoreAcc_Trn
             params(16) = New SqlClient.SqlParameter("@strIssueLocCode1", strIssueLocCode1)
             params(17) = New SqlClient.SqlParameter("@strReceiveLocCode1", strReceiveLocCode1)
             Dim blnError As Integer
-            blnError = SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNo3thParty", params)
+            blnError = SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNo3thParty", params)
             Dim structOut As New StructStrTransResult
             ' Same rows-affected test. A count of exactly 2 from spr_Generate_transferNo3thParty
             ' gives "-2" and empty lists.
@@ -438,7 +438,7 @@ Public Class clsStoreAcc_Trn
             params(15) = New SqlClient.SqlParameter("@strYearlySn", strYearlySn)
 
             Dim blnError As Integer
-            blnError = SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNoByTrnNo", params)
+            blnError = SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNoByTrnNo", params)
             Dim structOut As New StructStrTransResult
             ' Same rows-affected test. A count of exactly 2 from spr_Generate_transferNoByTrnNo
             ' gives "-2" and empty lists.
@@ -502,7 +502,7 @@ Public Class clsStoreAcc_Trn
 
             ' There is no rows-affected test here. The outputs are always read and joined,
             ' whatever count the procedure reports.
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNoWithAcc", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNoWithAcc", params)
             Dim structOut As New StructStrTransResult
             structOut.strMobileSrNoResult = params(11).Value.ToString()
             structOut.strStockCodesResult = params(12).Value.ToString()
@@ -552,7 +552,7 @@ Public Class clsStoreAcc_Trn
 
             Dim blnError As Integer
 
-            blnError = SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNoWithAccTransfer", params)
+            blnError = SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_transferNoWithAccTransfer", params)
             Dim structOut As New StructStrTransResult
             ' Same rows-affected test as the other transfer calls. The joined number below is
             ' built only when the count is not 2.
@@ -603,7 +603,7 @@ Public Class clsStoreAcc_Trn
             params(0) = New SqlClient.SqlParameter("@mobile_slno", If(mobileSN, ""))
 
             Dim ds As DataSet
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, params)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, params)
 
             Dim acc As String = ""
             Dim accQty As String = ""
@@ -653,7 +653,7 @@ Public Class clsStoreAcc_Trn
             params(0) = New SqlClient.SqlParameter("@stk_code", If(modelCode, ""))
 
             Dim ds As DataSet
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, params)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, params)
 
             Dim acc As String = ""
             Dim accQty As String = ""
@@ -706,7 +706,7 @@ Public Class clsStoreAcc_Trn
             params(7) = New SqlClient.SqlParameter("@strTransferNo", SqlDbType.VarChar, 10)
             params(7).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_GenerateUsedPhoneTransfer", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_GenerateUsedPhoneTransfer", params)
 
             Return params(7).Value.ToString
 
@@ -745,7 +745,7 @@ Public Class clsStoreAcc_Trn
             params(11) = New SqlClient.SqlParameter("@strAdjustNo", SqlDbType.VarChar, 10)
             params(11).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_AdjustmentNo", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_AdjustmentNo", params)
             Dim structOut As New StructStrAdjResult
             structOut.strMobileSrNoResult = params(8).Value.ToString()
             structOut.strStockCodesResult = params(9).Value.ToString()
@@ -784,7 +784,7 @@ Public Class clsStoreAcc_Trn
             params(11) = New SqlClient.SqlParameter("@strAdjustNo", SqlDbType.VarChar, 10)
             params(11).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_AdjustmentNo_stolen", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_AdjustmentNo_stolen", params)
             Dim structOut As New StructStrAdjResult
             structOut.strMobileSrNoResult = params(8).Value.ToString()
             structOut.strStockCodesResult = params(9).Value.ToString()
@@ -814,7 +814,7 @@ Public Class clsStoreAcc_Trn
             params(2) = New SqlClient.SqlParameter("@strStockCodesResult", SqlDbType.VarChar, 6000)
             params(2).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Validate_acc_receipt_data", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Validate_acc_receipt_data", params)
 
             ' Returns "" when the procedure leaves the result NULL.
             Return params(2).Value.ToString
@@ -842,7 +842,7 @@ Public Class clsStoreAcc_Trn
             params(1) = New SqlClient.SqlParameter("@strModelCodesResult", SqlDbType.VarChar, 6000)
             params(1).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Validate_unit_receipt_data", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Validate_unit_receipt_data", params)
 
             Return params(1).Value.ToString
 
@@ -881,7 +881,7 @@ Public Class clsStoreAcc_Trn
             params(8) = New SqlClient.SqlParameter("@blnError", SqlDbType.VarChar, 10)
             params(8).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Validate_transfer_data", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Validate_transfer_data", params)
 
             Dim structOut As New StructStrTransResult
             structOut.strMobileSrNoResult = params(5).Value.ToString()
@@ -922,7 +922,7 @@ Public Class clsStoreAcc_Trn
             params(8) = New SqlClient.SqlParameter("@blnError", SqlDbType.VarChar, 10)
             params(8).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Validate_adj_data", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Validate_adj_data", params)
 
             Dim structOut As New StructStrAdjResult
             structOut.strMobileSrNoResult = params(5).Value.ToString()
@@ -961,7 +961,7 @@ Public Class clsStoreAcc_Trn
             params(8) = New SqlClient.SqlParameter("@blnError", SqlDbType.VarChar, 10)
             params(8).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Validate_adj_data_stolen", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Validate_adj_data_stolen", params)
 
             Dim structOut As New StructStrAdjResult
             structOut.strMobileSrNoResult = params(5).Value.ToString()
@@ -994,7 +994,7 @@ Public Class clsStoreAcc_Trn
 
             Dim reader As SqlClient.SqlDataReader
             ' The reader is returned open. The caller must close it to free the connection.
-            reader = SqlHelper.ExecuteReader(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_adj_mobile_data", params)
+            reader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_adj_mobile_data", params)
 
             Return reader
 
@@ -1012,7 +1012,7 @@ Public Class clsStoreAcc_Trn
 
             Dim reader As SqlClient.SqlDataReader
             ' Returned open. The caller must close it.
-            reader = SqlHelper.ExecuteReader(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_trans_mobile_data", params)
+            reader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_trans_mobile_data", params)
 
             Return reader
 
@@ -1038,7 +1038,7 @@ Public Class clsStoreAcc_Trn
             Dim params(0) As SqlClient.SqlParameter
             params(0) = New SqlClient.SqlParameter("@mobile_slno", If(mobileSlno, ""))
 
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, params)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, params)
 
             If ds.Tables(0).Rows.Count > 0 Then
                 ' Any matching row, even one, makes the result False.
@@ -1068,7 +1068,7 @@ Public Class clsStoreAcc_Trn
 
             Dim reader As SqlClient.SqlDataReader
             ' Returned open. The caller must close it.
-            reader = SqlHelper.ExecuteReader(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_acc_valid_data", params)
+            reader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_acc_valid_data", params)
 
             Return reader
 
@@ -1098,7 +1098,7 @@ Public Class clsStoreAcc_Trn
 
             Dim reader As SqlClient.SqlDataReader
             ' Returned open. The caller must close it.
-            reader = SqlHelper.ExecuteReader(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_acc_valid_data_with_serial", params)
+            reader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_acc_valid_data_with_serial", params)
 
             Return reader
 
@@ -1128,7 +1128,7 @@ Public Class clsStoreAcc_Trn
             params(3) = New SqlClient.SqlParameter("@strSerials", strSerials)
 
             Dim reader As SqlClient.SqlDataReader
-            reader = SqlHelper.ExecuteReader(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_acc_valid_data_with_serial", params)
+            reader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_acc_valid_data_with_serial", params)
 
             Return reader
 
@@ -1159,7 +1159,7 @@ Public Class clsStoreAcc_Trn
 
             Dim reader As SqlClient.SqlDataReader
             ' Returned open. The caller must close it.
-            reader = SqlHelper.ExecuteReader(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_acc_valid_data", params)
+            reader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_acc_valid_data", params)
 
             Return reader
 
@@ -1184,7 +1184,7 @@ Public Class clsStoreAcc_Trn
             sql = " select * from tempError"
 
             ' No parameters are needed, so the overload without a parameter array is used.
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql)
 
             Return ds
 
@@ -1215,7 +1215,7 @@ Public Class clsStoreAcc_Trn
 
             Dim reader As SqlClient.SqlDataReader
             ' Returned open. The caller must close it.
-            reader = SqlHelper.ExecuteReader(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_unit_valid_data", params)
+            reader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Get_unit_valid_data", params)
 
             Return reader
 
@@ -1243,7 +1243,7 @@ Public Class clsStoreAcc_Trn
             params(5) = New SqlClient.SqlParameter("@strReceiptNo", SqlDbType.VarChar, 10)
             params(5).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_acc_receipt", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_acc_receipt", params)
 
             ' Returns the receipt number cut to 10 characters, or "" when the procedure leaves it
             ' NULL.
@@ -1274,7 +1274,7 @@ Public Class clsStoreAcc_Trn
             params(6) = New SqlClient.SqlParameter("@strReceiptNo", SqlDbType.VarChar, 10)
             params(6).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_acc_receipt_with_serials", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_acc_receipt_with_serials", params)
 
             ' Returns the receipt number cut to 10 characters, or "" when the procedure leaves it
             ' NULL.
@@ -1305,7 +1305,7 @@ Public Class clsStoreAcc_Trn
             params(5) = New SqlClient.SqlParameter("@strReceiptNo", SqlDbType.VarChar, 10)
             params(5).Direction = ParameterDirection.Output
 
-            SqlHelper.ExecuteNonQuery(Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_unit_receipt", params)
+            SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_Generate_unit_receipt", params)
 
             ' Returns the receipt number cut to 10 characters, or "" when the procedure leaves it
             ' NULL.

@@ -543,7 +543,7 @@ Public Class clsUserMasterHandler
                 strMsg = strMsg & "Step12"
                 objClassData.email_id = dtrRead("email_id")
                 strMsg = strMsg & "Step13"
-                Dim enc As New ClsEncryption
+                Dim enc As New clsCryptography
                 objClassData.pwd = enc.Decrypt(dtrRead("pwd").ToString())
                 strMsg = strMsg & "Step14"
                 objClassData.upd_by = dtrRead("upd_by")
@@ -597,7 +597,7 @@ Public Class clsUserMasterHandler
                 objClassData.addr2 = dtrRead("addr2")
                 objClassData.phone = dtrRead("phone")
                 objClassData.email_id = dtrRead("email_id")
-                Dim enc As New ClsEncryption
+                Dim enc As New clsCryptography
                 objClassData.pwd = enc.Decrypt(dtrRead("pwd").ToString())
                 objClassData.upd_by = dtrRead("upd_by")
                 objClassData.upd_dt = dtrRead("upd_dt")

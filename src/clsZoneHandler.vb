@@ -23,7 +23,7 @@ Public Class clsZoneHandler
             ' The session value "DBConnection" is not a connection string but the name of an
             ' appSettings key whose value is the connection string. If the session has no such
             ' entry, ToString is called on Nothing and throws before any database call.
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_clusters_List", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_clusters_List", parameters)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -41,7 +41,7 @@ Public Class clsZoneHandler
             parameters(0) = New SqlParameter("@userCode", user_code)
             ' Calls the same procedure with the same single parameter as GetClusterList, so both
             ' methods return identical results for the same code.
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_clusters_List", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_clusters_List", parameters)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -56,7 +56,7 @@ Public Class clsZoneHandler
             'Implement stored procedure parameters
             Dim parameters(0) As SqlParameter
             parameters(0) = New SqlParameter("@userCode", userCode)
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_branch_List", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_branch_List", parameters)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -84,7 +84,7 @@ Public Class clsZoneHandler
                 ' none.
                 parameters(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
                 Dim dt As DataSet
-                dt = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
+                dt = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
 
                 'Return DataSet
                 Return dt
@@ -108,7 +108,7 @@ Public Class clsZoneHandler
             parameters(0) = New SqlParameter("@userCode", user_code)
             ' Calls the same procedure as the one-argument GetBranchList, so both methods return
             ' identical results for the same code.
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_branch_List", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_branch_List", parameters)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -123,7 +123,7 @@ Public Class clsZoneHandler
             'Implement stored procedure parameters
             Dim parameters(0) As SqlParameter
             parameters(0) = New SqlParameter("@userCode", userCode)
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_province_List", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_province_List", parameters)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -144,7 +144,7 @@ Public Class clsZoneHandler
                 Dim parameters(0) As SqlParameter
                 parameters(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
                 Dim dt As DataSet
-                dt = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
+                dt = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
 
                 'Return DataSet
                 Return dt
@@ -156,7 +156,7 @@ Public Class clsZoneHandler
                 Dim parameters(0) As SqlParameter
                 parameters(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
                 Dim dt As DataSet
-                dt = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
+                dt = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
 
                 'Return DataSet
                 Return dt
@@ -178,7 +178,7 @@ Public Class clsZoneHandler
             parameters(0) = New SqlParameter("@userCode", user_code)
             ' Calls the same procedure as the one-argument GetProvinceList, so both methods return
             ' identical results for the same code.
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_province_List", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_province_List", parameters)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -193,7 +193,7 @@ Public Class clsZoneHandler
             'Implement stored procedure parameters
             Dim parameters(0) As SqlParameter
             parameters(0) = New SqlParameter("@userCode", userCode)
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_region_List", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_region_List", parameters)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -208,7 +208,7 @@ Public Class clsZoneHandler
             'Implement stored procedure parameters
             Dim parameters(0) As SqlParameter
             parameters(0) = New SqlParameter("@userCode", userCode)
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_sub_region_List", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_sub_region_List", parameters)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -232,7 +232,7 @@ Public Class clsZoneHandler
                 Dim parameters(0) As SqlParameter
                 parameters(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
                 Dim dt As DataSet
-                dt = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
+                dt = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
 
                 'Return DataSet
                 Return dt   
@@ -243,7 +243,7 @@ Public Class clsZoneHandler
                 Dim parameters(0) As SqlParameter
                 parameters(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
                 Dim dt As DataSet
-                dt = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
+                dt = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
 
                 'Return DataSet
                 Return dt
@@ -255,7 +255,7 @@ Public Class clsZoneHandler
                 Dim parameters(0) As SqlParameter
                 parameters(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
                 Dim dt As DataSet
-                dt = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
+                dt = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
 
                 'Return DataSet
                 Return dt     
@@ -267,7 +267,7 @@ Public Class clsZoneHandler
                 Dim parameters(0) As SqlParameter
                 parameters(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
                 Dim dt As DataSet
-                dt = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
+                dt = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
 
                 'Return DataSet
                 Return dt     
@@ -290,7 +290,7 @@ Public Class clsZoneHandler
             parameters(0) = New SqlParameter("@userCode", user_code)
             ' Calls the same procedure as the one-argument GetRegionList, so both methods return
             ' identical results for the same code.
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_region_List", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_region_List", parameters)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -310,7 +310,7 @@ Public Class clsZoneHandler
             parameters(2) = New SqlParameter("@loc_type2", str_location_type2)
             parameters(3) = New SqlParameter("@wksl", "")
 
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_user_locations_view", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_user_locations_view", parameters)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -327,7 +327,7 @@ Public Class clsZoneHandler
             parameters(0) = New SqlParameter("@userCode", manager_code)
             ' Only the manager code is sent to the procedure. Whatever restricts the list is
             ' applied inside spr_get_salesRep_list.
-            ds = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_salesRep_list", parameters)
+            ds = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_get_salesRep_list", parameters)
             Return ds
 
         Catch ex As Exception
@@ -341,7 +341,7 @@ Public Class clsZoneHandler
             Dim Cluster As String = System.Configuration.ConfigurationSettings.AppSettings.Get("Cluster")
             Dim Branch As String = System.Configuration.ConfigurationSettings.AppSettings.Get("Branch")
             Dim Province As String = System.Configuration.ConfigurationSettings.AppSettings.Get("Province")
-            Dim Regoin As String = System.Configuration.ConfigurationSettings.AppSettings.Get("Regoin")
+            Dim Regoin As String = System.Configuration.ConfigurationSettings.AppSettings.Get("Region")
 
             If zoneType = Cluster Then
 
@@ -354,7 +354,7 @@ Public Class clsZoneHandler
                 Dim parameters(0) As SqlParameter
                 parameters(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
                 Dim dt As DataSet
-                dt = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
+                dt = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
 
 
                 'Return DataSet
@@ -374,7 +374,7 @@ Public Class clsZoneHandler
                 Dim parameters(0) As SqlParameter
                 parameters(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
                 Dim dt As DataSet
-                dt = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
+                dt = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
 
 
                 'Return DataSet
@@ -394,7 +394,7 @@ Public Class clsZoneHandler
                 Dim parameters(0) As SqlParameter
                 parameters(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
                 Dim dt As DataSet
-                dt = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
+                dt = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, parameters)
 
 
                 'Return DataSet
@@ -410,7 +410,7 @@ Public Class clsZoneHandler
             Dim parameters1(0) As SqlParameter
             parameters1(0) = New SqlParameter("@zoneCode", If(zoneCode, ""))
             Dim dt1 As DataSet
-            dt1 = SqlHelper.ExecuteDataset(Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql1, parameters1)
+            dt1 = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql1, parameters1)
 
 
             'Return DataSet
