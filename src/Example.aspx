@@ -1,0 +1,9 @@
+<%@ Page Language="C#" Inherits="RenleTec.Example" %>
+<html>
+<body>
+    <form id="frmExample" runat="server">
+        <h1>Categories</h1>
+        <asp:GridView ID="grdCategories" runat="server" />
+    </form>
+</body>
+</html>
