@@ -38,7 +38,7 @@ Public Class clsCryptography
                 lyInputBytes = Convert.FromBase64String(sEncryptedString)
             Else
                 ' Convert the string into an array of bytes.
-                lyInputBytes = Encoding.UTF8.GetBytes(sEncryptedString)
+                lyInputBytes = Encoding.GetEncoding(28591).GetBytes(sEncryptedString)
             End If
             'Create cryptoservice and initialize it with the key in the container
             Dim lxCryptoService As New CspParameters
@@ -94,8 +94,8 @@ Public Class clsCryptography
                 'Convert the resulting array of bytes into a Base64 string.
                 Return Convert.ToBase64String(lyResultBytes)
             Else
-                'Return the resulting array of bytes as a string (UTF8 encoding).
-                Return Encoding.UTF8.GetString(lyResultBytes)
+                'Return the resulting array of bytes as a string, one character per byte.
+                Return Encoding.GetEncoding(28591).GetString(lyResultBytes)
             End If
         Catch lxExp As Exception
             Dim sSource As String
