@@ -12,8 +12,8 @@ CREATE PROCEDURE spr_Insert_tbl_gen_category
     @strCatgDesc varchar(100),
     @strUserCode varchar(20)
 AS
-    INSERT INTO tbl_gen_category (cat_code, cat_desc, upd_by, upd_dt)
-    VALUES (@strCatgCode, @strCatgDesc, @strUserCode, getdate())
+    INSERT INTO tbl_gen_category (cat_code, cat_desc, created_by, upd_by, upd_dt)
+    VALUES (@strCatgCode, @strCatgDesc, @strUserCode, @strUserCode, getdate())
     RETURN @@ROWCOUNT
 GO
 
