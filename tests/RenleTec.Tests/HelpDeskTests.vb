@@ -246,9 +246,9 @@ Public Class HelpDeskObjectTests
                         Dim pc As DataRow = found.Select("obj_slno = 'HDO-PC1'")(0)
                         Assert.Equal("Head office", pc("loc_name"))
                         Assert.Equal("Name of HDO_USER", pc("user_name"))
-                        Assert.Equal(250.5D, pc("price"))
+                        Assert.Equal(250.5D, CDec(pc("price")))
                         Dim printer As DataRow = found.Select("obj_slno = 'HDO-PR1'")(0)
-                        Assert.Equal(0D, printer("price"))
+                        Assert.Equal(0D, CDec(printer("price")))
                         Assert.True(IsDBNull(printer("user_code")))
                         Assert.Equal("", desk.GetObjectData("HDO-PR1").Tables(0).Rows(0)("loc_code"))
 
