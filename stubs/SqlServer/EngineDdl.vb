@@ -148,6 +148,8 @@ Partial Public Class TSqlSession
             Throw New SqlServerException(102, "Computed columns are not supported by this server (" & cd.ColumnIdentifier.Value & ").")
         End If
         sb.Append(" ").Append(Translator.PgType(cd.DataType))
+        ' character columns compare case-insensitively, as under SQL Server's default collation
+        If IsStringType(TypeNameOf(cd.DataType)) Then sb.Append(" COLLATE ts_ci")
         If cd.IdentityOptions IsNot Nothing Then
             Dim seed = If(cd.IdentityOptions.IdentitySeed Is Nothing, "1", tr.Expr(cd.IdentityOptions.IdentitySeed))
             Dim inc = If(cd.IdentityOptions.IdentityIncrement Is Nothing, "1", tr.Expr(cd.IdentityOptions.IdentityIncrement))
@@ -275,16 +277,32 @@ Partial Public Class TSqlSession
             RunDdl(head & " RETURNS TABLE (" & String.Join(", ", colDefs) & ") LANGUAGE sql STABLE AS $ts_fn$ " & body & " $ts_fn$")
             Return
         End If
-        If Not TypeOf f.ReturnType Is ScalarFunctionReturnType Then
-            Throw New SqlServerException(102, "Multi-statement table-valued functions are not supported by this server.")
+        Dim decls As New List(Of String)
+        If TypeOf f.ReturnType Is TableValuedFunctionReturnType Then
+            ' multi-statement table-valued: PL/pgSQL returning TABLE; INSERT INTO @t becomes RETURN QUERY
+            Dim body = DirectCast(f.ReturnType, TableValuedFunctionReturnType).DeclareTableVariableBody
+            plTableVar = body.VariableName.Value
+            plTableCols = body.Definition.ColumnDefinitions.Select(Function(c) New KeyValuePair(Of String, String)(Translator.Q(c.ColumnIdentifier.Value), Translator.PgType(c.DataType))).ToList()
+            Try
+                Dim tcode = PlBlock(f.StatementList.Statements, tr, decls, 1)
+                RunDdl(head & " RETURNS TABLE (" & String.Join(", ", plTableCols.Select(Function(c) c.Key & " " & c.Value)) & ") LANGUAGE plpgsql AS $ts_fn$" & vbLf &
+                       "#variable_conflict use_column" & vbLf &
+                       If(decls.Count > 0, "DECLARE " & String.Join(" ", decls) & vbLf, "") &
+                       "BEGIN" & vbLf & tcode & "RETURN;" & vbLf & "END $ts_fn$")
+            Finally
+                plTableVar = Nothing
+            End Try
+            Return
         End If
         Dim rt = Translator.PgType(DirectCast(f.ReturnType, ScalarFunctionReturnType).DataType)
-        Dim decls As New List(Of String)
         Dim code = PlBlock(f.StatementList.Statements, tr, decls, 1)
         RunDdl(head & " RETURNS " & rt & " LANGUAGE plpgsql AS $ts_fn$" & vbLf &
                If(decls.Count > 0, "DECLARE " & String.Join(" ", decls) & vbLf, "") &
                "BEGIN" & vbLf & code & "END $ts_fn$")
     End Sub
+
+    Private plTableVar As String
+    Private plTableCols As List(Of KeyValuePair(Of String, String))
 
     ''' <summary>A scalar function body as PL/pgSQL: DECLARE, SET, SELECT @v =, IF, WHILE, RETURN.</summary>
     Private Function PlBlock(ByVal stmts As IEnumerable(Of TSqlStatement), ByVal tr As Translator, ByVal decls As List(Of String), ByVal depth As Integer) As String
@@ -344,7 +362,25 @@ Partial Public Class TSqlSession
                     sb.Append(ind).Append("CONTINUE;" & vbLf)
                 Case TypeOf s Is ReturnStatement
                     Dim r = DirectCast(s, ReturnStatement)
-                    sb.Append(ind).Append("RETURN ").Append(If(r.Expression Is Nothing, "NULL", tr.Expr(r.Expression))).Append(";" & vbLf)
+                    If plTableVar IsNot Nothing Then
+                        sb.Append(ind).Append("RETURN;" & vbLf)
+                    Else
+                        sb.Append(ind).Append("RETURN ").Append(If(r.Expression Is Nothing, "NULL", tr.Expr(r.Expression))).Append(";" & vbLf)
+                    End If
+                Case TypeOf s Is InsertStatement AndAlso plTableVar IsNot Nothing AndAlso
+                     TypeOf DirectCast(s, InsertStatement).InsertSpecification.Target Is VariableTableReference AndAlso
+                     String.Equals(DirectCast(DirectCast(s, InsertStatement).InsertSpecification.Target, VariableTableReference).Variable.Name, plTableVar, StringComparison.OrdinalIgnoreCase)
+                    Dim spec = DirectCast(s, InsertStatement).InsertSpecification
+                    Dim src As String
+                    If TypeOf spec.InsertSource Is SelectInsertSource Then
+                        src = tr.QueryExpr(DirectCast(spec.InsertSource, SelectInsertSource).Select, False)
+                    Else
+                        Dim vs = DirectCast(spec.InsertSource, ValuesInsertSource)
+                        src = "VALUES " & String.Join(", ", vs.RowValues.Select(Function(rv) "(" & String.Join(", ", rv.ColumnValues.Select(Function(x) tr.Expr(x))) & ")"))
+                    End If
+                    Dim listed = If(spec.Columns.Count > 0, spec.Columns.Select(Function(c) Translator.Q(c.MultiPartIdentifier.Identifiers.Last().Value)).ToList(), plTableCols.Select(Function(c) c.Key).ToList())
+                    Dim outCols = plTableCols.Select(Function(c) If(listed.Contains(c.Key), "ts_q." & c.Key, "NULL") & "::" & c.Value)
+                    sb.Append(ind).Append("RETURN QUERY SELECT " & String.Join(", ", outCols) & " FROM (" & src & ") AS ts_q(" & String.Join(", ", listed) & ");" & vbLf)
                 Case TypeOf s Is PredicateSetStatement, TypeOf s Is SetCommandStatement
                 Case Else
                     Throw New SqlServerException(102, "Statement not supported in a function by this server: " & s.GetType().Name)

@@ -436,7 +436,7 @@ Public Class TSqlSession
             Case "@@VERSION" : Return "'Microsoft SQL Server (stand-in on PostgreSQL)'"
             Case "@@SERVERNAME" : Return "'127.0.0.1'"
             Case "@@DATEFIRST" : Return DateFirst.ToString()
-            Case "@@FETCH_STATUS" : Return "-1"
+            Case "@@FETCH_STATUS" : Return FetchStatus.ToString()
         End Select
         Throw New SqlServerException(137, "Must declare the scalar variable """ & name & """.")
     End Function
@@ -755,7 +755,16 @@ Public Class TSqlSession
                 msg = "The " & StatementVerb(sql) & " statement conflicted with the CHECK constraint """ & ex.ConstraintName & """. The conflict occurred in database """ & dbName & """, table ""dbo." & tbl & """."
             Case "22P02"
                 num = 245
-                msg = "Conversion failed: " & ex.MessageText
+                Dim m = System.Text.RegularExpressions.Regex.Match(ex.MessageText, "invalid input syntax for type (\w+( \w+)*): ""(.*)""")
+                If m.Success Then
+                    Dim t = m.Groups(1).Value
+                    t = If(t = "integer" OrElse t = "bigint", "int", If(t = "smallint", t, If(t = "numeric", "numeric", If(t = "double precision", "float", t))))
+                    If t = "numeric" Then num = 8114
+                    msg = If(num = 8114, "Error converting data type varchar to numeric.",
+                             "Conversion failed when converting the varchar value '" & m.Groups(3).Value & "' to data type " & t & ".")
+                Else
+                    msg = "Conversion failed: " & ex.MessageText
+                End If
             Case "22007", "22008"
                 num = 241
                 msg = "Conversion failed when converting date and/or time from character string."
@@ -785,6 +794,12 @@ Public Class TSqlSession
                 msg = "There is already an object named '" & ExtractQuoted(ex.MessageText) & "' in the database."
             Case "42701"
                 num = 2705
+            Case "21000"
+                num = 512
+                msg = "Subquery returned more than 1 value. This is not permitted when the subquery follows =, !=, <, <= , >, >= or when the subquery is used as an expression."
+            Case "40P01"
+                num = 1205
+                msg = "Transaction was deadlocked on lock resources with another process and has been chosen as the deadlock victim. Rerun the transaction."
             Case "3D000"
                 num = 911
                 msg = "Database '" & ExtractQuoted(ex.MessageText) & "' does not exist. Make sure that the name is entered correctly."

@@ -174,6 +174,34 @@ Partial Public Class TSqlSession
                 If spec.TopRowFilter IsNot Nothing Then Throw New SqlServerException(102, "DELETE TOP is not supported by this server.")
                 Dim w = tr.With(DirectCast(s, DeleteStatement).WithCtesAndXmlNamespaces)
                 DmlDone(RunNonQuery(w & tr.Delete(spec)), sink)
+            ' ---------------------------------------------------------- cursors (read-only, forward)
+            Case TypeOf s Is DeclareCursorStatement
+                Dim d = DirectCast(s, DeclareCursorStatement)
+                cursors(d.Name.Value) = New CursorState With {.Query = d.CursorDefinition.Select}
+            Case TypeOf s Is OpenCursorStatement
+                Dim c = GetCursor(DirectCast(s, OpenCursorStatement).Cursor)
+                Dim tr = BeginStatement()
+                c.Rows = RunQuery(tr.QueryExpr(c.Query.QueryExpression, False)).Rows
+                c.Position = -1
+            Case TypeOf s Is FetchCursorStatement
+                Dim f = DirectCast(s, FetchCursorStatement)
+                Dim c = GetCursor(f.Cursor)
+                If c.Rows Is Nothing Then Throw New SqlServerException(16917, "Cursor is not open.")
+                c.Position += 1
+                If c.Position >= c.Rows.Count Then
+                    FetchStatus = -1
+                Else
+                    FetchStatus = 0
+                    Dim row = c.Rows(c.Position)
+                    For i = 0 To f.IntoVariables.Count - 1
+                        Dim v = GetVar(f.IntoVariables(i).Name)
+                        v.Value = Coerce(row(i), v)
+                    Next
+                End If
+            Case TypeOf s Is CloseCursorStatement
+                GetCursor(DirectCast(s, CloseCursorStatement).Cursor).Rows = Nothing
+            Case TypeOf s Is DeallocateCursorStatement
+                cursors.Remove(DirectCast(s, DeallocateCursorStatement).Cursor.Name.Value)
             Case TypeOf s Is TruncateTableStatement
                 RunDdl("TRUNCATE TABLE " & Translator.TableName(DirectCast(s, TruncateTableStatement).TableName))
 
@@ -181,6 +209,21 @@ Partial Public Class TSqlSession
                 RunDdlStatement(s, sink)
         End Select
     End Sub
+
+    Private Class CursorState
+        Public Query As SelectStatement
+        Public Rows As List(Of Object())
+        Public Position As Integer
+    End Class
+
+    Private ReadOnly cursors As New Dictionary(Of String, CursorState)(StringComparer.OrdinalIgnoreCase)
+    Friend FetchStatus As Integer = -1
+
+    Private Function GetCursor(ByVal id As CursorId) As CursorState
+        Dim c As CursorState = Nothing
+        If Not cursors.TryGetValue(id.Name.Value, c) Then Throw New SqlServerException(16916, "A cursor with the name '" & id.Name.Value & "' does not exist.")
+        Return c
+    End Function
 
     Private Function Compound(ByVal v As TVar, ByVal kind As AssignmentKind, ByVal value As Object) As Object
         If kind = AssignmentKind.Equals Then Return value
@@ -347,6 +390,7 @@ Partial Public Class TSqlSession
         Dim sql = with_ & "INSERT INTO " & target & colList & src
         If identCol Is Nothing Then
             DmlDone(RunNonQuery(sql), sink)
+            LastIdentity = DBNull.Value
             Return
         End If
         Dim res = RunQuery(sql & " RETURNING " & Translator.QKeep(identCol))

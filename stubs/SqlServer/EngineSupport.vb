@@ -4,9 +4,16 @@
 
 Partial Public Class TSqlSession
 
-    Friend Const SupportVersion As String = "9"
+    Friend Const SupportVersion As String = "12"
 
     Friend Const SupportSql As String = "
+-- SQL Server's default collation compares text case-insensitively
+DO $$ BEGIN
+  CREATE COLLATION IF NOT EXISTS ts_ci (provider = icu, locale = 'und-u-ks-level2', deterministic = false);
+EXCEPTION WHEN others THEN
+  CREATE COLLATION IF NOT EXISTS ts_ci FROM ""C"";
+END $$;
+
 CREATE TABLE IF NOT EXISTS _tsql_procedures (name text PRIMARY KEY, definition text NOT NULL);
 
 CREATE OR REPLACE FUNCTION ts_textplus(a text, b text) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT a || b';
@@ -95,6 +102,14 @@ DO $$ BEGIN
   CREATE AGGREGATE ts_avg(float8) (SFUNC = ts_avg_acc, STYPE = numeric[], FINALFUNC = ts_avg_flt, INITCOND = '{0,0}');
 EXCEPTION WHEN duplicate_function THEN NULL; END $$;
 
+-- convert(int, x): text must hold a whole number, numbers are truncated
+CREATE OR REPLACE FUNCTION ts_trunc(a text) RETURNS int8 LANGUAGE sql IMMUTABLE AS 'SELECT trim(a)::int8';
+CREATE OR REPLACE FUNCTION ts_trunc(a numeric) RETURNS int8 LANGUAGE sql IMMUTABLE AS 'SELECT trunc(a)::int8';
+CREATE OR REPLACE FUNCTION ts_trunc(a float8) RETURNS int8 LANGUAGE sql IMMUTABLE AS 'SELECT trunc(a)::int8';
+CREATE OR REPLACE FUNCTION ts_trunc(a int8) RETURNS int8 LANGUAGE sql IMMUTABLE AS 'SELECT a';
+CREATE OR REPLACE FUNCTION ts_trunc(a timestamp) RETURNS int8 LANGUAGE sql IMMUTABLE AS
+  $f$SELECT (a::date - date '1900-01-01') + CASE WHEN a::time >= time '12:00' THEN 1 ELSE 0 END$f$;
+
 -- isnull(x, 'text'): the text takes x's type when it is needed
 CREATE OR REPLACE FUNCTION ts_isnull(a text, b text) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT coalesce(a, b)';
 CREATE OR REPLACE FUNCTION ts_isnull(a int4, b text) RETURNS int4 LANGUAGE plpgsql IMMUTABLE AS
@@ -113,9 +128,9 @@ CREATE OR REPLACE FUNCTION ts_isnull(a timestamp, b text) RETURNS timestamp LANG
 CREATE OR REPLACE FUNCTION ts_len(a text) RETURNS int LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim(a, '' ''))';
 CREATE OR REPLACE FUNCTION ts_charindex(a text, b text, s int DEFAULT 1) RETURNS int LANGUAGE sql IMMUTABLE AS $f$
   SELECT CASE WHEN a IS NULL OR b IS NULL THEN NULL
-              WHEN coalesce(s, 1) <= 1 THEN strpos(b, a)
-              WHEN strpos(substr(b, s), a) = 0 THEN 0
-              ELSE strpos(substr(b, s), a) + s - 1 END $f$;
+              WHEN coalesce(s, 1) <= 1 THEN strpos(b COLLATE ""C"", a)
+              WHEN strpos(substr(b, s) COLLATE ""C"", a) = 0 THEN 0
+              ELSE strpos(substr(b, s) COLLATE ""C"", a) + s - 1 END $f$;
 CREATE OR REPLACE FUNCTION ts_str(a float8, len int DEFAULT 10, decs int DEFAULT 0) RETURNS text LANGUAGE sql IMMUTABLE AS $f$
   SELECT CASE WHEN length(x) > len THEN repeat('*', len) ELSE lpad(x, len) END
   FROM (SELECT round(a::numeric, greatest(decs, 0))::text AS x) t $f$;
@@ -124,10 +139,10 @@ CREATE OR REPLACE FUNCTION ts_round(a numeric, n int, f int DEFAULT 0) RETURNS n
 CREATE OR REPLACE FUNCTION ts_round(a float8, n int, f int DEFAULT 0) RETURNS float8 LANGUAGE sql IMMUTABLE AS
   'SELECT (CASE WHEN coalesce(f, 0) <> 0 THEN trunc(a::numeric, n) ELSE round(a::numeric, n) END)::float8';
 CREATE OR REPLACE FUNCTION ts_isnumeric(a text) RETURNS int LANGUAGE sql IMMUTABLE AS
-  $f$SELECT CASE WHEN a ~ '^\s*[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?\s*$' THEN 1 ELSE 0 END$f$;
+  $f$SELECT CASE WHEN a COLLATE ""C"" ~ '^\s*[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?\s*$' THEN 1 ELSE 0 END$f$;
 CREATE OR REPLACE FUNCTION ts_isdate(a text) RETURNS int LANGUAGE plpgsql STABLE AS $f$
 BEGIN
-  IF a IS NULL OR a !~ '\d' THEN RETURN 0; END IF;
+  IF a IS NULL OR a COLLATE ""C"" !~ '\d' THEN RETURN 0; END IF;
   PERFORM a::timestamp;
   RETURN 1;
 EXCEPTION WHEN others THEN RETURN 0;
@@ -137,7 +152,7 @@ CREATE OR REPLACE FUNCTION ts_todt_dmy(a text) RETURNS timestamp LANGUAGE sql ST
 CREATE OR REPLACE FUNCTION ts_todt_ymd(a text) RETURNS timestamp LANGUAGE sql STABLE SET datestyle = 'ISO, YMD' AS 'SELECT a::timestamp';
 CREATE OR REPLACE FUNCTION ts_todt_mdy(a text) RETURNS timestamp LANGUAGE sql STABLE SET datestyle = 'ISO, MDY' AS 'SELECT a::timestamp';
 CREATE OR REPLACE FUNCTION ts_todt(a text, style int DEFAULT 0) RETURNS timestamp LANGUAGE plpgsql STABLE AS $f$
-DECLARE t text := trim(a);
+DECLARE t text COLLATE ""C"" := trim(a);
 BEGIN
   IF t IS NULL THEN RETURN NULL; END IF;
   IF t = '' THEN RETURN timestamp '1900-01-01'; END IF;
@@ -249,6 +264,16 @@ CREATE OR REPLACE FUNCTION ts_object_id(n text) RETURNS int LANGUAGE sql STABLE 
     (SELECT 1 FROM _tsql_procedures WHERE name = lower(regexp_replace(n, '^.*\.', ''))),
     (SELECT min(p.oid)::int FROM pg_proc p WHERE p.proname = lower(regexp_replace(n, '^.*\.', ''))
         AND p.pronamespace = 'public'::regnamespace)) $f$;
+-- sysobjects for deployment scripts that ask IF EXISTS (SELECT * FROM sysobjects WHERE name = …)
+CREATE OR REPLACE VIEW sysobjects AS
+  SELECT c.relname::varchar COLLATE ts_ci AS name, c.oid::int AS id,
+         (CASE c.relkind WHEN 'v' THEN 'V' ELSE 'U' END)::char(2) AS xtype,
+         (CASE c.relkind WHEN 'v' THEN 'V' ELSE 'U' END)::char(2) AS type
+  FROM pg_class c WHERE c.relnamespace = 'public'::regnamespace AND c.relkind IN ('r', 'v')
+  UNION ALL SELECT p.name::varchar COLLATE ts_ci, 0, 'P'::char(2), 'P'::char(2) FROM _tsql_procedures p
+  UNION ALL SELECT f.proname::varchar COLLATE ts_ci, f.oid::int, 'FN'::char(2), 'FN'::char(2) FROM pg_proc f
+  WHERE f.pronamespace = 'public'::regnamespace AND f.proname NOT LIKE 'ts\_%';
+
 CREATE OR REPLACE FUNCTION ts_support_version() RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT ''" & SupportVersion & "''';
 "
 

@@ -6,6 +6,9 @@ Partial Friend Class Translator
     Friend ReadOnly Sess As TSqlSession
     ''' <summary>Inside a PostgreSQL function body: variables are emitted as "@name" identifiers.</summary>
     Friend FunctionMode As Boolean
+    ''' <summary>UPDATE/DELETE … FROM: unqualified columns of the target table get its name in FROM.</summary>
+    Private qualifyCols As HashSet(Of String)
+    Private qualifyAlias As String
     ''' <summary>SELECT @v = … inside a function: the values are named "f0", "f1" …</summary>
     Friend AliasSetVars As Boolean
     ''' <summary>Variables replaced by fixed SQL (typed NULLs when probing a function's result columns).</summary>
@@ -139,7 +142,10 @@ Partial Friend Class Translator
             Throw New SqlServerException(207, "Invalid column name '$IDENTITY'.")
         End If
         Dim ids = c.MultiPartIdentifier.Identifiers
-        If ids.Count = 1 Then Return Q(ids(0).Value)
+        If ids.Count = 1 Then
+            If qualifyCols IsNot Nothing AndAlso qualifyCols.Contains(ids(0).Value) Then Return qualifyAlias & "." & Q(ids(0).Value)
+            Return Q(ids(0).Value)
+        End If
         ' strip database/owner: keep table.column
         Return Q(ids(ids.Count - 2).Value) & "." & Q(ids(ids.Count - 1).Value)
     End Function
@@ -268,7 +274,7 @@ Partial Friend Class Translator
             Case "substring" : Return "substring((" & Expr(p(0)) & ")::text, " & Expr(p(1)) & ", " & Expr(p(2)) & ")"
             Case "ltrim", "rtrim", "upper", "lower", "reverse" : Return name & "((" & Expr(p(0)) & ")::text)"
             Case "trim" : Return "btrim((" & Expr(p(0)) & ")::text)"
-            Case "replace" : Return "replace((" & Expr(p(0)) & ")::text, " & Expr(p(1)) & ", " & Expr(p(2)) & ")"
+            Case "replace" : Return "replace((" & Expr(p(0)) & ")::text COLLATE ""default"", " & Expr(p(1)) & ", " & Expr(p(2)) & ")"
             Case "replicate" : Return "repeat((" & Expr(p(0)) & ")::text, " & Expr(p(1)) & ")"
             Case "space" : Return "repeat(' ', " & Expr(p(0)) & ")"
             Case "str" : Return "ts_str(" & Args(p) & ")"
@@ -308,7 +314,7 @@ Partial Friend Class Translator
             Case "stuff"
                 Return "overlay((" & Expr(p(0)) & ")::text placing " & Expr(p(3)) & " from " & Expr(p(1)) & " for " & Expr(p(2)) & ")"
             Case "patindex"
-                Return "coalesce(nullif(strpos((" & Expr(p(1)) & ")::text, replace(" & Expr(p(0)) & ", '%', '')), 0), 0)"
+                Return "coalesce(nullif(strpos((" & Expr(p(1)) & ")::text COLLATE ""default"", replace(" & Expr(p(0)) & ", '%', '')), 0), 0)"
             Case "abs", "floor", "sign", "power", "sqrt", "exp", "log", "log10", "pi", "rand", "square", "coalesce", "nullif"
                 If name = "rand" Then Return "random()"
                 If name = "square" Then Return "power(" & Expr(p(0)) & ", 2)"
@@ -381,7 +387,7 @@ Partial Friend Class Translator
             Case "date"
                 Return "date_trunc('day', ts_todt(" & x & ", " & st & "))"
             Case "int", "bigint", "smallint", "tinyint"
-                Return "(trunc((" & x & ")::numeric)::" & PgType(t) & ")"
+                Return "(ts_trunc(" & x & ")::" & PgType(t) & ")"
             Case "bit"
                 Return "(CASE WHEN (" & x & ")::text IN ('0', 'false', 'False') THEN 0 WHEN (" & x & ") IS NULL THEN NULL ELSE 1 END)::int2"
         End Select
@@ -431,7 +437,7 @@ Partial Friend Class Translator
                 Dim l = DirectCast(b, LikePredicate)
                 Dim pat = If(TypeOf l.SecondExpression Is StringLiteral, Lit(LikePattern(DirectCast(l.SecondExpression, StringLiteral).Value)), Expr(l.SecondExpression))
                 Dim esc = If(l.EscapeExpression IsNot Nothing, " ESCAPE " & Expr(l.EscapeExpression), "")
-                Return "((" & Expr(l.FirstExpression) & ")::text" & If(l.NotDefined, " NOT ILIKE ", " ILIKE ") & pat & esc & ")"
+                Return "((" & Expr(l.FirstExpression) & ")::text COLLATE ""default""" & If(l.NotDefined, " NOT ILIKE ", " ILIKE ") & pat & esc & ")"
             Case TypeOf b Is BooleanTernaryExpression
                 Dim t = DirectCast(b, BooleanTernaryExpression)
                 Dim nt = If(t.TernaryExpressionType = BooleanTernaryExpressionType.NotBetween, " NOT", "")

@@ -32,7 +32,14 @@ Partial Friend Class Translator
                 sql &= " " & UnionOrderBy(q.OrderByClause, FirstSpec(q))
             End If
         End If
-        If topFilter IsNot Nothing Then sql &= " LIMIT " & TopCount(topFilter)
+        If topFilter IsNot Nothing Then
+            If topFilter.Percent Then
+                ' TOP n PERCENT: the share of the rows the query gives
+                sql &= " LIMIT (SELECT ceil(count(*) * (" & Expr(topFilter.Expression) & ") / 100.0) FROM (" & sql & ") AS ""_pct"")"
+            Else
+                sql &= " LIMIT " & Expr(topFilter.Expression)
+            End If
+        End If
         If q.OffsetClause IsNot Nothing Then
             sql &= " OFFSET " & Expr(q.OffsetClause.OffsetExpression)
             If q.OffsetClause.FetchExpression IsNot Nothing Then sql &= " LIMIT " & Expr(q.OffsetClause.FetchExpression)
@@ -75,10 +82,6 @@ Partial Friend Class Translator
         Return Nothing
     End Function
 
-    Private Function TopCount(ByVal t As TopRowFilter) As String
-        If t.Percent Then Throw New SqlServerException(102, "TOP … PERCENT is not supported by this server.")
-        Return Expr(t.Expression)
-    End Function
 
     Friend Function OrderBy(ByVal o As OrderByClause, ByVal spec As QuerySpecification) As String
         Dim items As New List(Of String)
@@ -407,6 +410,28 @@ Partial Friend Class Translator
     End Function
 
     Friend Function Update(ByVal u As UpdateSpecification) As String
+        Dim where = If(u.WhereClause IsNot Nothing, u.WhereClause.SearchCondition, Nothing)
+        If u.FromClause Is Nothing Then
+            Dim sql = "UPDATE " & TableRef(u.Target) & " SET " & SetList(u)
+            If where IsNot Nothing Then sql &= " WHERE " & Pred(where)
+            Return sql
+        End If
+        Dim target = DmlTarget(u.Target, u.FromClause.TableReferences)
+        Dim sets = SetList(u)
+        Dim fromText As String = Nothing, whereText As String = Nothing
+        FromAndWhere(u.FromClause.TableReferences, where, fromText, whereText)
+        qualifyCols = Nothing
+        If target.Value Is Nothing Then
+            ' the target is not in FROM: PostgreSQL's own UPDATE … FROM
+            Return "UPDATE " & target.Key & " SET " & sets & " FROM " & fromText & If(whereText Is Nothing, "", " WHERE " & whereText)
+        End If
+        ' the target row is found again in FROM by its ctid
+        Dim w = """__t"".ctid = " & target.Value & ".ctid"
+        If whereText IsNot Nothing Then w &= " AND (" & whereText & ")"
+        Return "UPDATE " & target.Key & " AS ""__t"" SET " & sets & " FROM " & fromText & " WHERE " & w
+    End Function
+
+    Private Function SetList(ByVal u As UpdateSpecification) As String
         Dim sets As New List(Of String)
         For Each sc In u.SetClauses
             If TypeOf sc Is AssignmentSetClause Then
@@ -414,28 +439,17 @@ Partial Friend Class Translator
                 If a.Column Is Nothing Then Throw New SqlServerException(102, "SET @variable in UPDATE is not supported by this server.")
                 Dim v = Expr(a.NewValue)
                 Dim col = Q(a.Column.MultiPartIdentifier.Identifiers.Last().Value)
+                Dim cur = If(qualifyCols IsNot Nothing, qualifyAlias & "." & col, col)
                 Select Case a.AssignmentKind
-                    Case AssignmentKind.AddEquals : v = col & " + " & v
-                    Case AssignmentKind.SubtractEquals : v = col & " - " & v
-                    Case AssignmentKind.MultiplyEquals : v = col & " * " & v
-                    Case AssignmentKind.DivideEquals : v = col & " / " & v
+                    Case AssignmentKind.AddEquals : v = cur & " + " & v
+                    Case AssignmentKind.SubtractEquals : v = cur & " - " & v
+                    Case AssignmentKind.MultiplyEquals : v = cur & " * " & v
+                    Case AssignmentKind.DivideEquals : v = cur & " / " & v
                 End Select
                 sets.Add(col & " = " & v)
             End If
         Next
-        Dim where = If(u.WhereClause IsNot Nothing, u.WhereClause.SearchCondition, Nothing)
-        If u.FromClause Is Nothing Then
-            Dim sql = "UPDATE " & TableRef(u.Target) & " SET " & String.Join(", ", sets)
-            If where IsNot Nothing Then sql &= " WHERE " & Pred(where)
-            Return sql
-        End If
-        Dim fromText As String = Nothing, whereText As String = Nothing
-        FromAndWhere(u.FromClause.TableReferences, where, fromText, whereText)
-        Dim targetName = DirectCast(u.Target, NamedTableReference).SchemaObject.BaseIdentifier.Value
-        Dim realTable = RealTableFor(u.FromClause.TableReferences, targetName)
-        Dim w = """__t"".ctid = " & Q(targetName) & ".ctid"
-        If whereText IsNot Nothing Then w &= " AND (" & whereText & ")"
-        Return "UPDATE " & realTable & " AS ""__t"" SET " & String.Join(", ", sets) & " FROM " & fromText & " WHERE " & w
+        Return String.Join(", ", sets)
     End Function
 
     Friend Function Delete(ByVal d As DeleteSpecification) As String
@@ -445,36 +459,56 @@ Partial Friend Class Translator
             If where IsNot Nothing Then sql &= " WHERE " & Pred(where)
             Return sql
         End If
+        Dim target = DmlTarget(d.Target, d.FromClause.TableReferences)
         Dim fromText As String = Nothing, whereText As String = Nothing
         FromAndWhere(d.FromClause.TableReferences, where, fromText, whereText)
-        Dim targetName = DirectCast(d.Target, NamedTableReference).SchemaObject.BaseIdentifier.Value
-        Dim realTable = RealTableFor(d.FromClause.TableReferences, targetName)
-        Dim w = """__t"".ctid = " & Q(targetName) & ".ctid"
+        qualifyCols = Nothing
+        If target.Value Is Nothing Then
+            Return "DELETE FROM " & target.Key & " USING " & fromText & If(whereText Is Nothing, "", " WHERE " & whereText)
+        End If
+        Dim w = """__t"".ctid = " & target.Value & ".ctid"
         If whereText IsNot Nothing Then w &= " AND (" & whereText & ")"
-        Return "DELETE FROM " & realTable & " AS ""__t"" USING " & fromText & " WHERE " & w
+        Return "DELETE FROM " & target.Key & " AS ""__t"" USING " & fromText & " WHERE " & w
     End Function
 
-    ''' <summary>UPDATE x … FROM t AS x: the table behind the alias x.</summary>
-    Private Function RealTableFor(ByVal refs As IList(Of TableReference), ByVal name As String) As String
-        Dim found As String = Nothing
+    ''' <summary>UPDATE/DELETE x … FROM: the table x stands for and the name it has in FROM (Nothing
+    ''' when x is not in FROM). x is an alias, or a table that FROM names once (aliased or not).
+    ''' Unqualified columns of that table are then qualified, as "__t" repeats it.</summary>
+    Private Function DmlTarget(ByVal t As TableReference, ByVal refs As IList(Of TableReference)) As KeyValuePair(Of String, String)
+        Dim name As String
+        If TypeOf t Is VariableTableReference Then
+            name = DirectCast(t, VariableTableReference).Variable.Name
+        Else
+            name = DirectCast(t, NamedTableReference).SchemaObject.BaseIdentifier.Value
+        End If
+        Dim items As New List(Of KeyValuePair(Of String, String))
         For Each r In refs
-            FindAlias(r, name, found)
+            CollectTables(r, items)
         Next
-        Return If(found, Q(name))
+        Dim hit = items.Where(Function(i) String.Equals(i.Value, name, StringComparison.OrdinalIgnoreCase)).ToList()
+        If hit.Count = 0 Then
+            Dim realName = If(TypeOf t Is VariableTableReference, Sess.TableVarName(name), Q(name))
+            hit = items.Where(Function(i) i.Key = realName).ToList()
+            If hit.Count <> 1 Then Return New KeyValuePair(Of String, String)(realName, Nothing)
+        End If
+        qualifyAlias = Q(hit(0).Value)
+        qualifyCols = New HashSet(Of String)(Sess.TableColumns(hit(0).Key).Select(Function(c) c.Key), StringComparer.OrdinalIgnoreCase)
+        Return New KeyValuePair(Of String, String)(hit(0).Key, qualifyAlias)
     End Function
 
-    Private Sub FindAlias(ByVal r As TableReference, ByVal name As String, ByRef found As String)
+    ''' <summary>(table, name in the query) of each table in a FROM item.</summary>
+    Private Sub CollectTables(ByVal r As TableReference, ByVal items As List(Of KeyValuePair(Of String, String)))
         If TypeOf r Is NamedTableReference Then
             Dim n = DirectCast(r, NamedTableReference)
-            If n.Alias IsNot Nothing AndAlso String.Equals(n.Alias.Value, name, StringComparison.OrdinalIgnoreCase) Then found = TableName(n.SchemaObject)
+            items.Add(New KeyValuePair(Of String, String)(TableName(n.SchemaObject), If(n.Alias IsNot Nothing, n.Alias.Value, n.SchemaObject.BaseIdentifier.Value)))
         ElseIf TypeOf r Is VariableTableReference Then
             Dim v = DirectCast(r, VariableTableReference)
-            If v.Alias IsNot Nothing AndAlso String.Equals(v.Alias.Value, name, StringComparison.OrdinalIgnoreCase) Then found = Sess.TableVarName(v.Variable.Name)
+            items.Add(New KeyValuePair(Of String, String)(Sess.TableVarName(v.Variable.Name), If(v.Alias IsNot Nothing, v.Alias.Value, v.Variable.Name)))
         ElseIf TypeOf r Is JoinTableReference Then
-            FindAlias(DirectCast(r, JoinTableReference).FirstTableReference, name, found)
-            FindAlias(DirectCast(r, JoinTableReference).SecondTableReference, name, found)
+            CollectTables(DirectCast(r, JoinTableReference).FirstTableReference, items)
+            CollectTables(DirectCast(r, JoinTableReference).SecondTableReference, items)
         ElseIf TypeOf r Is JoinParenthesisTableReference Then
-            FindAlias(DirectCast(r, JoinParenthesisTableReference).Join, name, found)
+            CollectTables(DirectCast(r, JoinParenthesisTableReference).Join, items)
         End If
     End Sub
 End Class
