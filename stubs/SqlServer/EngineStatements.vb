@@ -493,7 +493,8 @@ Partial Public Class TSqlSession
         Dim pos = 0
         For Each a In args
             If a.Name IsNot Nothing Then
-                Dim n = If(a.Name.StartsWith("@"), a.Name, "@" & a.Name)
+                ' Names compare as sysname values do, trailing blanks ignored ("@locCoe " binds @locCoe).
+                Dim n = If(a.Name.StartsWith("@"), a.Name, "@" & a.Name).TrimEnd(" "c)
                 Dim p = proc.Parameters.FirstOrDefault(Function(x) String.Equals(x.VariableName.Value, n, StringComparison.OrdinalIgnoreCase))
                 If p Is Nothing Then
                     If a.Client IsNot Nothing AndAlso a.Client.Name IsNot Nothing AndAlso a.Client.Name.Equals("Return Value", StringComparison.OrdinalIgnoreCase) Then Continue For
