@@ -191,7 +191,7 @@ Public Class clsGSMHandler
                     .Append(" AND H.loc_code LIKE '%' + @loc_code + '%'")
                     lstParams.Add(New SqlClient.SqlParameter("@loc_code", oClsInquiry.loc_code))
                 End If
-                If (oClsInquiry.trn_no <> String.Empty) Then
+                If (oClsInquiry.custm_code <> String.Empty) Then
                     .Append(" AND H.custm_code LIKE '%' + @custm_code + '%'")
                     lstParams.Add(New SqlClient.SqlParameter("@custm_code", oClsInquiry.custm_code & ""))
                 End If
