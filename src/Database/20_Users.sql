@@ -2,11 +2,9 @@
 -- clsRoleFunctionalityMappingHandler, clsUserRoleMappingHandler, clsFunctionalityMasterHandler,
 -- clsGroupMasterHandler and clsMessageMasterHandler (the others use inline SQL and sp_ResSelect).
 
--- The page addresses a user opened (clsUserMasterHandler.AddURLtoDB)
-CREATE TABLE dbo.tbl_mst_Functionality (
-    user_code varchar(20) NULL,
-    URL varchar(500) NULL
-)
+-- The password is stored as clsCryptography.Encrypt gives it: Base64 of an RSA block (172
+-- characters for a 1024-bit key)
+ALTER TABLE tbl_mst_user ALTER COLUMN pwd varchar(500) NULL
 GO
 
 -- The two settings rows clsRoleMasterHandler.InsertStartDateFordis / InsertStartDateForStudy overwrite
@@ -28,7 +26,7 @@ CREATE PROCEDURE spr_Insert_tbl_mst_user
     @addr2 varchar(100),
     @phone varchar(50),
     @email_id varchar(100),
-    @pwd varchar(100),
+    @pwd varchar(500),
     @upd_by varchar(20),
     @upd_dt datetime,
     @active char(1) = NULL,
@@ -52,7 +50,7 @@ CREATE PROCEDURE spr_Update_tbl_mst_user
     @addr2 varchar(100),
     @phone varchar(50),
     @email_id varchar(100),
-    @pwd varchar(100),
+    @pwd varchar(500),
     @upd_by varchar(20),
     @upd_dt datetime,
     @active char(1) = NULL,
@@ -79,7 +77,7 @@ GO
 
 CREATE PROCEDURE spr_Change_Password
     @user_code varchar(20),
-    @pwd varchar(100),
+    @pwd varchar(500),
     @upd_by varchar(20)
 AS
     UPDATE tbl_mst_user

@@ -170,10 +170,10 @@ Public Class UsersMasterTests
     Public Sub DuplicateUserCodeIsCountedAndRefused()
         Harness.EnsureDatabase()
         Harness.Run(Sub()
-                        UsersData.AddUser("UM_E", "Eman", "U502", "UM2")
+                        UsersData.AddUser("UM_E", "Eman", "U502", "UM9")
                         Dim handler As New clsUserMasterHandler
                         Assert.Equal(1, handler.listDataNumber("UM_E"))
-                        Dim ex As SqlException = Assert.Throws(Of SqlException)(Function() handler.InsertData(UsersData.NewUser("UM_E", "Other", "U502", "UM2", "1")))
+                        Dim ex As SqlException = Assert.Throws(Of SqlException)(Function() handler.InsertData(UsersData.NewUser("UM_E", "Other", "U502", "UM9", "1")))
                         Assert.Equal(2627, ex.Number)
                     End Sub)
     End Sub
@@ -256,7 +256,7 @@ Public Class UsersLoginTests
     Public Sub GivesAllowedAddressesAndPageRights()
         Harness.EnsureDatabase()
         Harness.Run(Sub()
-                        UsersData.AddUser("UL_C", "Camal", "U502", "UM2")
+                        UsersData.AddUser("UL_C", "Camal", "U502", "UL9")
                         Dim user As New clsUserMaster
                         user.user_code = "UL_C"
                         Dim handler As New clsUserMasterHandler
@@ -365,7 +365,7 @@ Public Class UsersRoleMasterTests
                         handler.InsertStartDateFordis("15", "3", "2014", "6")
                         handler.InsertStartDateForStudy("1", "12", "2015", "2")
                         Dim ranges As DataTable = SqlHelper.ExecuteDataset(SqlHelper.m_CONNECTIONSTRING, CommandType.Text,
-                            "SELECT type_code, range1, range2, given_value, description FROM tbl_mst_ranges WHERE type_code IN ('disDate', 'Interval') ORDER BY type_code").Tables(0)
+                            "SELECT type_code, range1, range2, given_value, description FROM tbl_mst_ranges WHERE type_code IN ('disDate', 'Interval') ORDER BY range1 DESC").Tables(0)
                         Assert.Equal({"disDate", "Interval"}, UsersData.Column(ranges, "type_code"))
                         Assert.Equal({15D, 3D, 2014D}, {CDec(ranges.Rows(0)("range1")), CDec(ranges.Rows(0)("range2")), CDec(ranges.Rows(0)("given_value"))})
                         Assert.Equal("6", ranges.Rows(0)("description"))
@@ -412,7 +412,7 @@ Public Class UsersUserRoleTests
     Public Sub MapsRolesToAUser()
         Harness.EnsureDatabase()
         Harness.Run(Sub()
-                        UsersData.AddUser("UUR_A", "Amal", "U502", "UM2")
+                        UsersData.AddUser("UUR_A", "Amal", "U502", "UUR9")
                         Dim clerk As Integer = UsersData.AddRole("UUR Clerk")
                         Dim boss As Integer = UsersData.AddRole("UUR Boss")
                         Dim guest As Integer = UsersData.AddRole("UUR Guest")
