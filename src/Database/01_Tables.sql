@@ -779,7 +779,7 @@ CREATE TABLE dbo.tbl_mst_stock (
     gp_price decimal(18,3) NULL,
     status_code int NULL,
     lty_per decimal(18,3) NOT NULL,
-    offer decimal(18,3) NULL,
+    offer char(1) NULL,
     saving decimal(18,3) NULL,
     created_by varchar(20) NULL,
     created_dt datetime NULL DEFAULT getdate(),
