@@ -146,8 +146,10 @@ CREATE PROCEDURE spr_Validate_esdtool_issue_data
     @strToolType varchar(10),
     @strItemCodesResult varchar(6000) OUTPUT
 AS
-    DECLARE @list varchar(6000), @code varchar(30), @pos int, @wanted int, @free int
+    DECLARE @list varchar(6000), @items varchar(8000), @code varchar(30), @pos int, @wanted int, @free int
     SET @strItemCodesResult = ''
+    -- every item between its own commas, to count how often each is asked for
+    SET @items = ',' + replace(replace(@strItemCodes, ' ', ''), ',', ',,') + ','
     SET @list = @strItemCodes + ','
     WHILE len(@list) > 0
     BEGIN
@@ -156,7 +158,7 @@ AS
         SET @list = substring(@list, @pos + 1, 6000)
         IF @code <> ''
         BEGIN
-            SET @wanted = (len(',' + @strItemCodes + ',') - len(replace(',' + @strItemCodes + ',', ',' + @code + ',', ''))) / (len(@code) + 2)
+            SET @wanted = (len(@items) - len(replace(@items, ',' + @code + ',', ''))) / (len(@code) + 2)
             IF NOT EXISTS (SELECT * FROM tbl_mst_esd_tools WHERE esd_tool_no = @code AND tool_type = @strToolType)
                 SET @strItemCodesResult = @strItemCodesResult + @code + '*no,'
             ELSE IF @strToolType = 'E' AND EXISTS (SELECT * FROM tbl_mst_esd_issue WHERE esd_tool_no = @code AND tool_type = @strToolType AND isnull(ret_dam_flag, '') = '')
