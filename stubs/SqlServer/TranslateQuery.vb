@@ -199,7 +199,12 @@ Partial Friend Class Translator
             Dim x = Expr(ss.Expression)
             ' aliases keep their case only where the client sees them; inside, names are case-insensitive
             If ss.ColumnName IsNot Nothing Then Return x & " AS " & If(topLevel, QKeep(ss.ColumnName.Value), Q(ss.ColumnName.Value))
-            If topLevel AndAlso Not TypeOf ss.Expression Is ColumnReferenceExpression Then Return x & " AS " & NoName()
+            ' a column in parentheses, (model_code), keeps the column's name as it does on SQL Server
+            Dim inner As ScalarExpression = ss.Expression
+            Do While TypeOf inner Is ParenthesisExpression
+                inner = DirectCast(inner, ParenthesisExpression).Expression
+            Loop
+            If topLevel AndAlso Not TypeOf inner Is ColumnReferenceExpression Then Return x & " AS " & NoName()
             Return x
         End If
         If TypeOf se Is SelectSetVariable Then
