@@ -365,7 +365,7 @@ Public Class UsersRoleMasterTests
                         handler.InsertStartDateFordis("15", "3", "2014", "6")
                         handler.InsertStartDateForStudy("1", "12", "2015", "2")
                         Dim ranges As DataTable = SqlHelper.ExecuteDataset(SqlHelper.m_CONNECTIONSTRING, CommandType.Text,
-                            "SELECT type_code, range1, range2, given_value, description FROM tbl_mst_ranges WHERE type_code IN ('disDate', 'Interval') ORDER BY range1 DESC").Tables(0)
+                            "SELECT type_code, range1, range2, given_value, description FROM tbl_mst_ranges WHERE type_code IN ('disDate', 'Interval') ORDER BY type_code").Tables(0)
                         Assert.Equal({"disDate", "Interval"}, UsersData.Column(ranges, "type_code"))
                         Assert.Equal({15D, 3D, 2014D}, {CDec(ranges.Rows(0)("range1")), CDec(ranges.Rows(0)("range2")), CDec(ranges.Rows(0)("given_value"))})
                         Assert.Equal("6", ranges.Rows(0)("description"))
