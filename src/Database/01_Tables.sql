@@ -874,7 +874,8 @@ CREATE TABLE dbo.tbl_mst_user (
     addr1 varchar(100) NULL,
     Phone varchar(50) NULL,
     email_id varchar(100) NULL,
-    pwd varchar(100) NULL,
+    -- as clsCryptography.Encrypt gives it: Base64 of an RSA block (172 characters)
+    pwd varchar(500) NULL,
     upd_by varchar(20) NULL,
     upd_dt datetime NULL DEFAULT getdate(),
     created_dt datetime NULL DEFAULT getdate(),

@@ -2,11 +2,6 @@
 -- clsRoleFunctionalityMappingHandler, clsUserRoleMappingHandler, clsFunctionalityMasterHandler,
 -- clsGroupMasterHandler and clsMessageMasterHandler (the others use inline SQL and sp_ResSelect).
 
--- The password is stored as clsCryptography.Encrypt gives it: Base64 of an RSA block (172
--- characters for a 1024-bit key)
-ALTER TABLE tbl_mst_user ALTER COLUMN pwd varchar(500) NULL
-GO
-
 -- The two settings rows clsRoleMasterHandler.InsertStartDateFordis / InsertStartDateForStudy overwrite
 INSERT INTO tbl_mst_ranges (type_code, description) VALUES ('disDate', NULL)
 GO
