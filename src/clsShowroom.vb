@@ -1763,7 +1763,7 @@ Public NotInheritable Class clsShowroom
             strSQL &= " from tbl_gen_expense where loc_code = @loc_code "
             strSQL &= "and convert(datetime,expense_dt,103) between " & _
                         " convert(datetime,@exp_date,103) and " & _
-                        "convert(datetime,'" & CDate(exp_date).AddDays(1).ToString.Substring(0, 10) & "',103)"
+                        "convert(datetime,'" & Date.ParseExact(exp_date, "d/M/yyyy", Globalization.CultureInfo.InvariantCulture).AddDays(1).ToString("dd/MM/yyyy") & "',103)"
 
             Return SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, _
                 New SqlClient.SqlParameter("@loc_code", If(loc_code, "")), _

@@ -293,6 +293,7 @@ Public Class ShowroomExpenseTests
                         Assert.Equal("TECH1", list.Select("reason = 'screen'")(0)("tech_code"))
                         Assert.Equal(3, shw.GetExpense2008("'EXA1','EXA2'", today, today).Tables(0).Rows.Count)
                         Assert.Equal(55, CInt(shw.LoadDailySalesExpense(today, "EXA1")))
+                        Assert.Equal(55, CInt(shw.GetLocationExpense("EXA1", today).Tables(0).Rows(0)("s")))
                     End Sub)
     End Sub
 
