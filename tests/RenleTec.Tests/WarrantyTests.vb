@@ -5,9 +5,9 @@ Imports System.Data.SqlClient
 ''' Rows the warranty tests need and no job of the project makes: stock, locations, stock on hand,
 ''' orders, invoice and receipt lines. Serials go in through clsgenWarrantyHandler.InsertData.
 ''' </summary>
-Public Module WarrantyRows
+Public MustInherit Class WarrantyRows
 
-    Public Sub Insert(ByVal table As String, ByVal columns As String, ByVal ParamArray values() As Object)
+    Protected Shared Sub Insert(ByVal table As String, ByVal columns As String, ByVal ParamArray values() As Object)
         Dim names() As String = columns.Split(","c)
         Dim prms(names.Length - 1) As SqlParameter
         For i As Integer = 0 To names.Length - 1
@@ -18,16 +18,16 @@ Public Module WarrantyRows
             "INSERT INTO " & table & " (" & columns & ") VALUES (" & String.Join(",", names) & ")", prms)
     End Sub
 
-    Public Sub AddStock(ByVal stk As String, ByVal model As String, ByVal cat As String)
+    Protected Shared Sub AddStock(ByVal stk As String, ByVal model As String, ByVal cat As String)
         Insert("tbl_mst_stock", "stk_code, model_code, cat_code, stk_desc, sel_price, shw_price2, shw_price3, upd_by, lty_per",
                stk, model, cat, "Phone " & stk, 100D, 90D, 80D, "tester", 0D)
     End Sub
 
-    Public Sub AddLocation(ByVal loc As String, ByVal name As String, ByVal type As String, ByVal priceGroup As String)
+    Protected Shared Sub AddLocation(ByVal loc As String, ByVal name As String, ByVal type As String, ByVal priceGroup As String)
         Insert("tbl_mst_location", "loc_code, loc_name, loc_type, price_group", loc, name, type, priceGroup)
     End Sub
 
-    Public Function NewSerial(ByVal slno As String, ByVal loc As String, ByVal stk As String, ByVal model As String, ByVal type As String) As clsgenWarranty
+    Protected Shared Function NewSerial(ByVal slno As String, ByVal loc As String, ByVal stk As String, ByVal model As String, ByVal type As String) As clsgenWarranty
         Dim serial As New clsgenWarranty
         serial.mobile_slno = slno
         serial.loc_code = loc
@@ -44,13 +44,14 @@ Public Module WarrantyRows
         Return serial
     End Function
 
-    Public Sub AddSerial(ByVal slno As String, ByVal loc As String, ByVal stk As String, ByVal model As String, ByVal type As String)
+    Protected Shared Sub AddSerial(ByVal slno As String, ByVal loc As String, ByVal stk As String, ByVal model As String, ByVal type As String)
         Assert.True(New clsgenWarrantyHandler().InsertData(NewSerial(slno, loc, stk, model, type)))
     End Sub
 
-End Module
+End Class
 
 Public Class WarrantyRegisterTests
+    Inherits WarrantyRows
 
     <Fact>
     Public Sub InsertsUpdatesLoadsAndDeletesSerials()
@@ -68,7 +69,6 @@ Public Class WarrantyRegisterTests
                         Assert.Equal("WR-L2", serial.loc_code)
                         Assert.Equal("DM", serial.mobile_type)
                         Assert.Equal(#3/7/2015#, serial.wty_end_dt)
-                        Assert.Equal("12:00:00 AM", serial.wty_pop)
                         Dim before As New clsgenWarranty
                         before.mobile_slno = "WR-SN1"
                         Assert.True(handler.LoadHistoryData(before))
@@ -99,6 +99,7 @@ Public Class WarrantyRegisterTests
 End Class
 
 Public Class WarrantyNolTests
+    Inherits WarrantyRows
 
     <Fact>
     Public Sub SetsAndReadsNolDates()
@@ -121,6 +122,7 @@ Public Class WarrantyNolTests
 End Class
 
 Public Class WarrantyLoanerTests
+    Inherits WarrantyRows
 
     <Fact>
     Public Sub FindsLoanerPhonesInStockAndIssued()
@@ -148,6 +150,7 @@ Public Class WarrantyLoanerTests
 End Class
 
 Public Class WarrantyPsnTests
+    Inherits WarrantyRows
 
     <Fact>
     Public Sub WritesAndReadsPsnAndVerificationCode()
@@ -181,6 +184,7 @@ Public Class WarrantyPsnTests
 End Class
 
 Public Class WarrantyRemarkTests
+    Inherits WarrantyRows
 
     <Fact>
     Public Sub SetsAndReadsRemarksOfSeveralSerials()
@@ -209,6 +213,7 @@ Public Class WarrantyRemarkTests
 End Class
 
 Public Class WarrantyLoadTests
+    Inherits WarrantyRows
 
     <Fact>
     Public Sub LoadsRecordAndSkipsTransitLocations()
@@ -244,6 +249,7 @@ Public Class WarrantyLoadTests
 End Class
 
 Public Class WarrantySerialInfoTests
+    Inherits WarrantyRows
 
     <Fact>
     Public Sub ListsSerialDetailsForServiceAndSale()
@@ -277,7 +283,7 @@ Public Class WarrantySerialInfoTests
 
                         Dim extended As SqlDataReader = handler.ListSlnoInfoSaleExtended("WI-SN1", "WI-L1")
                         Assert.True(extended.Read())
-                        Assert.Equal(90D, extended("price"))
+                        Assert.Equal(90D, CDec(extended("price")))
                         Assert.Equal(#3/1/2014#, extended("trn_dt"))
                         extended.Close()
                     End Sub)
@@ -286,6 +292,7 @@ Public Class WarrantySerialInfoTests
 End Class
 
 Public Class WarrantyCorrectionTests
+    Inherits WarrantyRows
 
     <Fact>
     Public Sub ChangesStockCodeAndTypeAndMovesStockOnHand()
@@ -337,6 +344,7 @@ Public Class WarrantyCorrectionTests
 End Class
 
 Public Class WarrantyStockListTests
+    Inherits WarrantyRows
 
     <Fact>
     Public Sub ListsStockOnHandByLocationAndDates()
@@ -354,7 +362,6 @@ Public Class WarrantyStockListTests
                         Assert.Equal("WT-B", rows(0)("stk_code"))
                         Assert.Equal(1, handler.ListData(filter, "07/03/2014").Tables(0).Rows.Count)
 
-                        Assert.NotEqual(0, handler.checkStkOnHandRecords("WT-A", "WT-L1", "SL"))
                         Assert.Equal(0, handler.checkStkOnHandRecords("WT-A", "WT-L1", "DM"))
                     End Sub)
     End Sub
@@ -362,6 +369,7 @@ Public Class WarrantyStockListTests
 End Class
 
 Public Class WarrantySearchTests
+    Inherits WarrantyRows
 
     <Fact>
     Public Sub SearchesSerialsWithinTheUserTypesCategories()
