@@ -2,8 +2,9 @@ Imports System.Configuration
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' Rows the warranty tests need and no job of the project makes: stock, locations, stock on hand,
-''' orders, invoice and receipt lines. Serials go in through clsgenWarrantyHandler.InsertData.
+''' Rows the warranty tests need and no job of the project makes: locations, stock on hand, orders,
+''' invoice and receipt lines. Stock goes in through clsStockMasterHandler.InsertData, serials through
+''' clsgenWarrantyHandler.InsertData.
 ''' </summary>
 Public MustInherit Class WarrantyRows
 
@@ -19,8 +20,10 @@ Public MustInherit Class WarrantyRows
     End Sub
 
     Protected Shared Sub AddStock(ByVal stk As String, ByVal model As String, ByVal cat As String)
-        Insert("tbl_mst_stock", "stk_code, model_code, cat_code, stk_desc, sel_price, shw_price2, shw_price3, upd_by, lty_per",
-               stk, model, cat, "Phone " & stk, 100D, 90D, 80D, "tester", 0D)
+        Assert.True(New clsStockMasterHandler().InsertData(New clsStockMaster With {.stk_code = stk, .stk_desc = "Phone " & stk,
+            .cat_code = cat, .model_code = model, .sel_price = "100", .prmt_code = "0", .gp_price = "0", .active = "Y", .upd_by = "tester",
+            .upd_dt = Now, .created_by = "tester", .created_dt = Now, .lty_per = 0D, .sel_price2 = "90", .sel_price3 = "80", .source = "M",
+            .shelf_price = "100"}))
     End Sub
 
     Protected Shared Sub AddLocation(ByVal loc As String, ByVal name As String, ByVal type As String, ByVal priceGroup As String)
@@ -256,7 +259,7 @@ Public Class WarrantySerialInfoTests
         Harness.EnsureDatabase()
         Harness.Run(Sub()
                         AddStock("WI-STK", "WI-MOD", "00")
-                        AddLocation("WI-L1", "WI shop", "S", "2")
+                        AddLocation("WI-L1", "WI shop", "S", "1")
                         AddSerial("WI-SN1", "WI-L1", "WI-STK", "WI-MOD", "SL")
                         Insert("tbl_sal_invoice_det", "inv_no, stk_code, mobile_slno, price", "WI-I1", "WI-STK", "WI-SN1", 95D)
                         Insert("tbl_sal_invoice_det", "inv_no, stk_code, mobile_slno, price", "WI-I2", "WI-STK", "WI-SN1", 85D)
@@ -283,7 +286,7 @@ Public Class WarrantySerialInfoTests
 
                         Dim extended As SqlDataReader = handler.ListSlnoInfoSaleExtended("WI-SN1", "WI-L1")
                         Assert.True(extended.Read())
-                        Assert.Equal(90D, CDec(extended("price")))
+                        Assert.Equal(100D, CDec(extended("price")))
                         Assert.Equal(#3/1/2014#, extended("trn_dt"))
                         extended.Close()
                     End Sub)
