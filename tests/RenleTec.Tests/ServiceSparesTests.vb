@@ -1,0 +1,121 @@
+Imports System.Data.SqlClient
+
+''' <summary>
+''' Rows the service spares, inquiry, invoice and purchase order jobs read that none of their own jobs
+''' write (users, locations, stock, service orders and their estimate lines): parameterised inserts in
+''' the session's database.
+''' </summary>
+Friend Module ServiceSparesRows
+
+    Sub Insert(ByVal table As String, ByVal columns As String, ByVal ParamArray values() As Object)
+        Dim names As New List(Of String)
+        Dim parameters As New List(Of SqlParameter)
+        For i As Integer = 0 To values.Length - 1
+            names.Add("@p" & i)
+            parameters.Add(New SqlParameter("@p" & i, values(i)))
+        Next
+        SqlHelper.ExecuteNonQuery(Connection(), CommandType.Text, "insert into " & table & " (" & columns & ") values (" & String.Join(",", names) & ")", parameters.ToArray())
+    End Sub
+
+    Function Scalar(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Dim parameters As New List(Of SqlParameter)
+        For i As Integer = 0 To values.Length - 1
+            parameters.Add(New SqlParameter("@p" & i, values(i)))
+        Next
+        Return SqlHelper.ExecuteScalar(Connection(), CommandType.Text, sql, parameters.ToArray())
+    End Function
+
+    Function Connection() As String
+        Return System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString())
+    End Function
+
+    Sub AddLocation(ByVal code As String, ByVal name As String, ByVal type As String)
+        Insert("tbl_mst_location", "loc_code,loc_name,loc_type,active", code, name, type, "Y")
+    End Sub
+
+    Sub AddStock(ByVal code As String, ByVal model As String, ByVal description As String)
+        Insert("tbl_mst_stock", "stk_code,model_code,cat_code,stk_desc,upd_by,lty_per,sel_price", code, model, "02", description, "TEST", 0, 2.5)
+    End Sub
+
+    Sub AddStockOnHand(ByVal loc As String, ByVal stk As String, ByVal qty As Integer)
+        Insert("tbl_gen_stock_on_hand", "loc_code,stk_code,mobile_type,qty", loc, stk, "SL", qty)
+    End Sub
+
+    ''' <summary>A service order received today in workshop wksp, as the order pages leave it.</summary>
+    Sub AddOrder(ByVal ord As String, ByVal status As Integer, ByVal wksp As String, ByVal slno As String, ByVal tech As String)
+        Insert("tbl_ser_order", "ord_no,status,custm_code,wksp_code,loc_code,mobile_slno,model_code,trn_dt,billing_type,tech_code,swap_status,loaner_slno,wksp_rmk,atchmt",
+               ord, status, 1, wksp, wksp, slno, "M1", Date.Today, "C", tech, "N", "", "screen replaced", "N")
+    End Sub
+
+    Sub AddEstimateLine(ByVal ord As String, ByVal line As Integer, ByVal part As String, ByVal qty As Integer, ByVal charge As Decimal, ByVal showInBill As String)
+        Insert("tbl_ser_ord_estimate_det", "ord_no,line_no,sympt_code,fault_code,part_code,qty_estimate,qty_received,spares_charge,active,chargeable,show_in_bill,model_code",
+               ord, line, "S01", "F01", part, qty, qty, charge, "Y", "Y", showInBill, "M1")
+    End Sub
+
+End Module
+
+Public Class ServiceSparesRequisitionTests
+
+    <Fact>
+    Public Sub TechnicianAsksStoreIssuesAndHistoryShowsTheIssue()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.Insert("tbl_mst_user", "user_code,user_name", "SSR_TECH", "Technician")
+                        ServiceSparesRows.Insert("tbl_mst_user", "user_code,user_name", "SSR_STORE", "Storekeeper")
+                        ServiceSparesRows.AddLocation("SSRW", "Spares workshop", "W")
+                        ServiceSparesRows.AddStock("SSR-LCD", "M1", "LCD")
+                        ServiceSparesRows.AddStock("SSR-KEY", "M1", "Keypad")
+                        ServiceSparesRows.AddStockOnHand("SSRW", "SSR-LCD", 3)
+                        ServiceSparesRows.AddOrder("SSR1", 4, "SSRW", "SSR-SL1", "SSR_TECH")
+                        ServiceSparesRows.AddEstimateLine("SSR1", 1, "SSR-LCD", 2, 4, "Y")
+                        ServiceSparesRows.AddEstimateLine("SSR1", 2, "SSR-KEY", 1, 1, "Y")
+                        Dim handler As New clsSerSparesReqIsuHandler
+                        Dim line As New clsSerSparesReqIsu
+                        line.ord_no = "SSR1" : line.req_by = "SSR_TECH" : line.loc_code = "SSRW"
+                        line.line_no = "1" : line.stk_code = "SSR-LCD" : line.req_qty = "2" : line.tech_rmk = "cracked"
+                        Dim reqNo As String = handler.InsertData(line)
+                        line.line_no = "2" : line.stk_code = "SSR-KEY" : line.req_qty = "1" : line.tech_rmk = ""
+                        Assert.Equal(reqNo, handler.RecInsertData(line))
+                        Dim asked As DataRow() = handler.listData("SSR1").Tables(0).Select("", "line_no")
+                        Assert.Equal(New Object() {"LCD", "Keypad"}, asked.Select(Function(r) r("stk_desc")).ToArray())
+                        Assert.Equal("Technician", asked(0)("user_name"))
+
+                        Assert.Equal("", handler.ValidateStock("SSR-LCD", "2", "SSRW"))
+                        line.line_no = "1" : line.req_no = reqNo : line.stk_code = "SSR-LCD" : line.issued_qty = "2" : line.issued_by = "SSR_STORE" : line.str_rmk = "given"
+                        Assert.True(handler.UpdateData(line, 4, 9, "Stores"))
+                        line.tech_rmk = "fitted"
+                        Assert.True(handler.UpdateRemarks(line))
+                        Assert.Equal(1, ServiceSparesRows.Scalar("select qty from tbl_gen_stock_on_hand where loc_code='SSRW' and stk_code='SSR-LCD'"))
+                        Assert.Equal(9, ServiceSparesRows.Scalar("select status from tbl_ser_order where ord_no='SSR1'"))
+                        Assert.Equal("Stores", ServiceSparesRows.Scalar("select department from tbl_ser_order_status where ord_no='SSR1'"))
+                        Dim history As DataRow = handler.listRequisitionHistory("SSR1").Tables(0).Rows(0)
+                        Assert.Equal("Storekeeper", history("issued_name"))
+                        Assert.Equal("fitted", history("tech_rmk"))
+
+                        ' Once a line is issued, the next lines asked for make a new requisition
+                        line.line_no = "2" : line.stk_code = "SSR-KEY"
+                        Assert.NotEqual(reqNo, handler.InsertData(line))
+                        Assert.Equal(3, handler.listData2("SSR1").Tables(0).Rows.Count)
+                        handler.DeleteData("SSR1")
+                        Assert.Equal(0, handler.listData2("SSR1").Tables(0).Rows.Count)
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RefusesAnIssueBeyondTheStockAndAnUnknownLine()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.AddLocation("SSXW", "Short workshop", "W")
+                        ServiceSparesRows.AddStock("SSX-LCD", "M1", "LCD")
+                        ServiceSparesRows.AddStockOnHand("SSXW", "SSX-LCD", 1)
+                        Dim handler As New clsSerSparesReqIsuHandler
+                        Assert.Equal("Only 1 of SSX-LCD in stock at SSXW", handler.ValidateStock("SSX-LCD", "2", "SSXW"))
+                        Dim line As New clsSerSparesReqIsu
+                        line.line_no = "1" : line.req_no = "999999" : line.ord_no = "SSX1" : line.stk_code = "SSX-LCD"
+                        line.issued_qty = "1" : line.issued_by = "SSX_STORE" : line.str_rmk = "" : line.loc_code = "SSXW"
+                        Assert.False(handler.UpdateData2(line, 4, 9, "Stores"))
+                        Assert.Equal(1, ServiceSparesRows.Scalar("select qty from tbl_gen_stock_on_hand where loc_code='SSXW'"))
+                    End Sub)
+    End Sub
+
+End Class
