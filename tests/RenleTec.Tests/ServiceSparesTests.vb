@@ -119,3 +119,55 @@ Public Class ServiceSparesRequisitionTests
     End Sub
 
 End Class
+
+Public Class ServiceSparesGeneralRequestTests
+
+    <Fact>
+    Public Sub RequestIsAcceptedTransferedAndDeliveredAndAnotherRejected()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.Insert("tbl_mst_user", "user_code,user_name", "SSG_TECH", "Asking technician")
+                        ServiceSparesRows.AddLocation("SSGR", "Asking workshop", "R")
+                        ServiceSparesRows.AddLocation("SSGW", "Spares warehouse", "W")
+                        ServiceSparesRows.AddLocation("SSGS", "General spares", "S")
+                        ServiceSparesRows.AddLocation("SSGO", "Other showroom", "S")
+                        ServiceSparesRows.Insert("tbl_mst_ranges", "description,type_code", "SSGS", "general spare")
+                        ServiceSparesRows.AddStock("SSG-BAT", "M1", "Battery")
+                        ServiceSparesRows.AddStockOnHand("SSGW", "SSG-BAT", 5)
+                        ServiceSparesRows.AddStockOnHand("SSGS", "SSG-BAT", 2)
+                        ServiceSparesRows.AddStockOnHand("SSGO", "SSG-BAT", 7)
+                        ServiceSparesRows.AddOrder("SSG1", 4, "SSGR", "SSG-SL1", "SSG_TECH")
+                        ServiceSparesRows.AddOrder("SSG2", 4, "SSGR", "SSG-SL2", "SSG_TECH")
+                        Dim handler As New clsSerSparesReqIsuHandler
+                        Dim places = handler.listSpareLocation("SSG-BAT").Tables(0).Select("", "loc_code")
+                        Assert.Equal(New Object() {"SSGS", "SSGW"}, places.Select(Function(r) r("loc_code")).ToArray())
+
+                        handler.InsertSerGeneralSpareRequest("SSG_TECH", "SSGR", "SSGW", "SSG-BAT", "2", "SSG1", "Open", #3/7/2014#, #3/8/2014#)
+                        handler.InsertSerGeneralSpareRequest("SSG_TECH", "SSGR", "SSGW", "SSG-BAT", "1", "SSG2", "Open", #3/7/2014#, #3/8/2014#)
+                        handler.SetOrderStatus("SSG1", "9")
+                        Dim open = handler.listSpareRequestsForLocation("SSGW").Tables(0).Select("", "asked_ord_no")
+                        Assert.Equal(New Object() {"SSG1", "SSG2"}, open.Select(Function(r) r("asked_ord_no")).ToArray())
+                        Assert.Equal("Asking workshop", open(0)("To Location"))
+                        Assert.Equal(2, open(0)("asked_qty"))
+                        handler.AcceptSerGeneralSpareRequest(CStr(open(0)("issue_code")))
+                        handler.RejectSerGeneralSpareRequest(CStr(open(1)("issue_code")))
+                        Dim general = handler.listSpareRequestsFromGeneral().Tables(0).Select("asked_ord_no like 'SSG*'", "asked_ord_no")
+                        Assert.Equal(New Object() {"Accepted", "Rejected"}, general.Select(Function(r) r("asked_status")).ToArray())
+
+                        handler.AcceptSerGeneralSpareTransfer(CStr(open(0)("issue_code")), "TR-1")
+                        Dim coming = handler.listSpareRequestsToLocation("SSGR").Tables(0)
+                        Assert.Equal("SSG1", coming.Rows(0)("asked_ord_no"))
+                        handler.DeliverSerGeneralSpareTransfer(CStr(open(0)("issue_code")), "SSG1")
+                        Assert.Equal("Delivered", handler.listSpareRequest("SSG1").Tables(0).Rows(0)("asked_status"))
+                        Assert.Equal(4, ServiceSparesRows.Scalar("select status from tbl_ser_order where ord_no='SSG1'"))
+                        Assert.Equal(#3/8/2014#, ServiceSparesRows.Scalar("select upd_dt from tbl_ser_order where ord_no='SSG2'"))
+                        Assert.Equal(2, handler.listSpareRequests().Tables(0).Select("asked_ord_no like 'SSG*'").Length)
+
+                        handler.SetOrderStatus("SSG2", "9")
+                        handler.DeliverSerGeneralSpareTransferQSV(CStr(open(1)("issue_code")), "SSG2")
+                        Assert.Equal("Delivered", handler.listSpareRequest("SSG2").Tables(0).Rows(0)("asked_status"))
+                        Assert.Equal(4, ServiceSparesRows.Scalar("select status from tbl_ser_order where ord_no='SSG2'"))
+                    End Sub)
+    End Sub
+
+End Class
