@@ -171,3 +171,110 @@ Public Class ServiceSparesGeneralRequestTests
     End Sub
 
 End Class
+
+Public Class ServiceSparesStockInquiryTests
+
+    <Fact>
+    Public Sub ListsAPartsStockByLocationAndAModelsPartsSummed()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.AddLocation("SSQW1", "Warehouse one", "W")
+                        ServiceSparesRows.AddLocation("SSQW2", "Warehouse two", "W")
+                        ServiceSparesRows.AddLocation("SSQR", "Workshop", "R")
+                        ServiceSparesRows.AddStock("SSQ-LCD", "SSQM", "LCD")
+                        ServiceSparesRows.AddStock("SSQ-LCD2", "SSQM", "LCD second source")
+                        ServiceSparesRows.Insert("tbl_mst_stk_parent", "child,parent", "SSQ-LCD", "SSQ-P")
+                        ServiceSparesRows.Insert("tbl_mst_stk_parent", "child,parent", "SSQ-LCD2", "SSQ-P")
+                        ServiceSparesRows.AddStockOnHand("SSQW1", "SSQ-LCD", 4)
+                        ServiceSparesRows.AddStockOnHand("SSQW2", "SSQ-LCD", 6)
+                        ServiceSparesRows.AddStockOnHand("SSQR", "SSQ-LCD", 1)
+                        ServiceSparesRows.AddStockOnHand("SSQW2", "SSQ-LCD2", 3)
+                        Dim handler As New clsSerRepSparesInquiryHandler
+                        Dim all = handler.listData("SSQ-LCD", "L000", "W").Tables(0).Select("", "LocCode")
+                        Assert.Equal(New Object() {4, 6}, all.Select(Function(r) r("Qty")).ToArray())
+                        Assert.Equal("Workshop", handler.listData2008("SSQ-LCD", "SSQR", "W").Tables(0).Rows(0)("LocName"))
+                        Assert.Equal(10, handler.TotalQty("SSQ-LCD", "L000"))
+                        Assert.Equal(0, handler.TotalQty("SSQ-LCD", "SSQR"))
+                        Assert.Equal("LCD", handler.CodeDesc("SSQ-LCD"))
+                        Assert.Equal(2.5D, CDec(handler.CodePrice("SSQ-LCD")))
+
+                        ' By part: the part and every part of its parent, per location holding some
+                        Dim byPart = handler.listData2008New("SSQ-LCD", "SSQW2", "W", "Y").Tables(0).Select("", "stk_code")
+                        Assert.Equal(New Object() {"SSQ-LCD", "SSQ-LCD2"}, byPart.Select(Function(r) r("stk_code")).ToArray())
+                        ' By model: each part of the model, summed over the locations
+                        Dim byModel = handler.listData2008New("SSQM", "All", "W", "N").Tables(0).Select("", "stk_code")
+                        Assert.Equal(New Integer() {11, 3}, byModel.Select(Function(r) CInt(r("Qty"))).ToArray())
+                        Assert.Equal(3, CInt(handler.listData2008FullNew("W", "N").Tables(0).Select("stk_code = 'SSQ-LCD2'")(0)("Qty")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceSparesInquiryLoadTests
+
+    <Fact>
+    Public Sub ListsOrdersOfAPeriodAndVoidWarrantyOrders()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.AddLocation("SSIW", "Inquiry workshop", "W")
+                        ServiceSparesRows.AddOrder("SSI1", 4, "SSIW", "SSI-SL1", "")
+                        ServiceSparesRows.AddOrder("SSI2", 15, "SSIW", "SSI-SL2", "")
+                        ServiceSparesRows.Insert("tbl_gen_warranty", "mobile_slno,void_wty", "SSI-SL1", "N")
+                        ServiceSparesRows.Insert("tbl_gen_warranty", "mobile_slno,void_wty", "SSI-SL2", "Y")
+                        Dim handler As New clsSerInquiryLoadHandler
+                        Dim orders = handler.ListData(" and ord.wksp_code = 'SSIW'", Date.Today.AddDays(-1), Date.Today, "").Tables(0)
+                        Assert.Equal(New Object() {"SSI1", "SSI2"}, orders.Select().Select(Function(r) r("ord_no")).ToArray())
+                        Assert.Equal("Inquiry workshop", orders.Rows(0)("loc_name"))
+                        Assert.Equal("SSI1", handler.ListData(" and ord.wksp_code = 'SSIW'", Date.Today, Date.Today, "O").Tables(0).Rows(0)("ord_no"))
+                        Assert.Equal(0, handler.ListData(" and ord.wksp_code = 'SSIW'", Date.Today.AddDays(-3), Date.Today.AddDays(-1), "").Tables(0).Rows.Count)
+
+                        Dim voided = handler.ListDataVoidWarranty("", Date.Today, "", "").Tables(0).Select("ord_no like 'SSI*'")
+                        Assert.Equal(1, voided.Length)
+                        Assert.Equal("SSI-SL2", voided(0)("mobile_slno"))
+                        Assert.Equal(0, handler.ListDataVoidWarranty("", Date.Today, "O", "SSI2").Tables(0).Rows.Count)
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceSparesOrderInquiryTests
+
+    <Fact>
+    Public Sub ShowsHeaderFooterAndActiveLinesOfAnOrder()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.AddLocation("SSOW", "Order workshop", "W")
+                        ServiceSparesRows.AddStock("SSO-LCD", "M1", "LCD")
+                        ServiceSparesRows.Insert("tbl_mst_customer", "custm_code,custm_name", 9101, "Order customer")
+                        ServiceSparesRows.AddOrder("SSO1", 4, "SSOW", "SSO-SL1", "")
+                        SqlHelper.ExecuteNonQuery(ServiceSparesRows.Connection(), CommandType.Text, "update tbl_ser_order set custm_code = 9101 where ord_no = 'SSO1'")
+                        ServiceSparesRows.Insert("tbl_gen_warranty", "mobile_slno,void_wty,last_ser_inv_no", "SSO-SL1", "N", "77")
+                        ServiceSparesRows.Insert("tbl_ser_ord_estimate_hdr", "ord_no,labour_charge,tech_rmk", "SSO1", 3.5, "done")
+                        ServiceSparesRows.Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", "symp", "SSOS", "No display")
+                        ServiceSparesRows.Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", "faul", "SSOF", "Broken LCD")
+                        ServiceSparesRows.Insert("tbl_ser_ord_estimate_det", "ord_no,line_no,sympt_code,fault_code,part_code,qty_estimate,active", "SSO1", 1, "SSOS", "SSOF", "SSO-LCD", 1, "Y")
+                        ServiceSparesRows.Insert("tbl_ser_ord_estimate_det", "ord_no,line_no,sympt_code,fault_code,part_code,qty_estimate,active", "SSO1", 2, "SSOS", "SSOF", "SSO-LCD", 1, "N")
+                        Dim handler As New clsSerOrderInquiryHandler
+                        Using header As SqlDataReader = handler.ListDataHeader("SSO1")
+                            Assert.True(header.Read())
+                            Assert.Equal("Order customer", header("custm_name"))
+                            Assert.Equal("Order workshop", header("loc_name"))
+                            Assert.Equal(Date.Today.ToString("dd/MM/yyyy"), header("trn_dt"))
+                            Assert.Equal("77", header("last_ser_inv_no"))
+                        End Using
+                        Using footer As SqlDataReader = handler.ListDataFooter("SSO1")
+                            Assert.True(footer.Read())
+                            Assert.Equal(3.5D, CDec(footer("labour_charge")))
+                            Assert.Equal("screen replaced", footer("wksp_rmk"))
+                        End Using
+                        Using body As SqlDataReader = handler.ListDataBody("SSO1")
+                            Assert.True(body.Read())
+                            Assert.Equal("No display", body("sympt_desc"))
+                            Assert.Equal("Broken LCD", body("fault_Desc"))
+                            Assert.Equal("LCD", body("part_desc"))
+                            Assert.False(body.Read())
+                        End Using
+                    End Sub)
+    End Sub
+
+End Class
