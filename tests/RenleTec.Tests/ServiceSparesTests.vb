@@ -278,3 +278,136 @@ Public Class ServiceSparesOrderInquiryTests
     End Sub
 
 End Class
+
+Public Class ServiceSparesOrderHistoryTests
+
+    <Fact>
+    Public Sub ListsAHandsetsOrdersAndTheMinutesPerStatus()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.Insert("tbl_mst_user", "user_code,user_name", "SSH_TECH", "History technician")
+                        ServiceSparesRows.AddLocation("SSHW", "History workshop", "W")
+                        ServiceSparesRows.AddOrder("SSH1", 4, "SSHW", "SSH-SL1", "SSH_TECH")
+                        ServiceSparesRows.Insert("tbl_gen_warranty", "mobile_slno,void_wty", "SSH-SL1", "N")
+                        Dim started As Date = Date.Today.AddHours(10)
+                        ServiceSparesRows.Insert("tbl_ser_order_status", "ord_no,event_seq_no,status,created_dt,logout_dt,user_code", "SSH1", 1, 1, started, started.AddMinutes(30), "SSH_TECH")
+                        ServiceSparesRows.Insert("tbl_ser_order_status", "ord_no,event_seq_no,status,created_dt,logout_dt,user_code", "SSH1", 2, 4, started.AddMinutes(30), started.AddMinutes(75), "SSH_TECH")
+                        Dim handler As New clsSerOrderHistoryHandler
+                        Dim orders = handler.ListData("SSH-SL1").Tables(0)
+                        Assert.Equal("SSH1", orders.Rows(0)("ord_no"))
+                        Assert.Equal("History workshop", orders.Rows(0)("loc_name"))
+                        Assert.Equal("History technician", orders.Rows(0)("tech_name"))
+                        Assert.Equal(1, handler.SerialNoCheck("SSH-SL1"))
+                        Assert.Equal(0, handler.SerialNoCheck2008("SSH-NONE"))
+                        Assert.Equal(0, handler.RecordCheck("SSH-NONE"))
+
+                        Dim today As String = Date.Today.ToString("yyyy.MM.dd")
+                        Dim times = handler.serServiceHistory("'SSHW'", today, today).Tables(0).Select("", "status")
+                        Assert.Equal(New Object() {"Showroom", "Technician", "Total"}, times.Select(Function(r) r("status_name")).ToArray())
+                        Assert.Equal(New Integer() {30, 45, 75}, times.Select(Function(r) CInt(r("minutes"))).ToArray())
+                        Assert.Equal(100, CInt(times(2)("status")))
+                        Dim list = handler.serServiceHistoryList2008("'SSHW'", today, today).Tables(0)
+                        Assert.Equal(4, list.Rows.Find("SSH1")("status"))
+                        Assert.Equal(0, handler.serServiceHistoryList("'SSHW'", "2001.01.01", "2001.01.02").Tables(0).Rows.Count)
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceSparesStatusHistoryTests
+
+    <Fact>
+    Public Sub ListsTheStatusRowsOfAnOrderAndChecksTheOrderNumber()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.Insert("tbl_mst_user", "user_code,user_name", "SST_USER", "Status user")
+                        ServiceSparesRows.AddLocation("SSTW", "Status workshop", "W")
+                        ServiceSparesRows.AddOrder("SST1", 4, "SSTW", "SST-SL1", "")
+                        ServiceSparesRows.Insert("tbl_ser_order_status", "ord_no,event_seq_no,status,created_dt,user_code,department", "SST1", 1, 1, #3/7/2014 9:00:00 AM#, "SST_USER", "Showroom")
+                        ServiceSparesRows.Insert("tbl_ser_order_status", "ord_no,event_seq_no,status,created_dt,user_code", "SST1", 2, 4, #3/7/2014 10:00:00 AM#, "SST_NOBODY")
+                        Dim handler As New clsSerStatusHistoryInquiryHandler
+                        Dim rows = handler.listData("SST1").Tables(0).Select("", "login_dt")
+                        Assert.Equal(New Object() {"Showroom", ""}, rows.Select(Function(r) r("dept")).ToArray())
+                        Assert.Equal(New Object() {"Status user", ""}, rows.Select(Function(r) r("user_code")).ToArray())
+                        Assert.Equal(1, handler.CheckForSOrdNo("SST1"))
+                        Assert.Equal(0, handler.CheckForSOrdNo("SST-NONE"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceSparesSymptomFaultTests
+
+    <Fact>
+    Public Sub FindsSymptomAndFaultCodesByCodeAndDescription()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", "symp", "SSF01", "No power")
+                        ServiceSparesRows.Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", "symp", "SSF02", "No display")
+                        ServiceSparesRows.Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", "faul", "SSF01", "Dead board")
+                        Dim handler As New clsSerSympFaultSearchHandler
+                        Dim symptoms = handler.ListData("symp", "SSF", "display").Tables(0)
+                        Assert.Equal(1, symptoms.Rows.Count)
+                        Assert.Equal("SSF02", symptoms.Rows(0)("gp_code"))
+                        Assert.Equal(New Object() {"SSF01", "SSF02"}, handler.ListData("symp", "SSF", "").Tables(0).Select().Select(Function(r) r("gp_code")).ToArray())
+                        Assert.Equal("Dead board", handler.ListData("faul", "SSF", "").Tables(0).Rows(0)("gp_desc"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceSparesCctRefTests
+
+    <Fact>
+    Public Sub FindsTheCircuitReferencesOfAPartAndOfAModel()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.Insert("tbl_mst_model", "model_code,model_desc", "SSCM", "Circuit model")
+                        ServiceSparesRows.AddStock("SSC-IC", "SSCM", "Power IC")
+                        ServiceSparesRows.AddStock("SSC-CAP", "SSCM", "Capacitor")
+                        ServiceSparesRows.Insert("tbl_ser_cct_ref", "model_code,stk_code,cct_ref,repair_module,ser_level,ser_code", "SSCM", "SSC-IC", "N2200", "power", "2", "S1")
+                        ServiceSparesRows.Insert("tbl_ser_cct_ref", "model_code,stk_code,cct_ref,repair_module,ser_level,ser_code", "SSCM", "SSC-IC", "N2201", "power", "2", "S1")
+                        ServiceSparesRows.Insert("tbl_ser_cct_ref", "model_code,stk_code,cct_ref,repair_module,ser_level,ser_code", "SSCM", "SSC-CAP", "C100", "audio", "1", "S2")
+                        Dim handler As New clsSerCctRefSearchHandler
+                        Dim refs As New List(Of String)
+                        Using reader As SqlDataReader = handler.ListData("SSC-IC")
+                            While reader.Read()
+                                refs.Add(CStr(reader("cct_ref")))
+                                Assert.Equal("Power IC", reader("part_desc"))
+                            End While
+                        End Using
+                        Assert.Equal(New String() {"N2200", "N2201"}, refs.ToArray())
+                        Using reader As SqlDataReader = handler.ListData_v2("", "SSCM", "C100")
+                            Assert.True(reader.Read())
+                            Assert.Equal("Capacitor", reader("part_desc"))
+                            Assert.Equal("Circuit model", reader("model_desc"))
+                            Assert.False(reader.Read())
+                        End Using
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceSparesPromotionInquiryTests
+
+    <Fact>
+    Public Sub ListsTheItemsOfTheModelOnPromotionInThePeriod()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.Insert("tbl_mst_promotion", "prmt_desc,valid_from_dt,valid_to_dt,upd_by,active,created_by", "SSP March offer", #3/1/2014#, #3/31/2014#, "T", "Y", "T")
+                        ServiceSparesRows.Insert("tbl_mst_promotion", "prmt_desc,valid_from_dt,valid_to_dt,upd_by,active,created_by", "SSP May offer", #5/1/2014#, #5/31/2014#, "T", "Y", "T")
+                        Dim march As Integer = CInt(ServiceSparesRows.Scalar("select prmt_code from tbl_mst_promotion where prmt_desc = @p0", "SSP March offer"))
+                        Dim may As Integer = CInt(ServiceSparesRows.Scalar("select prmt_code from tbl_mst_promotion where prmt_desc = @p0", "SSP May offer"))
+                        ServiceSparesRows.Insert("tbl_mst_stock", "stk_code,model_code,cat_code,stk_desc,upd_by,lty_per,prmt_code", "SSP-1", "SSPM", "01", "Phone black", "T", 0, march)
+                        ServiceSparesRows.Insert("tbl_mst_stock", "stk_code,model_code,cat_code,stk_desc,upd_by,lty_per,prmt_code", "SSP-2", "SSPM", "01", "Phone white", "T", 0, march)
+                        ServiceSparesRows.Insert("tbl_mst_stock", "stk_code,model_code,cat_code,stk_desc,upd_by,lty_per,prmt_code", "SSP-3", "SSPM", "01", "Phone red", "T", 0, may)
+                        Dim handler As New clsSerPromotionInquiryHandler
+                        Dim items = handler.ListData(#3/10/2014#, #3/20/2014#, "SSPM", "", "Y").Tables(0)
+                        Assert.Equal(New Object() {"SSP-1", "SSP-2"}, items.Select().Select(Function(r) r("stk_code")).ToArray())
+                        Assert.Equal("SSP March offer", items.Rows(0)("prmt_desc"))
+                        Assert.Equal("SSP-3", handler.ListData(#3/31/2014#, #5/1/2014#, "SSPM", "SSP-3", "").Tables(0).Rows(0)("stk_code"))
+                        Assert.Equal(0, handler.ListData(#3/10/2014#, #3/20/2014#, "SSPM", "", "N").Tables(0).Rows.Count)
+                    End Sub)
+    End Sub
+
+End Class
