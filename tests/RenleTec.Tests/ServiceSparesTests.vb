@@ -52,6 +52,26 @@ Friend Module ServiceSparesRows
                ord, line, "S01", "F01", part, qty, qty, charge, "Y", "Y", showInBill, "M1")
     End Sub
 
+    ''' <summary>A repaired order, status 14, of a customer, with two estimate lines in the bill and one out of it.</summary>
+    Sub AddRepairedOrder(ByVal ord As String, ByVal wksp As String, ByVal slno As String, ByVal part As String)
+        AddOrder(ord, 14, wksp, slno, "")
+        Insert("tbl_gen_warranty", "mobile_slno,void_wty,stk_code", slno, "N", part)
+        Insert("tbl_ser_ord_estimate_hdr", "ord_no,labour_charge,wksp_charge,total_spares_charge,tech_rmk", ord, 3, 1, 9.5, "board replaced")
+        AddEstimateLine(ord, 1, part, 3, 2.5D, "Y")
+        AddEstimateLine(ord, 2, part, 1, 2D, "Y")
+        AddEstimateLine(ord, 3, part, 1, 7D, "N")
+    End Sub
+
+    ''' <summary>The invoice header a page fills for the order from what the invoice jobs read.</summary>
+    Function InvoiceOf(ByVal ord As String, ByVal slno As String, ByVal loc As String) As clsSerInvoiceHdr
+        Dim invoice As New clsSerInvoiceHdr
+        invoice.trn_dt = Date.Today : invoice.ord_no = ord : invoice.custm_code = 1 : invoice.custm_name = "Invoice customer"
+        invoice.mobile_slno = slno : invoice.model_code = "M1" : invoice.labour_charge = 3 : invoice.wksp_charge = 1
+        invoice.spare_charge_total = 9.5 : invoice.grand_total = 13.5 : invoice.cash = 13.5 : invoice.pmt_mode = "CASH"
+        invoice.loaner_phone_returned = "N" : invoice.loc_code = loc : invoice.user_code = "SSV_USER"
+        Return invoice
+    End Function
+
 End Module
 
 Public Class ServiceSparesRequisitionTests
@@ -407,6 +427,146 @@ Public Class ServiceSparesPromotionInquiryTests
                         Assert.Equal("SSP March offer", items.Rows(0)("prmt_desc"))
                         Assert.Equal("SSP-3", handler.ListData(#3/31/2014#, #5/1/2014#, "SSPM", "SSP-3", "").Tables(0).Rows(0)("stk_code"))
                         Assert.Equal(0, handler.ListData(#3/10/2014#, #3/20/2014#, "SSPM", "", "N").Tables(0).Rows.Count)
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceSparesInvoiceTests
+
+    <Fact>
+    Public Sub InvoicesARepairedOrderAndPrintsHeaderAndLines()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.Insert("tbl_mst_user", "user_code,user_name", "SSV_USER", "Cashier")
+                        ServiceSparesRows.AddLocation("SSVW", "Invoice workshop", "W")
+                        ServiceSparesRows.AddStock("SSV-LCD", "M1", "LCD")
+                        ServiceSparesRows.Insert("tbl_mst_customer", "custm_code,custm_name,phone1", 9201, "Invoice customer", "555")
+                        ServiceSparesRows.AddRepairedOrder("SSV1", "SSVW", "SSV-SL1", "SSV-LCD")
+                        SqlHelper.ExecuteNonQuery(ServiceSparesRows.Connection(), CommandType.Text, "update tbl_ser_order set custm_code = 9201 where ord_no = 'SSV1'")
+                        ServiceSparesRows.Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", "PAYC", "CASH", "Cash")
+                        Dim handler As New clsServiceInvoiceHandler
+                        Assert.Equal(1, handler.CheckForUpdate("SSV1", "'13','14'"))
+                        Dim lines = handler.GetEstimateDetRecords("SSV1").Tables(0).Select("", "spares_price")
+                        Assert.Equal(New Decimal() {2D, 7.5D}, lines.Select(Function(r) CDec(r("spares_price"))).ToArray())
+                        Using order As SqlDataReader = handler.GetServiceOrderDetails("SSV1")
+                            Assert.True(order.Read())
+                            Assert.Equal("Invoice customer", order("custm_name"))
+                        End Using
+
+                        Dim invNo As String = handler.InsertServiceInvoice(ServiceSparesRows.InvoiceOf("SSV1", "SSV-SL1", "SSVW"))
+                        Assert.NotEqual(invNo, handler.RecordInsertServiceInvoice(ServiceSparesRows.InvoiceOf("SSV1", "SSV-SL1", "SSVW")))
+                        Dim printed As New clsServiceInvoiceHdr
+                        printed.inv_no = invNo
+                        Assert.True(handler.LoadPrintHeader(printed))
+                        Assert.Equal(13.5D, printed.grand_total)
+                        Assert.Equal("board replaced", printed.tech_rmk)
+                        Assert.Equal("SSV1", printed.ord_no)
+                        Dim detail As New clsServiceInvoiceDet
+                        detail.inv_no = invNo
+                        Dim printLines = handler.listPrintDetails(detail).Tables(0).Select("", "total_price")
+                        Assert.Equal(New Decimal() {2D, 7.5D}, printLines.Select(Function(r) CDec(r("total_price"))).ToArray())
+                        Assert.Equal("LCD", printLines(0)("stk_desc"))
+                        Assert.Equal(1, CInt(ServiceSparesRows.Scalar("select count(*) from tbl_gen_warranty where mobile_slno = 'SSV-SL1' and last_ser_inv_no is not null")))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FindsNoOrderOutOfTheStatusesAndNoUnknownInvoice()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.AddLocation("SSUW", "Unready workshop", "W")
+                        ServiceSparesRows.AddOrder("SSU1", 4, "SSUW", "SSU-SL1", "")
+                        Dim handler As New clsServiceInvoiceHandler
+                        Assert.Equal(0, handler.CheckForUpdate("SSU1", "13,14"))
+                        Assert.Equal(0, handler.CheckForUpdate("SSU-NONE", 4))
+                        Dim printed As New clsServiceInvoiceHdr
+                        printed.inv_no = "SSU-NONE"
+                        Assert.False(handler.LoadPrintHeader(printed))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceSparesInvoiceInquiryTests
+
+    <Fact>
+    Public Sub ShowsAnInvoiceItsLinesAndTheSwapSerialOfItsOrder()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.AddLocation("SSJW", "Inquiry workshop", "W")
+                        ServiceSparesRows.AddStock("SSJ-LCD", "M1", "LCD")
+                        ServiceSparesRows.AddRepairedOrder("SSJ1", "SSJW", "SSJ-SL1", "SSJ-LCD")
+                        ServiceSparesRows.Insert("tbl_ser_swap_isu", "swap_mobile_slno,ord_no,ser_mobile_slno", "SSJ-SWAP", "SSJ1", "SSJ-SL1")
+                        Dim invNo As String = New clsServiceInvoiceHandler().InsertServiceInvoice(ServiceSparesRows.InvoiceOf("SSJ1", "SSJ-SL1", "SSJW"))
+                        Dim handler As New clsSerInvoiceInquiryHandler
+                        Assert.Equal("SSJ-SWAP", handler.GetSwapSlno("SSJ1"))
+                        Using header As SqlDataReader = handler.listData(invNo)
+                            Assert.True(header.Read())
+                            Assert.Equal("SSJ1", header("ord_no"))
+                            Assert.Equal(13.5D, CDec(header("total_kd")))
+                            Assert.Equal("screen replaced", header("workshopremarks"))
+                            Assert.Equal("N", header("swapstatus"))
+                        End Using
+                        Dim quantities As New List(Of Integer)
+                        Using lines As SqlDataReader = handler.listDataForTable(invNo)
+                            While lines.Read()
+                                quantities.Add(CInt(lines("qty")))
+                            End While
+                        End Using
+                        quantities.Sort()
+                        Assert.Equal(New Integer() {1, 3}, quantities.ToArray())
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceSparesPurchaseOrderTests
+
+    <Fact>
+    Public Sub StoresAnOrderAndItsReceiptsIntoTheLocationsStock()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.AddLocation("SSNW", "Purchase workshop", "W")
+                        ServiceSparesRows.Insert("tbl_mst_model", "model_code,model_desc", "SSNM", "Purchase model")
+                        ServiceSparesRows.AddStock("SSN-A", "SSNM", "Part A")
+                        ServiceSparesRows.AddStock("SSN-B", "SSNM", "Part B")
+                        ServiceSparesRows.AddStockOnHand("SSNW", "SSN-A", 1)
+                        Dim handler As New clsPurchaseOrderHandler
+                        Dim result = handler.InsertPODetails("SSPO1", "03/07/2014", "SSN-A,SSN-B", "SSNM,SSNM", "5,3", "SSNW", "SSN_USER")
+                        Assert.Equal("", result.strStockCodeResult & result.strModelCodeResult & result.strPOResult)
+                        Dim ordered As New List(Of Integer)
+                        Using po As SqlDataReader = handler.GetPurchaseOrderData("SSPO1", "SSNW")
+                            While po.Read()
+                                ordered.Add(CInt(po("pur_ord_qty")))
+                            End While
+                        End Using
+                        Assert.Equal(New Integer() {5, 3}, ordered.ToArray())
+
+                        Assert.Equal("", handler.InsertPORecDetails("SSPO1", "SSN-A:2,SSN-B:3", "SSNW", "SSN_USER"))
+                        Assert.Equal(3, ServiceSparesRows.Scalar("select qty from tbl_gen_stock_on_hand where loc_code = 'SSNW' and stk_code = 'SSN-A'"))
+                        Assert.Equal(3, ServiceSparesRows.Scalar("select qty from tbl_gen_stock_on_hand where loc_code = 'SSNW' and stk_code = 'SSN-B'"))
+                        Assert.Equal(2, ServiceSparesRows.Scalar("select total_rec_qty from tbl_ser_pur_ord where pur_ord_no = 'SSPO1' and stk_code = 'SSN-A'"))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RefusesAUsedNumberUnknownCodesAndReceiptsBeyondTheOrder()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceSparesRows.Insert("tbl_mst_model", "model_code,model_desc", "SSDM", "Duplicate model")
+                        ServiceSparesRows.AddStock("SSD-A", "SSDM", "Part A")
+                        Dim handler As New clsPurchaseOrderHandler
+                        handler.InsertPODetails("SSPO2", "03/07/2014", "SSD-A", "SSDM", "2", "SSDW", "SSD_USER")
+                        Dim result = handler.InsertPODetails("SSPO2", "03/08/2014", "SSD-A,SSD-X", "SSDM,SSDX", "1,1", "SSDW", "SSD_USER")
+                        Assert.Equal("SSPO2", result.strPOResult)
+                        Assert.Equal("SSD-X", result.strStockCodeResult)
+                        Assert.Equal("SSDX", result.strModelCodeResult)
+                        Assert.Equal(1, ServiceSparesRows.Scalar("select count(*) from tbl_ser_pur_ord where pur_ord_no = 'SSPO2'"))
+
+                        Assert.Equal("SSD-A", handler.InsertPORecDetails("SSPO2", "SSD-A:3", "SSDW", "SSD_USER"))
+                        Assert.Equal(0, ServiceSparesRows.Scalar("select total_rec_qty from tbl_ser_pur_ord where pur_ord_no = 'SSPO2'"))
+                        Assert.Null(handler.InsertPORecDetails("SSPO2", "SSD-A:1", "SSD-OTHER", "SSD_USER"))
                     End Sub)
     End Sub
 
