@@ -417,6 +417,7 @@ Public Class clsSerSparesReqIsuHandler
         intline_no = objClassData.line_no
         strreq_no = objClassData.req_no
         strord_no = objClassData.ord_no
+        strWhere = "SELECT * FROM tbl_ser_spares_req_isu WHERE line_no = " & intline_no & " AND req_no = '" & Replace(strreq_no, "'", "''") & "' AND ord_no = '" & Replace(strord_no, "'", "''") & "'"
         Dim cmd As SqlParameter() = New SqlParameter(0) {}
         Try
             cmd(0) = New SqlParameter("@strSQL", strWhere)

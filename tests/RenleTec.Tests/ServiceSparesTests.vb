@@ -105,6 +105,11 @@ Public Class ServiceSparesRequisitionTests
                         Assert.True(handler.UpdateData(line, 4, 9, "Stores"))
                         line.tech_rmk = "fitted"
                         Assert.True(handler.UpdateRemarks(line))
+                        Dim loaded As New clsSerSparesReqIsu
+                        loaded.line_no = "1" : loaded.req_no = reqNo : loaded.ord_no = "SSR1"
+                        Assert.True(handler.LoadData(loaded))
+                        Assert.Equal("2", loaded.issued_qty)
+                        Assert.Equal("fitted", loaded.tech_rmk)
                         Assert.Equal(1, ServiceSparesRows.Scalar("select qty from tbl_gen_stock_on_hand where loc_code='SSRW' and stk_code='SSR-LCD'"))
                         Assert.Equal(9, ServiceSparesRows.Scalar("select status from tbl_ser_order where ord_no='SSR1'"))
                         Assert.Equal("Stores", ServiceSparesRows.Scalar("select department from tbl_ser_order_status where ord_no='SSR1'"))
