@@ -417,11 +417,11 @@ Public Class clsSerSparesReqIsuHandler
         intline_no = objClassData.line_no
         strreq_no = objClassData.req_no
         strord_no = objClassData.ord_no
-        strWhere = "SELECT * FROM tbl_ser_spares_req_isu WHERE line_no = " & intline_no & " AND req_no = '" & Replace(strreq_no, "'", "''") & "' AND ord_no = '" & Replace(strord_no, "'", "''") & "'"
+        strWhere = "SELECT * FROM tbl_ser_spares_req_isu WHERE line_no = @line_no AND req_no = @req_no AND ord_no = @ord_no"
         Dim cmd As SqlParameter() = New SqlParameter(0) {}
         Try
             cmd(0) = New SqlParameter("@strSQL", strWhere)
-            drSOD = SqlHelper.ExecuteReader(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "sp_ResSelect", cmd)
+            drSOD = SqlHelper.ExecuteReader(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, strWhere, New SqlParameter("@line_no", intline_no), New SqlParameter("@req_no", strreq_no), New SqlParameter("@ord_no", strord_no))
             ' Only the first row is read. With no row, the object keeps its incoming values and
             ' the function still returns True. CStr and CDate throw on a DBNull column, so a line
             ' with a null issue date or remark raises an error instead of loading.
