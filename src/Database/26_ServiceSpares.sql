@@ -367,7 +367,7 @@ CREATE PROCEDURE spr_Insert_service_invoice
     @user_code varchar(20),
     @message varchar(10) OUTPUT
 AS
-    SELECT @message = convert(varchar(10), isnull(max(convert(int, inv_no)), 0) + 1) FROM tbl_ser_invoice_hdr
+    SELECT @message = convert(varchar(10), isnull(max(convert(int, inv_no)), 0) + 1) FROM tbl_ser_invoice_hdr WHERE isnumeric(inv_no) = 1
     INSERT INTO tbl_ser_invoice_hdr (inv_no, loc_code, ord_no, trn_dt, maintenance_disc, shw_disc, wksp_charge, labour_charge,
         loaner_phone_cost, spare_charge_total, cash, model_code, mobile_slno, custm_code, custm_name, phone1, src_code,
         src_gp_code, pmt_mode, loaner_phone_returned, earned_lty_pts, total_lty_pts, redeem_pts, avail_kd, grand_total,
