@@ -888,9 +888,10 @@ AS
     BEGIN
         SET @item = dbo.fn_str_list_item(@strMobileSerialNos, @i)
         SET @stk = dbo.fn_str_list_item(@strStockCodes, @i)
-        IF @item = '' OR EXISTS (SELECT * FROM tbl_gen_warranty WHERE mobile_slno = @item)
-           OR CHARINDEX(',' + @item + ',', ',' + REPLACE(@strMobileSerialNos, ' ', '') + ',') <
-              CHARINDEX(',' + @item + ',', ',' + REPLACE(@strMobileSerialNos, ' ', '') + ',', CHARINDEX(',' + @item + ',', ',' + REPLACE(@strMobileSerialNos, ' ', '') + ',') + 1)
+        IF (@item = '' OR EXISTS (SELECT * FROM tbl_gen_warranty WHERE mobile_slno = @item)
+            OR CHARINDEX(',' + @item + ',', ',' + REPLACE(@strMobileSerialNos, ' ', '') + ',') <
+               CHARINDEX(',' + @item + ',', ',' + REPLACE(@strMobileSerialNos, ' ', '') + ',', CHARINDEX(',' + @item + ',', ',' + REPLACE(@strMobileSerialNos, ' ', '') + ',') + 1))
+           AND CHARINDEX(',' + @item + ',', ',' + @strMobileSrNoResult + ',') = 0
             SET @strMobileSrNoResult = @strMobileSrNoResult + CASE WHEN @strMobileSrNoResult = '' THEN '' ELSE ',' END + @item
         IF NOT EXISTS (SELECT * FROM tbl_mst_stock WHERE stk_code = @stk AND active = 'Y' AND dbo.fn_str_cat_allowed(cat_code, @catCode) = 1)
            AND CHARINDEX(',' + @stk + ',', ',' + @strStockCodesResult + ',') = 0

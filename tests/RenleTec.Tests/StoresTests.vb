@@ -122,3 +122,267 @@ Public Class StoresTransferTests
     End Sub
 
 End Class
+
+Public Class StoresUsedPhoneTransferTests
+
+    <Fact>
+    Public Sub HandsUsedPhonesToAPartner()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("U2A") : StoresData.Stock("U2PH", "01")
+                        Dim rules As New clsStoreBusinessRulesHandler
+                        Assert.StartsWith("RC", rules.GenerateReceiptNoUsedPhone("U2S1,U2S2", "U2PH,U2PH", "bought back", "U2A", "U1", 0))
+                        Assert.Equal(2, StoresData.OnHand("U2A", "U2PH", "US"))
+                        Dim trn As New clsStoreAcc_Trn
+                        Dim no As String = trn.GenerateTransferNoUsedPhone("U2S1,U2S2", "US,US", "Y2", "to partner", "U2A", "U2A", "U1")
+                        Assert.StartsWith("TR", no)
+                        Assert.Equal("", StoresData.LocationOf("U2S1"))
+                        Assert.Equal(0, StoresData.OnHand("U2A", "U2PH", "US"))
+                        Assert.Equal("", trn.GenerateTransferNoUsedPhone("U2S1", "US", "Y2", "again", "U2A", "U2A", "U1"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresTransferCheckTests
+
+    <Fact>
+    Public Sub ChecksAndPreviewsATransfer()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("V3A") : StoresData.Location("G073") : StoresData.Stock("V3PH", "01")
+                        StoresData.Receive("V3A", "V3S1,V3S2", "V3PH")
+                        Dim trn As New clsStoreAcc_Trn
+                        Dim bad = CType(trn.ValidateStrTransferData("U1", "R", "V3S1,V3XX", "", "", "V3A", "G073"), clsStoreAcc_Trn.StructStrTransResult)
+                        Assert.Equal("1", bad.strTransferNo)
+                        Assert.Equal("V3XX", bad.strMobileSrNoResult)
+                        Dim good = CType(trn.ValidateStrTransferData("U1", "R", "V3S1,V3S2", "", "", "V3A", "G073"), clsStoreAcc_Trn.StructStrTransResult)
+                        Assert.Equal("", good.strTransferNo)
+                        Dim rows As New List(Of String)
+                        Using reader = trn.GetStrTransMobileData("V3S1,V3S2")
+                            While reader.Read()
+                                rows.Add(reader("mobile_slno").ToString() & "|" & reader("stk_desc").ToString())
+                            End While
+                        End Using
+                        Assert.Equal(New String() {"V3S1|V3PH item", "V3S2|V3PH item"}, rows.ToArray())
+                        Assert.True(trn.IsNotTransfer("V3S1"))
+                        trn.GenerateTransferNo("U1", "R", "V3S1", "SL", "", "", "", "", "", "V3A", "G073", "V3A", "U1", "UT0")
+                        Assert.False(trn.IsNotTransfer("V3S1"))
+                        Assert.True(trn.IsNotTransfer("V3S2"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresTransferNoteTests
+
+    <Fact>
+    Public Sub ShowsTheNoteAndChangesItsRemark()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("N4A") : StoresData.Location("N4B") : StoresData.Stock("N4PH", "01") : StoresData.Stock("N4AC", "03")
+                        StoresData.Receive("N4A", "N4S1", "N4PH", "N4AC", "3")
+                        Dim trn As New clsStoreAcc_Trn
+                        Dim no As String = trn.GenerateTransferNo("U1", "R", "N4S1", "SL", "N4AC", "3", "", "first", "", "N4A", "N4B", "N4A", "U1", "UT0").strTransferNo
+                        trn.UpdateRemarkTransfer(no, "changed")
+                        Dim hdr = trn.GetTransferNoHdrInfo(no)
+                        Assert.Equal("changed", hdr.strRemarks)
+                        Assert.Equal("Store N4A", hdr.strIssueLocationName)
+                        Assert.Equal("Store N4B", hdr.strReceiveLocationName)
+                        Assert.Equal(Date.Today, hdr.strTrn_dt.Date)
+                        Dim lines As New List(Of String)
+                        Using reader = trn.GetTransferNoDetails(no)
+                            While reader.Read()
+                                lines.Add(reader("stk_code").ToString() & ":" & reader("qty").ToString())
+                            End While
+                        End Using
+                        Assert.Equal(New String() {"N4PH:1", "N4AC:3"}, lines.ToArray())
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresItemCheckTests
+
+    <Fact>
+    Public Sub ChecksAccessoryUnitAndSpareLines()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("I5A") : StoresData.Stock("I5AC", "03") : StoresData.Stock("I5SP", "02") : StoresData.Model("I5M")
+                        Dim trn As New clsStoreAcc_Trn
+                        trn.GenerateAccReceiptNoWithSerials("U1", "R", "I5AC,I5SP", "2,1", "", "I5A", "U1", ",I5SN1")
+                        Dim codes As New List(Of String)
+                        Using reader = trn.GetAccessoriesValidateData("U1", "R", "I5AC,I5XX", "1,1", "UT0")
+                            While reader.Read() : codes.Add(reader("stk_code").ToString()) : End While
+                        End Using
+                        Assert.Equal(New String() {"I5AC"}, codes.ToArray())
+                        Assert.Equal("I5XX", trn.GetAccessoriesUnValidateData().Tables(0).Rows(0)("error_code"))
+                        codes.Clear()
+                        Using reader = trn.GetAccessoriesValidateDataWithCheckQty("U1", "R", "I5AC,I5SP", "5,1", "I5A")
+                            While reader.Read() : codes.Add(reader("stk_code").ToString() & ":" & reader("qty_on_hand").ToString()) : End While
+                        End Using
+                        Assert.Equal(New String() {"I5SP:1"}, codes.ToArray())
+                        Assert.Equal("I5AC", trn.GetAccessoriesUnValidateData().Tables(0).Rows(0)("error_code"))
+                        For Each reader In New SqlDataReader() {trn.GetAccessoriesValidateDataWithSerial("U1", "R", "I5SP,I5SP", "1,1", "UT0", "I5SN1,I5SN9"), _
+                                                                trn.GenerateTransferNo3thParty("U1", "R", "I5SP,I5SP", "1,1", "UT0", "I5SN1,I5SN9")}
+                            Assert.True(reader.Read())
+                            Assert.Equal("I5SN1", reader("mobile_slno"))
+                            Assert.False(reader.Read())
+                            reader.Close()
+                        Next
+                        Using reader = trn.GetUnitValidateData("U1", "R", "I5M,I5N", "4,1", "UT0")
+                            Assert.True(reader.Read())
+                            Assert.Equal("I5M model", reader("model_desc"))
+                            Assert.False(reader.Read())
+                        End Using
+                        Assert.Equal(1, trn.CheckSpareSerial("I5SN1", "I5SP").Tables(0).Rows.Count)
+                        Assert.Equal(0, trn.CheckSpareSerial("I5SN1", "I5AC").Tables(0).Rows.Count)
+                        Assert.Equal("Store I5A", trn.CheckSpareSerialInLocation("I5SN1").Tables(0).Rows(0)("loc_name"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresAdjustmentTests
+
+    <Fact>
+    Public Sub AdjustsPhonesAndAccessoriesOutAndIn()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("A6A") : StoresData.Stock("A6PH", "01") : StoresData.Stock("A6AC", "03")
+                        StoresData.Receive("A6A", "A6S1,A6S2", "A6PH", "A6AC", "5")
+                        Dim trn As New clsStoreAcc_Trn
+                        Assert.Equal("", trn.ValidateStrAdjData("A6S1", "A6AC", "2", "O", "A6A").strAdjNo)
+                        Dim out = trn.GenerateAdjustmentNo("U1", "R", "A6S1", "", "A6AC", "2", "O", "lost", "A6A", "U1")
+                        Assert.StartsWith("AD", out.strAdjNo)
+                        Assert.Equal("", StoresData.LocationOf("A6S1"))
+                        Assert.Equal(1, StoresData.OnHand("A6A", "A6PH"))
+                        Assert.Equal(3, StoresData.OnHand("A6A", "A6AC"))
+                        Dim back = trn.GenerateAdjustmentNo("U1", "R", "A6S1", "12", "", "", "I", "found", "A6A", "U1")
+                        Assert.Equal("A6A", StoresData.LocationOf("A6S1"))
+                        Assert.Equal(12, CInt(StoresData.Scalar("select datediff(mm, wty_start_dt, wty_end_dt) from tbl_gen_warranty where mobile_slno = 'A6S1'")))
+                        Using reader = trn.GetStrAdjMobileData("U1", "R", "A6S1,A6S2", "12,0", "UT0")
+                            Assert.True(reader.Read()) : Assert.Equal("12", reader("warranty"))
+                            Assert.True(reader.Read()) : Assert.Equal("A6S2", reader("mobile_slno"))
+                        End Using
+                        Assert.Equal("", trn.ValidateStrAdjDataStolen("A6S2", "", "", "O", "A6A").strAdjNo)
+                        Assert.StartsWith("AD", trn.GenerateAdjustmentNoStolen("U1", "R", "A6S2", "", "", "", "O", "stolen", "A6A", "U1").strAdjNo)
+                        Assert.Equal(1, StoresData.OnHand("A6A", "A6PH", "ST"))
+                        Assert.Equal(1, StoresData.OnHand("A6A", "A6PH"))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RefusesAnUnknownPhoneAndAShortfall()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("A6B") : StoresData.Stock("A6BAC", "03")
+                        Dim trn As New clsStoreAcc_Trn
+                        Dim res = trn.ValidateStrAdjData("A6BXX", "A6BAC", "1", "O", "A6B")
+                        Assert.Equal("1", res.strAdjNo)
+                        Assert.Equal("A6BXX", res.strMobileSrNoResult)
+                        Assert.Equal("A6BAC", res.strStockCodesResult)
+                        Assert.Equal("1", trn.ValidateStrAdjDataStolen("A6BXX", "", "", "I", "A6B").strAdjNo)
+                        Dim made = trn.GenerateAdjustmentNo("U1", "R", "", "", "A6BAC", "1", "O", "", "A6B", "U1")
+                        Assert.Equal("", made.strAdjNo)
+                        Assert.Equal("1", made.strQtyResult)
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresAccessoryReceiptTests
+
+    <Fact>
+    Public Sub ReceivesAccessoriesAndSpares()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("R7A") : StoresData.Stock("R7AC", "03") : StoresData.Stock("R7SP", "02")
+                        Dim trn As New clsStoreAcc_Trn
+                        Assert.Equal("", trn.ValidateAccReceiptData("U1", "R", "R7AC,R7SP", "UT0"))
+                        Dim no As String = trn.GenerateAccReceiptNo("U1", "R", "R7AC,R7SP", "4,2", "stock in", "R7A", "U1")
+                        Assert.StartsWith("RC", no)
+                        Assert.Equal(4, StoresData.OnHand("R7A", "R7AC"))
+                        Assert.Equal(2, StoresData.OnHand("R7A", "R7SP"))
+                        Dim withSerial As String = trn.GenerateAccReceiptNoWithSerials("U1", "R", "R7SP", "1", "", "R7A", "U1", "R7SN1")
+                        Assert.Equal("R7A", StoresData.LocationOf("R7SN1"))
+                        Assert.Equal(3, StoresData.OnHand("R7A", "R7SP"))
+                        Assert.Equal("R7SN1", StoresData.Scalar("select mobile_slno from tbl_str_receipt_det where rec_no = @no", New SqlParameter("@no", withSerial)))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RefusesCodesOutsideTheUserTypeCategories()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("R7B") : StoresData.Stock("R7BAC", "03") : StoresData.Stock("R7BSP", "02")
+                        SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, "insert into tbl_umt_usertype_category (user_type, cat_code) values ('UT7', '03')")
+                        Assert.Equal("R7BSP,R7BXX", New clsStoreAcc_Trn().ValidateAccReceiptData("U1", "R", "R7BAC,R7BSP,R7BXX", "UT7"))
+                        Assert.Equal("R7BSP", New clsStoreBulk_Trn().ValidateAccReceiptData("U1", "R", "R7BAC,R7BSP", "UT7"))
+                        Assert.Equal("", New clsStoreAcc_Trn().GenerateAccReceiptNo("U1", "R", "R7BAC,R7BXX", "1,1", "", "R7B", "U1"))
+                        Assert.Equal(0, StoresData.OnHand("R7B", "R7BAC"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresUnitReceiptTests
+
+    <Fact>
+    Public Sub ReceivesUnitsByModel()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("R8A") : StoresData.Model("R8M1") : StoresData.Model("R8M2")
+                        Dim trn As New clsStoreAcc_Trn
+                        Assert.Equal("R8MX", trn.ValidateUnitReceiptData("U1", "R", "R8M1,R8MX"))
+                        Assert.Equal("", trn.ValidateUnitReceiptData("U1", "R", "R8M1,R8M2"))
+                        Dim no As String = trn.GenerateUnitReceiptNo("U1", "R", "R8M1,R8M2", "3,1", "", "R8A", "U1")
+                        Assert.StartsWith("RC", no)
+                        Assert.Equal(3, StoresData.OnHand("R8A", "R8M1"))
+                        Assert.Equal("", trn.GenerateUnitReceiptNo("U1", "R", "R8MX", "1", "", "R8A", "U1"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresPhoneReceiptTests
+
+    <Fact>
+    Public Sub ReceivesNewPhonesWithAccessoriesAndCash()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("P9A") : StoresData.Stock("P9PH", "01", "P9M") : StoresData.Stock("P9AC", "03")
+                        Dim rules As New clsStoreBusinessRulesHandler
+                        Dim check = rules.ValidateMobileReceiptData("U1", "R", "P9S1,P9S2", "P9PH,P9PH", "UT0")
+                        Assert.Equal("P9S2|P9PH|P9M|P9PH item", check.arrMobileReceipt(1))
+                        Dim res = rules.GenerateReceiptNoWithAcc("U1", "R", "P9S1,P9S2", "P9PH,P9PH", "new", "P9A", "U1", 3, "P9AC", "2", "UT0")
+                        Assert.StartsWith("RC", res.strReceiptNo)
+                        Assert.Equal(2, StoresData.OnHand("P9A", "P9PH"))
+                        Assert.Equal(2, StoresData.OnHand("P9A", "P9AC"))
+                        Assert.Equal(3, CInt(StoresData.Scalar("select customs_info from tbl_gen_warranty where mobile_slno = 'P9S2'")))
+                        Assert.Equal(1, rules.UpdateCashValue(res.strReceiptNo, "12.5"))
+                        Assert.Equal(12.5D, CDec(StoresData.Scalar("select cash from tbl_str_receipt_hdr where rec_no = @no", New SqlParameter("@no", res.strReceiptNo))))
+                        Dim stolen = rules.GenerateReceiptNoStolen("U1", "R", "P9S3", "P9PH", "", "P9A", "U1", 0, "UT0")
+                        Assert.StartsWith("RC", stolen.strReceiptNo)
+                        Assert.Equal(1, StoresData.OnHand("P9A", "P9PH", "ST"))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RefusesSerialsAlreadyInStock()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("P9B") : StoresData.Stock("P9BPH", "01")
+                        StoresData.Receive("P9B", "P9BS1", "P9BPH")
+                        Dim rules As New clsStoreBusinessRulesHandler
+                        Dim check = rules.ValidateMobileReceiptData("U1", "R", "P9BS1,P9BS2,P9BS2", "P9BPH,P9BXX,P9BPH", "UT0")
+                        Assert.Null(check.arrMobileReceipt)
+                        Assert.Equal("P9BS1,P9BS2", check.strMobileSnoResult)
+                        Assert.Equal("P9BXX", check.strStockCodeResult)
+                        Assert.Equal("", rules.GenerateReceiptNo("U1", "R", "P9BS1", "P9BPH", "", "P9B", "U1", 0, "UT0").strReceiptNo)
+                        Assert.Equal("", rules.GenerateReceiptNoUsedPhone("P9BS1", "P9BPH", "", "P9B", "U1", 0))
+                        Assert.Equal(1, StoresData.OnHand("P9B", "P9BPH"))
+                    End Sub)
+    End Sub
+
+End Class
