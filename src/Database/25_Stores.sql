@@ -957,3 +957,359 @@ AS
         RETURN
     EXEC spr_str_receipt_core @strMobileSerialNos, @strStockCodes, '', '', 'US', @strRemarks, @strLocCode, @strUserCode, @customs_info, @strReceiptNo OUTPUT
 GO
+
+-- Bulk documents (serial-number and stock files). A page first numbers the document
+-- (spr_Generate_ReceiptNo, spr_Generate_Bulk_TrfNo, spr_Generate_Bulk_AdjNo), then sends the file in
+-- parts: @strFileData is a comma-separated list of serials, or of stock lines 'stk_code|qty';
+-- @intCount is how many lines the page has sent before. Checks return the number of items that
+-- fail (-1 when the file does not hold @intQty serials); generations return the running line count
+-- (@intCount plus the lines written), or -1 with nothing written when the check fails.
+
+-- Splits 'stk_code|qty' items into a list of codes and a list of quantities
+CREATE PROCEDURE spr_str_split_stock_file
+    @strFileData varchar(max),
+    @strStockCodes varchar(max) OUTPUT,
+    @strQtys varchar(max) OUTPUT
+AS
+    DECLARE @i int
+    DECLARE @n int
+    DECLARE @item varchar(500)
+    DECLARE @pos int
+    SET @strStockCodes = ''
+    SET @strQtys = ''
+    SET @n = dbo.fn_str_list_count(@strFileData)
+    SET @i = 1
+    WHILE @i <= @n
+    BEGIN
+        SET @item = dbo.fn_str_list_item(@strFileData, @i)
+        SET @pos = CHARINDEX('|', @item)
+        IF @pos = 0
+            SET @item = @item + '|0'
+        SET @pos = CHARINDEX('|', @item)
+        SET @strStockCodes = @strStockCodes + CASE WHEN @i = 1 THEN '' ELSE ',' END + LTRIM(RTRIM(LEFT(@item, @pos - 1)))
+        SET @strQtys = @strQtys + CASE WHEN @i = 1 THEN '' ELSE ',' END + LTRIM(RTRIM(SUBSTRING(@item, @pos + 1, 20)))
+        SET @i = @i + 1
+    END
+GO
+
+CREATE PROCEDURE spr_Generate_ReceiptNo
+    @strLocCode varchar(20),
+    @strReceiptNo varchar(10) OUTPUT
+AS
+    EXEC spr_str_next_no 'RC', @strReceiptNo OUTPUT
+GO
+
+CREATE PROCEDURE spr_Generate_Bulk_TrfNo
+    @strLocCode varchar(20),
+    @strTransferNo varchar(10) OUTPUT
+AS
+    EXEC spr_str_next_no 'TR', @strTransferNo OUTPUT
+GO
+
+CREATE PROCEDURE spr_Generate_Bulk_AdjNo
+    @strLocCode varchar(20),
+    @strAdjustNo varchar(10) OUTPUT
+AS
+    EXEC spr_str_next_no 'AD', @strAdjustNo OUTPUT
+GO
+
+-- Serials of one stock code to receive: new, not listed twice, the stock code allowed
+CREATE PROCEDURE spr_Validate_bulkmobileSlno_data
+    @strFileData varchar(max),
+    @strStockCode varchar(35),
+    @intQty int,
+    @catCode varchar(4000) = ''
+AS
+    DECLARE @i int
+    DECLARE @n int
+    DECLARE @stocks varchar(max)
+    DECLARE @r1 varchar(4000)
+    DECLARE @r2 varchar(4000)
+    DECLARE @err varchar(10)
+    SET @n = dbo.fn_str_list_count(@strFileData)
+    IF @n <> @intQty
+        RETURN -1
+    SET @stocks = ''
+    SET @i = 1
+    WHILE @i <= @n
+    BEGIN
+        SET @stocks = @stocks + CASE WHEN @i = 1 THEN '' ELSE ',' END + @strStockCode
+        SET @i = @i + 1
+    END
+    EXEC spr_Validate_mobile_receipt_data @strFileData, @stocks, @catCode, @r1 OUTPUT, @r2 OUTPUT, @err OUTPUT
+    IF @r2 <> ''
+        RETURN @n
+    RETURN dbo.fn_str_list_count(@r1)
+GO
+
+CREATE PROCEDURE spr_str_bulk_mobile_receipt
+    @strFileData varchar(max), @strStockCode varchar(35), @intQty int, @strRemarks varchar(500), @strLocCode varchar(20),
+    @strUserCode varchar(20), @strReceiptNo varchar(10), @intCount int, @catCode varchar(4000), @customs_info int
+AS
+    DECLARE @bad int
+    DECLARE @i int
+    DECLARE @stocks varchar(max)
+    EXEC @bad = spr_Validate_bulkmobileSlno_data @strFileData, @strStockCode, @intQty, @catCode
+    IF @bad <> 0
+        RETURN -1
+    SET @stocks = ''
+    SET @i = 1
+    WHILE @i <= @intQty
+    BEGIN
+        SET @stocks = @stocks + CASE WHEN @i = 1 THEN '' ELSE ',' END + @strStockCode
+        SET @i = @i + 1
+    END
+    EXEC spr_str_receipt_core @strFileData, @stocks, '', '', 'SL', @strRemarks, @strLocCode, @strUserCode, @customs_info, @strReceiptNo OUTPUT
+    RETURN ISNULL(@intCount, 0) + @intQty
+GO
+
+CREATE PROCEDURE spr_Generate_bulkmobile_receipt
+    @strFileData varchar(max), @strStockCode varchar(35), @intQty int, @strRemarks varchar(500), @strLocCode varchar(20),
+    @strUserCode varchar(20), @strReceiptNo varchar(10), @intCount int, @catCode varchar(4000), @customs_info int = NULL
+AS
+    DECLARE @r int
+    EXEC @r = spr_str_bulk_mobile_receipt @strFileData, @strStockCode, @intQty, @strRemarks, @strLocCode, @strUserCode, @strReceiptNo, @intCount, @catCode, @customs_info
+    RETURN @r
+GO
+
+-- The same for serials the system gave (dbo.GenerateSerialNumbers)
+CREATE PROCEDURE spr_Generate_bulkmobile_receipt_Auto_slno
+    @strFileData varchar(max), @strStockCode varchar(35), @intQty int, @strRemarks varchar(500), @strLocCode varchar(20),
+    @strUserCode varchar(20), @strReceiptNo varchar(10), @intCount int, @catCode varchar(4000), @customs_info int = NULL
+AS
+    DECLARE @r int
+    EXEC @r = spr_str_bulk_mobile_receipt @strFileData, @strStockCode, @intQty, @strRemarks, @strLocCode, @strUserCode, @strReceiptNo, @intCount, @catCode, @customs_info
+    RETURN @r
+GO
+
+-- Stock lines to receive: known, active, allowed codes with a quantity
+CREATE PROCEDURE spr_Validate_bulkStock_data
+    @strFileData varchar(max),
+    @catCode varchar(4000) = ''
+AS
+    DECLARE @codes varchar(max)
+    DECLARE @qtys varchar(max)
+    DECLARE @bad varchar(6000)
+    DECLARE @i int
+    DECLARE @n int
+    DECLARE @wrong int
+    EXEC spr_str_split_stock_file @strFileData, @codes OUTPUT, @qtys OUTPUT
+    EXEC spr_Validate_acc_receipt_data @codes, @catCode, @bad OUTPUT
+    SET @wrong = dbo.fn_str_list_count(@bad)
+    SET @n = dbo.fn_str_list_count(@qtys)
+    SET @i = 1
+    WHILE @i <= @n
+    BEGIN
+        IF ISNUMERIC(dbo.fn_str_list_item(@qtys, @i)) = 0 OR CONVERT(int, dbo.fn_str_list_item(@qtys, @i)) <= 0
+            SET @wrong = @wrong + 1
+        SET @i = @i + 1
+    END
+    RETURN @wrong
+GO
+
+CREATE PROCEDURE spr_Generate_bulkStock_receipt
+    @strFileData varchar(max), @strRemarks varchar(500), @strLocCode varchar(20), @strUserCode varchar(20),
+    @strReceiptNo varchar(10), @catCode varchar(4000), @customs_info int = NULL
+AS
+    DECLARE @codes varchar(max)
+    DECLARE @qtys varchar(max)
+    DECLARE @bad int
+    EXEC @bad = spr_Validate_bulkStock_data @strFileData, @catCode
+    IF @bad <> 0
+        RETURN -1
+    EXEC spr_str_split_stock_file @strFileData, @codes OUTPUT, @qtys OUTPUT
+    EXEC spr_str_receipt_core '', '', @codes, @qtys, 'SL', @strRemarks, @strLocCode, @strUserCode, @customs_info, @strReceiptNo OUTPUT
+    RETURN dbo.fn_str_list_count(@codes)
+GO
+
+-- Spare parts without serials: @intQty of one stock code
+CREATE PROCEDURE spr_Generate_Spare_Receipt
+    @customs_info int = NULL, @strStockCode varchar(35), @intQty int, @strRemarks varchar(500), @strLocCode varchar(20),
+    @strUserCode varchar(20), @strReceiptNo varchar(10), @intCount int
+AS
+    DECLARE @qty varchar(10)
+    IF NOT EXISTS (SELECT * FROM tbl_mst_stock WHERE stk_code = @strStockCode AND active = 'Y') OR @intQty <= 0
+        RETURN -1
+    SET @qty = CONVERT(varchar(10), @intQty)
+    EXEC spr_str_receipt_core '', '', @strStockCode, @qty, 'SL', @strRemarks, @strLocCode, @strUserCode, @customs_info, @strReceiptNo OUTPUT
+    RETURN ISNULL(@intCount, 0) + 1
+GO
+
+-- One spare part with its serial (recorded in tbl_gen_warranty at the location)
+CREATE PROCEDURE spr_Generate_Spare_Receipt_with_serial
+    @customs_info int = NULL, @strStockCode varchar(35), @intQty int, @strRemarks varchar(500), @strLocCode varchar(20),
+    @strUserCode varchar(20), @strReceiptNo varchar(10), @intCount int, @strSerial varchar(30)
+AS
+    IF NOT EXISTS (SELECT * FROM tbl_mst_stock WHERE stk_code = @strStockCode AND active = 'Y')
+       OR ISNULL(@strSerial, '') = '' OR EXISTS (SELECT * FROM tbl_gen_warranty WHERE mobile_slno = @strSerial)
+        RETURN -1
+    EXEC spr_str_receipt_core @strSerial, @strStockCode, '', '', 'SL', @strRemarks, @strLocCode, @strUserCode, @customs_info, @strReceiptNo OUTPUT
+    RETURN ISNULL(@intCount, 0) + 1
+GO
+
+-- Serials of one stock code to transfer from @strLocationCode
+CREATE PROCEDURE spr_Validate_bulkmobile_transfer_data
+    @strFileData varchar(max), @strStockCode varchar(35), @intQty int, @strLocationCode varchar(20), @catCode varchar(4000) = ''
+AS
+    DECLARE @r1 varchar(4000)
+    DECLARE @r2 varchar(4000)
+    DECLARE @r3 varchar(4000)
+    DECLARE @no varchar(10)
+    IF dbo.fn_str_list_count(@strFileData) <> @intQty
+        RETURN -1
+    EXEC spr_str_transfer_core @strFileData, '', '', '', '', '', '', @strLocationCode, '', @strLocationCode, '', '', '', @catCode, '', @strStockCode, 1,
+        @r1 OUTPUT, @r2 OUTPUT, @r3 OUTPUT, @no OUTPUT
+    RETURN dbo.fn_str_list_count(@r1)
+GO
+
+-- Serials of any stock code to transfer from @strLocationCode to another location @strLocDes
+CREATE PROCEDURE spr_Validate_bulkmobile_transfer_data_RAZA
+    @strFileData varchar(max), @intQty int, @strLocationCode varchar(20), @strLocDes varchar(20)
+AS
+    DECLARE @r1 varchar(4000)
+    DECLARE @r2 varchar(4000)
+    DECLARE @r3 varchar(4000)
+    DECLARE @no varchar(10)
+    IF dbo.fn_str_list_count(@strFileData) <> @intQty OR @strLocationCode = @strLocDes
+       OR NOT EXISTS (SELECT * FROM tbl_mst_location WHERE loc_code = @strLocDes)
+        RETURN -1
+    EXEC spr_str_transfer_core @strFileData, '', '', '', '', '', '', @strLocationCode, @strLocDes, @strLocationCode, @strLocDes, '', '', '', '', '', 1,
+        @r1 OUTPUT, @r2 OUTPUT, @r3 OUTPUT, @no OUTPUT
+    RETURN dbo.fn_str_list_count(@r1)
+GO
+
+-- Stock lines to transfer from @strLocationCode
+CREATE PROCEDURE spr_Validate_bulkstock_transfer_data
+    @strFileData varchar(max), @strLocationCode varchar(20), @catCode varchar(4000) = ''
+AS
+    DECLARE @codes varchar(max)
+    DECLARE @qtys varchar(max)
+    DECLARE @r1 varchar(4000)
+    DECLARE @r2 varchar(4000)
+    DECLARE @r3 varchar(4000)
+    DECLARE @no varchar(10)
+    EXEC spr_str_split_stock_file @strFileData, @codes OUTPUT, @qtys OUTPUT
+    EXEC spr_str_transfer_core '', '', @codes, @qtys, '', '', '', @strLocationCode, '', @strLocationCode, '', '', '', @catCode, '', '', 1,
+        @r1 OUTPUT, @r2 OUTPUT, @r3 OUTPUT, @no OUTPUT
+    RETURN dbo.fn_str_list_count(@r2)
+GO
+
+CREATE PROCEDURE spr_Generate_bulkMobile_transferNo
+    @strFileData varchar(max), @strStockCode varchar(35), @intQty int, @strMobileType varchar(2), @strIssueLocCode varchar(20),
+    @strReceiveLocCode varchar(20), @strDriverCode varchar(20), @strRemarks varchar(500), @strLocCode varchar(20),
+    @strUserCode varchar(20), @strTransferNo varchar(10), @intCount int, @strYearlySn varchar(20) = ''
+AS
+    DECLARE @r1 varchar(4000)
+    DECLARE @r2 varchar(4000)
+    DECLARE @r3 varchar(4000)
+    IF dbo.fn_str_list_count(@strFileData) <> @intQty
+        RETURN -1
+    EXEC spr_str_transfer_core @strFileData, @strMobileType, '', '', '', @strRemarks, @strDriverCode, @strIssueLocCode, @strReceiveLocCode,
+        @strIssueLocCode, @strReceiveLocCode, @strLocCode, @strUserCode, '', @strYearlySn, @strStockCode, 0,
+        @r1 OUTPUT, @r2 OUTPUT, @r3 OUTPUT, @strTransferNo OUTPUT
+    IF @r1 <> ''
+        RETURN -1
+    RETURN ISNULL(@intCount, 0) + @intQty
+GO
+
+CREATE PROCEDURE spr_Generate_bulkMobile_transferNo_raza
+    @strFileData varchar(max), @intQty int, @strMobileType varchar(2), @strIssueLocCode varchar(20),
+    @strReceiveLocCode varchar(20), @strDriverCode varchar(20), @strRemarks varchar(500), @strLocCode varchar(20),
+    @strUserCode varchar(20), @strTransferNo varchar(10), @intCount int, @strYearlySn varchar(20) = ''
+AS
+    DECLARE @r int
+    EXEC @r = spr_Generate_bulkMobile_transferNo @strFileData, '', @intQty, @strMobileType, @strIssueLocCode, @strReceiveLocCode,
+        @strDriverCode, @strRemarks, @strLocCode, @strUserCode, @strTransferNo, @intCount, @strYearlySn
+    RETURN @r
+GO
+
+CREATE PROCEDURE spr_Generate_bulkStock_transferNo
+    @strFileData varchar(max), @strMobileType varchar(2), @strIssueLocCode varchar(20),
+    @strReceiveLocCode varchar(20), @strDriverCode varchar(20), @strRemarks varchar(500), @strLocCode varchar(20),
+    @strUserCode varchar(20), @strTransferNo varchar(10), @intCount int, @strYearlySn varchar(20) = ''
+AS
+    DECLARE @codes varchar(max)
+    DECLARE @qtys varchar(max)
+    DECLARE @r1 varchar(4000)
+    DECLARE @r2 varchar(4000)
+    DECLARE @r3 varchar(4000)
+    EXEC spr_str_split_stock_file @strFileData, @codes OUTPUT, @qtys OUTPUT
+    EXEC spr_str_transfer_core '', @strMobileType, @codes, @qtys, '', @strRemarks, @strDriverCode, @strIssueLocCode, @strReceiveLocCode,
+        @strIssueLocCode, @strReceiveLocCode, @strLocCode, @strUserCode, '', @strYearlySn, '', 0,
+        @r1 OUTPUT, @r2 OUTPUT, @r3 OUTPUT, @strTransferNo OUTPUT
+    IF @r2 <> ''
+        RETURN -1
+    RETURN ISNULL(@intCount, 0) + dbo.fn_str_list_count(@codes)
+GO
+
+-- Spare parts (one stock code, @intQty) onto a transfer
+CREATE PROCEDURE spr_Generate_Spare_TransferNo
+    @stkCode varchar(35), @intQty int, @strIssueLocCode varchar(20), @strReceiveLocCode varchar(20), @strDriverCode varchar(20),
+    @strYearlySn varchar(20), @strRemarks varchar(500), @strLocCode varchar(20), @strUserCode varchar(20),
+    @strTransferNo varchar(10), @intCount int
+AS
+    DECLARE @qty varchar(10)
+    DECLARE @r1 varchar(4000)
+    DECLARE @r2 varchar(4000)
+    DECLARE @r3 varchar(4000)
+    SET @qty = CONVERT(varchar(10), @intQty)
+    EXEC spr_str_transfer_core '', 'SL', @stkCode, @qty, '', @strRemarks, @strDriverCode, @strIssueLocCode, @strReceiveLocCode,
+        @strIssueLocCode, @strReceiveLocCode, @strLocCode, @strUserCode, '', @strYearlySn, '', 0,
+        @r1 OUTPUT, @r2 OUTPUT, @r3 OUTPUT, @strTransferNo OUTPUT
+    IF @r2 <> ''
+        RETURN -1
+    RETURN ISNULL(@intCount, 0) + 1
+GO
+
+-- Serials of one stock code to adjust at @strLocationCode (I in, other out)
+CREATE PROCEDURE spr_Validate_bulkmobile_adjust_data
+    @strFileData varchar(max), @strStockCode varchar(35), @intQty int, @strAdjType varchar(20), @strLocationCode varchar(20),
+    @catCode varchar(4000) = ''
+AS
+    DECLARE @r1 varchar(4000)
+    DECLARE @r2 varchar(4000)
+    DECLARE @r3 varchar(4000)
+    DECLARE @no varchar(10)
+    DECLARE @i int
+    DECLARE @wrong int
+    IF dbo.fn_str_list_count(@strFileData) <> @intQty
+        RETURN -1
+    EXEC spr_str_adjust_core @strFileData, '', '', '', @strAdjType, '', @strLocationCode, '', @catCode, 0, 1,
+        @r1 OUTPUT, @r2 OUTPUT, @r3 OUTPUT, @no OUTPUT
+    SET @wrong = dbo.fn_str_list_count(@r1)
+    SET @i = 1
+    WHILE @i <= @intQty
+    BEGIN
+        IF CHARINDEX(',' + dbo.fn_str_list_item(@strFileData, @i) + ',', ',' + @r1 + ',') = 0
+           AND NOT EXISTS (SELECT * FROM tbl_gen_warranty WHERE mobile_slno = dbo.fn_str_list_item(@strFileData, @i) AND stk_code = @strStockCode)
+            SET @wrong = @wrong + 1
+        SET @i = @i + 1
+    END
+    RETURN @wrong
+GO
+
+-- Adjusts serials of one stock code onto @strAdjustNo; @strWty: warranty months of phones adjusted in
+CREATE PROCEDURE spr_Generate_bulkMobile_AdjNo
+    @strFileData varchar(max), @strStockCode varchar(35), @strWty varchar(10), @strAdjType varchar(20), @intQty int,
+    @strRemarks varchar(500), @strLocCode varchar(20), @strUserCode varchar(20), @strAdjustNo varchar(10), @intCount int
+AS
+    DECLARE @bad int
+    DECLARE @wty varchar(max)
+    DECLARE @i int
+    DECLARE @r1 varchar(4000)
+    DECLARE @r2 varchar(4000)
+    DECLARE @r3 varchar(4000)
+    EXEC @bad = spr_Validate_bulkmobile_adjust_data @strFileData, @strStockCode, @intQty, @strAdjType, @strLocCode, ''
+    IF @bad <> 0
+        RETURN -1
+    SET @wty = ''
+    SET @i = 1
+    WHILE @i <= @intQty
+    BEGIN
+        SET @wty = @wty + CASE WHEN @i = 1 THEN '' ELSE ',' END + ISNULL(@strWty, '')
+        SET @i = @i + 1
+    END
+    EXEC spr_str_adjust_core @strFileData, @wty, '', '', @strAdjType, @strRemarks, @strLocCode, @strUserCode, '', 0, 0,
+        @r1 OUTPUT, @r2 OUTPUT, @r3 OUTPUT, @strAdjustNo OUTPUT
+    RETURN ISNULL(@intCount, 0) + @intQty
+GO

@@ -386,3 +386,126 @@ Public Class StoresPhoneReceiptTests
     End Sub
 
 End Class
+
+Public Class StoresBulkReceiptTests
+
+    <Fact>
+    Public Sub ReceivesASerialFileInPartsAndAStockFile()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("B10A") : StoresData.Stock("B10PH", "01") : StoresData.Stock("B10AC", "03")
+                        Dim bulk As New clsStoreBulk_Trn
+                        Assert.Equal("01", bulk.GetCatCode("B10PH"))
+                        Assert.True(bulk.IsActive("B10PH"))
+                        Assert.Equal("0", bulk.ValidateBulkMobileReceiptData("U1", "R", "B10S1,B10S2", "B10PH", 2, "UT0"))
+                        Dim no As String = bulk.Generate_ReceiptNo("B10A")
+                        Assert.StartsWith("RC", no)
+                        Assert.Equal("2", bulk.GenerateBulkMobilReceiptNo("U1", "R", no, "B10S1,B10S2", "B10PH", 2, "", "B10A", "U1", 0, 0, "UT0"))
+                        Dim auto As String = bulk.GetSerialNumbers(2)
+                        Assert.Equal(2, auto.Split(","c).Length)
+                        Assert.StartsWith("AUT", auto)
+                        Assert.Equal("4", bulk.GenerateBulkMobilReceiptNoAutoSLNO("U1", "R", no, auto, "B10PH", 2, "", "B10A", "U1", 2, 0, "UT0"))
+                        Assert.Equal(4, StoresData.OnHand("B10A", "B10PH"))
+                        Assert.Equal(4, CInt(StoresData.Scalar("select count(*) from tbl_str_receipt_det where rec_no = @no", New SqlParameter("@no", no))))
+                        Assert.Equal("0", bulk.ValidateBulkStockReceiptData("U1", "R", "B10AC|6", "UT0"))
+                        Dim stockNo As String = bulk.Generate_ReceiptNo("B10A")
+                        Assert.Equal("1", bulk.GenerateBulkStockReceiptNo("U1", "R", stockNo, "B10AC|6", "", "B10A", "U1", 0, "UT0"))
+                        Assert.Equal(6, StoresData.OnHand("B10A", "B10AC"))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CountsWhatFailsInAFile()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("B10B") : StoresData.Stock("B10BPH", "01")
+                        StoresData.Receive("B10B", "B10BS1", "B10BPH")
+                        Dim bulk As New clsStoreBulk_Trn
+                        Assert.Equal("-1", bulk.ValidateBulkMobileReceiptData("U1", "R", "B10BS2,B10BS3", "B10BPH", 3, "UT0"))
+                        Assert.Equal("1", bulk.ValidateBulkMobileReceiptData("U1", "R", "B10BS1,B10BS2", "B10BPH", 2, "UT0"))
+                        Assert.Equal("2", bulk.ValidateBulkStockReceiptData("U1", "R", "B10BXX|1,B10BPH|0", "UT0"))
+                        Dim no As String = bulk.Generate_ReceiptNo("B10B")
+                        Assert.Equal("-1", bulk.GenerateBulkMobilReceiptNo("U1", "R", no, "B10BS1,B10BS2", "B10BPH", 2, "", "B10B", "U1", 0, 0, "UT0"))
+                        Assert.Equal(1, StoresData.OnHand("B10B", "B10BPH"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresBulkSpareReceiptTests
+
+    <Fact>
+    Public Sub ReceivesSparesWithAndWithoutSerials()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("B11A") : StoresData.Stock("B11SP", "02")
+                        Dim bulk As New clsStoreBulk_Trn
+                        Assert.Equal("", bulk.ValidateAccReceiptData("U1", "R", "B11SP", "UT0"))
+                        Dim no As String = bulk.Generate_ReceiptNo("B11A")
+                        Assert.Equal("1", bulk.GenerateBulkSpareReceiptNo("U1", "R", no, "B11SP", 5, "", "B11A", "U1", 0, 0))
+                        Dim serials As String() = bulk.GetSerialNumbersSpares(2).Split(","c)
+                        Assert.StartsWith("SPR", serials(0))
+                        Assert.Equal("2", bulk.GenerateBulkSpareReceiptNoWithSpare("U1", "R", no, "B11SP", "", "B11A", "U1", 1, 0, serials(0)))
+                        Assert.Equal("3", bulk.GenerateBulkSpareReceiptNoWithSpare("U1", "R", no, "B11SP", "", "B11A", "U1", 2, 0, serials(1)))
+                        Assert.Equal("-1", bulk.GenerateBulkSpareReceiptNoWithSpare("U1", "R", no, "B11SP", "", "B11A", "U1", 3, 0, serials(1)))
+                        Assert.Equal(7, StoresData.OnHand("B11A", "B11SP"))
+                        Assert.Equal("B11A", StoresData.LocationOf(serials(1)))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresBulkTransferTests
+
+    <Fact>
+    Public Sub TransfersSerialStockAndSpareFiles()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("B12A") : StoresData.Location("B12B")
+                        StoresData.Stock("B12PH", "01") : StoresData.Stock("B12AC", "03") : StoresData.Stock("B12SP", "02")
+                        StoresData.Receive("B12A", "B12S1,B12S2,B12S3", "B12PH", "B12AC,B12SP", "4,3")
+                        Dim bulk As New clsStoreBulk_Trn
+                        Assert.Equal("0", bulk.ValidateBulkMobileTransferData("U1", "R", "B12S1,B12S2", "B12PH", 2, "B12A", "UT0"))
+                        Assert.Equal("1", bulk.ValidateBulkMobileTransferData("U1", "R", "B12S1,B12XX", "B12PH", 2, "B12A", "UT0"))
+                        Assert.Equal("0", bulk.ValidateBulkMobileTransferData_v2("U1", "R", "B12S3", 1, "B12A", "B12B"))
+                        Assert.Equal("1", bulk.ValidateBulkStockTransferData("U1", "R", "B12AC|9", "", 0, "B12A", "UT0"))
+                        Dim no As String = bulk.Generate_TransferNo("B12A")
+                        Assert.Equal("2", bulk.GenerateBulkMobileTransferNo("U1", "R", no, "B12S1,B12S2", "B12PH", 2, "SL", "B12A", "B12B", "", "Y12", "bulk", "B12A", "U1", 0))
+                        Assert.Equal("3", bulk.GenerateBulkMobileTransferNo_v2(no, "B12S3", 1, "SL", "B12A", "B12B", "", "Y12", "bulk", "B12A", "U1", 2))
+                        Assert.Equal("4", bulk.GenerateBulkStockTransferNo("U1", "R", no, "B12AC|4", "", 0, "SL", "B12A", "B12B", "", "Y12", "bulk", "B12A", "U1", 3))
+                        Assert.Equal("5", bulk.GenerateTransferNoSpare(no, "B12SP", 2, "B12A", "B12B", "", "Y12", "bulk", "B12A", "U1", 4))
+                        Assert.Equal("-1", bulk.GenerateTransferNoSpare(no, "B12SP", 2, "B12A", "B12B", "", "Y12", "bulk", "B12A", "U1", 5))
+                        Assert.Equal(3, StoresData.OnHand("B12B", "B12PH"))
+                        Assert.Equal(4, StoresData.OnHand("B12B", "B12AC"))
+                        Assert.Equal(1, StoresData.OnHand("B12A", "B12SP"))
+                        Assert.Equal("B12A,B12B", bulk.GetSourceDestLocBuTrnNo(no))
+                        Assert.Equal("Y12,bulk,", bulk.GettransferHdrByNo(no))
+                        Assert.Equal(5, bulk.GettransferDetByNo(no).Tables(0).Rows.Count)
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresBulkAdjustmentTests
+
+    <Fact>
+    Public Sub AdjustsASerialFile()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("B13A") : StoresData.Stock("B13PH", "01") : StoresData.Stock("B13OT", "01")
+                        StoresData.Receive("B13A", "B13S1,B13S2", "B13PH")
+                        StoresData.Receive("B13A", "B13S3", "B13OT")
+                        Dim bulk As New clsStoreBulk_Trn
+                        Assert.Equal("1", bulk.ValidateBulkMobileAdjData("U1", "R", "B13S1,B13S3", "B13PH", 2, "O", "B13A", "UT0"))
+                        Assert.Equal("0", bulk.ValidateBulkMobileAdjData("U1", "R", "B13S1,B13S2", "B13PH", 2, "O", "B13A", "UT0"))
+                        Dim no As String = bulk.Generate_AdjNo("B13A")
+                        Assert.StartsWith("AD", no)
+                        Assert.Equal("2", bulk.GenerateBulkMobileAdjNo("U1", "R", no, "B13S1,B13S2", "B13PH", "", "O", 2, "", "B13A", "U1", 0))
+                        Assert.Equal(0, StoresData.OnHand("B13A", "B13PH"))
+                        Assert.Equal("1", bulk.GenerateBulkMobileAdjNo("U1", "R", no, "B13S1", "B13PH", "6", "I", 1, "", "B13A", "U1", 0))
+                        Assert.Equal("B13A", StoresData.LocationOf("B13S1"))
+                        Assert.Equal(3, CInt(StoresData.Scalar("select count(*) from tbl_str_adjustment_det where adj_no = @no", New SqlParameter("@no", no))))
+                    End Sub)
+    End Sub
+
+End Class
