@@ -7,6 +7,29 @@
 -- (loc_code, mobile_type: SL saleable, US used, ST stolen) and as one unit of tbl_gen_stock_on_hand;
 -- accessories and spares as quantities of tbl_gen_stock_on_hand (mobile_type SL).
 
+-- Customs policies of imports (clsStoreBulk_Trn.insertPolicy)
+CREATE TABLE dbo.tbl_pur_policy (
+    policy_no varchar(30) NOT NULL,
+    custom_cost int NULL,
+    shipping_cost int NULL,
+    created_by varchar(20) NULL,
+    created_dt datetime NULL DEFAULT getdate(),
+    CONSTRAINT PK_tbl_pur_policy PRIMARY KEY (policy_no)
+)
+GO
+
+-- Lines of an import purchase invoice (clsStoreBulk_Trn.insertPurchase)
+CREATE TABLE dbo.tbl_pur_invoice_det (
+    aub_no varchar(30) NOT NULL,
+    line_no int NOT NULL,
+    stk_code varchar(35) NULL,
+    qty int NULL,
+    unit_price decimal(18,3) NULL,
+    final_price decimal(18,3) NULL,
+    CONSTRAINT PK_tbl_pur_invoice_det PRIMARY KEY (aub_no, line_no)
+)
+GO
+
 -- Number of items in a comma-separated list
 CREATE FUNCTION dbo.fn_str_list_count(@list varchar(max))
 RETURNS int
@@ -1312,4 +1335,99 @@ AS
     EXEC spr_str_adjust_core @strFileData, @wty, '', '', @strAdjType, @strRemarks, @strLocCode, @strUserCode, '', 0, 0,
         @r1 OUTPUT, @r2 OUTPUT, @r3 OUTPUT, @strAdjustNo OUTPUT
     RETURN ISNULL(@intCount, 0) + @intQty
+GO
+
+-- A customs policy of an import; @insert_result is OK or what fails
+CREATE PROCEDURE spr_insert_policy
+    @policy_no varchar(30),
+    @custom_cost int,
+    @shipping_cost int,
+    @user_code varchar(20),
+    @insert_result varchar(6000) OUTPUT
+AS
+    IF ISNULL(@policy_no, '') = ''
+    BEGIN
+        SET @insert_result = 'Policy number is empty'
+        RETURN
+    END
+    IF EXISTS (SELECT * FROM tbl_pur_policy WHERE policy_no = @policy_no)
+    BEGIN
+        SET @insert_result = 'Policy ' + @policy_no + ' already exists'
+        RETURN
+    END
+    INSERT INTO tbl_pur_policy (policy_no, custom_cost, shipping_cost, created_by) VALUES (@policy_no, @custom_cost, @shipping_cost, @user_code)
+    SET @insert_result = 'OK'
+GO
+
+-- An import purchase invoice (air waybill @aub_no, date month/day/year) of a policy, with its lines;
+-- @transaction_result is OK or what fails (unknown policy, invoice already there, unknown stock codes)
+CREATE PROCEDURE spr_insert_purchase
+    @policy_no varchar(30),
+    @aub_no varchar(30),
+    @protection_value int,
+    @aub_date varchar(30),
+    @created_by varchar(20),
+    @strStk_code varchar(max),
+    @strQty varchar(max),
+    @strUnitPrice varchar(max),
+    @strFinalPrice varchar(max),
+    @transaction_result varchar(6000) OUTPUT
+AS
+    DECLARE @i int
+    DECLARE @n int
+    DECLARE @bad varchar(6000)
+    IF NOT EXISTS (SELECT * FROM tbl_pur_policy WHERE policy_no = @policy_no)
+    BEGIN
+        SET @transaction_result = 'Unknown policy ' + ISNULL(@policy_no, '')
+        RETURN
+    END
+    IF EXISTS (SELECT * FROM tbl_pur_invoice_hdr WHERE aub_no = @aub_no)
+    BEGIN
+        SET @transaction_result = 'Invoice ' + @aub_no + ' already exists'
+        RETURN
+    END
+    SET @bad = ''
+    SET @n = dbo.fn_str_list_count(@strStk_code)
+    SET @i = 1
+    WHILE @i <= @n
+    BEGIN
+        IF NOT EXISTS (SELECT * FROM tbl_mst_stock WHERE stk_code = dbo.fn_str_list_item(@strStk_code, @i))
+            SET @bad = @bad + CASE WHEN @bad = '' THEN '' ELSE ',' END + dbo.fn_str_list_item(@strStk_code, @i)
+        SET @i = @i + 1
+    END
+    IF @bad <> ''
+    BEGIN
+        SET @transaction_result = 'Unknown stock codes: ' + @bad
+        RETURN
+    END
+    INSERT INTO tbl_pur_invoice_hdr (aub_no, aub_date, policy_no, created_by, protection_value)
+    VALUES (@aub_no, CONVERT(datetime, @aub_date), @policy_no, @created_by, @protection_value)
+    SET @i = 1
+    WHILE @i <= @n
+    BEGIN
+        INSERT INTO tbl_pur_invoice_det (aub_no, line_no, stk_code, qty, unit_price, final_price)
+        VALUES (@aub_no, @i, dbo.fn_str_list_item(@strStk_code, @i), CONVERT(int, dbo.fn_str_list_item(@strQty, @i)),
+                CONVERT(decimal(18,3), dbo.fn_str_list_item(@strUnitPrice, @i)), CONVERT(decimal(18,3), dbo.fn_str_list_item(@strFinalPrice, @i)))
+        SET @i = @i + 1
+    END
+    SET @transaction_result = 'OK'
+GO
+
+-- Puts transfers (@trf, comma-separated) into a new shipping box; @idBox is its number
+CREATE PROCEDURE spr_str_insert_tbl_str_box
+    @trn_dt varchar(30),
+    @trf varchar(max),
+    @notes varchar(500),
+    @idBox int OUTPUT
+AS
+    DECLARE @i int
+    DECLARE @n int
+    SELECT @idBox = ISNULL(MAX(boxno), 0) + 1 FROM tbl_str_box_det
+    SET @n = dbo.fn_str_list_count(@trf)
+    SET @i = 1
+    WHILE @i <= @n
+    BEGIN
+        INSERT INTO tbl_str_box_det (trfNo, boxno, notes, trn_dt) VALUES (dbo.fn_str_list_item(@trf, @i), @idBox, @notes, CONVERT(datetime, @trn_dt))
+        SET @i = @i + 1
+    END
 GO

@@ -509,3 +509,58 @@ Public Class StoresBulkAdjustmentTests
     End Sub
 
 End Class
+
+Public Class StoresImportPurchaseTests
+
+    <Fact>
+    Public Sub UploadsAPolicyAndItsPurchase()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Stock("I14A", "01") : StoresData.Stock("I14B", "03")
+                        Dim bulk As New clsStoreBulk_Trn
+                        Assert.Equal("OK", bulk.insertPolicy("U1", "POL14", 120, 80))
+                        Assert.Equal("Policy POL14 already exists", bulk.insertPolicy("U1", "POL14", 1, 1))
+                        Assert.Equal("OK", bulk.insertPurchase("U1", "POL14", "AWB14", 500, "03/15/2026", "I14A,I14B", "10,20", "5.5,1", "55,20"))
+                        Assert.Equal(#3/15/2026#, CDate(StoresData.Scalar("select aub_date from tbl_pur_invoice_hdr where aub_no = 'AWB14'")))
+                        Assert.Equal(20, CInt(StoresData.Scalar("select qty from tbl_pur_invoice_det where aub_no = 'AWB14' and stk_code = 'I14B'")))
+                        Assert.Equal("Unknown stock codes: I14X", bulk.insertPurchase("U1", "POL14", "AWB14X", 0, "03/15/2026", "I14A,I14X", "1,1", "1,1", "1,1"))
+                        Assert.Equal("Unknown policy POL99", bulk.insertPurchase("U1", "POL99", "AWB14Y", 0, "03/15/2026", "I14A", "1", "1", "1"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresShippingTests
+
+    <Fact>
+    Public Sub BoxesTransfersAndShipsThemOnAnAirWaybill()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("S15A") : StoresData.Location("S15B") : StoresData.Stock("S15PH", "01")
+                        SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, "insert into tbl_mst_ranges (description, type_code) values ('Fast Cargo', 'Cargo')")
+                        StoresData.Receive("S15A", "S15S1,S15S2", "S15PH")
+                        Dim trn As New clsStoreAcc_Trn
+                        Dim t1 As String = trn.GenerateTransferNo("U1", "R", "S15S1", "SL", "", "", "", "", "", "S15A", "S15B", "S15A", "U1", "UT0").strTransferNo
+                        Dim t2 As String = trn.GenerateTransferNo("U1", "R", "S15S2", "SL", "", "", "", "", "", "S15A", "S15B", "S15A", "U1", "UT0").strTransferNo
+                        Dim bulk As New clsStoreBulk_Trn
+                        Assert.Equal(1, bulk.GetCargoCo().Tables(0).Select("description = 'Fast Cargo'").Length)
+                        Dim open = bulk.GetTransferWithoutBox("S15A").Tables(0)
+                        Assert.Equal(2, open.Rows.Count)
+                        Assert.StartsWith(t1 & " : ", open.Rows(0)("desc").ToString())
+                        Dim today As String = Date.Today.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
+                        Dim box As String = bulk.InsertBox(today, t1 & "," & t2, "fragile")
+                        Assert.Equal(0, bulk.GetTransferWithoutBox("S15A").Tables(0).Rows.Count)
+                        Assert.Equal(box, bulk.GetBoxWithoutPolicy("S15A").Tables(0).Rows(0)(0).ToString())
+                        bulk.InsertAWB("AWB15", today, "Fast Cargo", box)
+                        Assert.Equal(0, bulk.GetBoxWithoutPolicy("S15A").Tables(0).Rows.Count)
+                        Dim serials = bulk.GetAWB("S15A").Tables(0).Select("policyNo = 'AWB15'")
+                        Assert.Equal(2, serials.Length)
+                        Assert.Equal("Store S15B", serials(0)("loc_name"))
+                        Dim report = bulk.GetAWBForReports("S15A").Tables(0).Select("policyNo = 'AWB15'")
+                        Assert.Equal(2, report.Length)
+                        Assert.Equal("fragile", report(0)("notes"))
+                        Assert.Equal(1, bulk.GetPolicyBoxNo("S15A").Tables(0).Select("policyNo = 'AWB15'").Length)
+                    End Sub)
+    End Sub
+
+End Class
