@@ -113,6 +113,8 @@ Partial Public Class TSqlSession
                 For Each db In d.Databases
                     RunDdl("DROP DATABASE " & If(d.IsIfExists, "IF EXISTS ", "") & Translator.Q(db.Value) & " WITH (FORCE)")
                 Next
+                ' the pooled connections to a dropped database are dead: later logins must not get them
+                NpgsqlConnection.ClearAllPools()
             Case TypeOf s Is CreateSchemaStatement, TypeOf s Is GrantStatement, TypeOf s Is RevokeStatement, TypeOf s Is DenyStatement,
                  TypeOf s Is CreateStatisticsStatement, TypeOf s Is UpdateStatisticsStatement, TypeOf s Is CheckpointStatement
                 ' nothing to do here
