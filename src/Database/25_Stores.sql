@@ -66,13 +66,15 @@ BEGIN
 END
 GO
 
--- 1 when a category is in the quoted list @catCode, or the list is empty
+-- 1 when a category is in the quoted list @catCode, is the one code it gives, or the list is empty (or All)
 CREATE FUNCTION dbo.fn_str_cat_allowed(@cat varchar(20), @catCode varchar(max))
 RETURNS int
 AS
 BEGIN
-    IF ISNULL(@catCode, '') = '' OR @catCode = ''''''
+    IF ISNULL(@catCode, '') = '' OR @catCode = '''''' OR @catCode = 'All'
         RETURN 1
+    IF CHARINDEX('''', @catCode) = 0
+        RETURN CASE WHEN @catCode = @cat THEN 1 ELSE 0 END
     IF CHARINDEX('''' + @cat + '''', @catCode) > 0
         RETURN 1
     RETURN 0
@@ -1430,4 +1432,293 @@ AS
         INSERT INTO tbl_str_box_det (trfNo, boxno, notes, trn_dt) VALUES (dbo.fn_str_list_item(@trf, @i), @idBox, @notes, CONVERT(datetime, @trn_dt))
         SET @i = @i + 1
     END
+GO
+
+-- Adjustment inquiry: adjustments matching every criterion given (blank = any; dates yyyy-MM-dd)
+CREATE PROCEDURE spr_adj_inq_search
+    @strAdjustmentNo varchar(30), @strAdjType varchar(20), @strDateFrom varchar(10), @strDateTo varchar(10),
+    @strMobileSlno varchar(30), @strStockCode varchar(35), @strModelCode varchar(20), @strLocation varchar(20)
+AS
+    SELECT h.adj_no, h.trn_dt, h.adj_type, h.cat_code, h.loc_code, l.loc_name, h.remarks, h.created_by
+    FROM tbl_str_adjustment_hdr h LEFT OUTER JOIN tbl_mst_location l ON l.loc_code = h.loc_code
+    WHERE (ISNULL(@strAdjustmentNo, '') = '' OR h.adj_no = @strAdjustmentNo)
+      AND (ISNULL(@strAdjType, '') = '' OR h.adj_type = @strAdjType)
+      AND (ISNULL(@strLocation, '') = '' OR h.loc_code = @strLocation)
+      AND h.trn_dt >= CONVERT(datetime, @strDateFrom, 120) AND h.trn_dt < DATEADD(dd, 1, CONVERT(datetime, @strDateTo, 120))
+      AND EXISTS (SELECT * FROM tbl_str_adjustment_det d WHERE d.adj_no = h.adj_no
+                  AND (ISNULL(@strMobileSlno, '') = '' OR d.mobile_slno = @strMobileSlno)
+                  AND (ISNULL(@strStockCode, '') = '' OR d.stk_code = @strStockCode)
+                  AND (ISNULL(@strModelCode, '') = '' OR d.model_code = @strModelCode))
+    ORDER BY h.adj_no
+GO
+
+-- Header of an adjustment of a location; @recCount is 0 when there is none
+CREATE PROCEDURE spr_Get_adj_hdr_details
+    @strAdjustmentNo varchar(30), @strLocation varchar(20),
+    @recCount bigint OUTPUT, @cat_code varchar(2) OUTPUT, @trn_dt varchar(10) OUTPUT, @strRemarks varchar(250) OUTPUT,
+    @strAdjType char(1) OUTPUT
+AS
+    SELECT @recCount = COUNT(*) FROM tbl_str_adjustment_hdr WHERE adj_no = @strAdjustmentNo AND loc_code = @strLocation
+    SELECT @cat_code = cat_code, @trn_dt = CONVERT(varchar(10), trn_dt, 103), @strRemarks = remarks, @strAdjType = adj_type
+    FROM tbl_str_adjustment_hdr WHERE adj_no = @strAdjustmentNo AND loc_code = @strLocation
+GO
+
+-- Header of an adjustment for printing
+CREATE PROCEDURE spr_adj_hdr_details
+    @strAdjustmentNo varchar(30),
+    @recCount bigint OUTPUT, @cat_code varchar(2) OUTPUT, @trn_dt varchar(10) OUTPUT, @strRemarks varchar(250) OUTPUT,
+    @strAdjType char(1) OUTPUT, @strCreatedBy char(15) OUTPUT, @strLocCode char(50) OUTPUT
+AS
+    SELECT @recCount = COUNT(*) FROM tbl_str_adjustment_hdr WHERE adj_no = @strAdjustmentNo
+    SELECT @cat_code = cat_code, @trn_dt = CONVERT(varchar(10), trn_dt, 103), @strRemarks = remarks, @strAdjType = adj_type,
+           @strCreatedBy = created_by, @strLocCode = loc_code
+    FROM tbl_str_adjustment_hdr WHERE adj_no = @strAdjustmentNo
+GO
+
+-- Lines of an adjustment of a location (of one category unless blank)
+CREATE PROCEDURE spr_Get_adj_no_details
+    @strAdjustmentNo varchar(30), @strLocation varchar(20), @cat_code varchar(20)
+AS
+    SELECT d.mobile_slno, d.stk_code, s.stk_desc, d.model_code, d.cat_code, d.qty
+    FROM tbl_str_adjustment_det d LEFT OUTER JOIN tbl_mst_stock s ON s.stk_code = d.stk_code
+    WHERE d.adj_no = @strAdjustmentNo AND d.loc_code = @strLocation AND (ISNULL(@cat_code, '') = '' OR d.cat_code = @cat_code)
+    ORDER BY d.stk_code, d.mobile_slno
+GO
+
+-- Showroom requisitions: stock codes that cannot be asked for (unknown or inactive)
+CREATE PROCEDURE spr_Validate_req_receipt_data
+    @strStockCodes varchar(max),
+    @strStockCodesResult varchar(6000) OUTPUT
+AS
+    EXEC spr_Validate_acc_receipt_data @strStockCodes, '', @strStockCodesResult OUTPUT
+GO
+
+-- The same by serial: serials that are not known
+CREATE PROCEDURE spr_Validate_req_receipt_data_by_sl
+    @strStockCodes varchar(max),
+    @strStockCodesResult varchar(6000) OUTPUT
+AS
+    DECLARE @i int
+    DECLARE @n int
+    SET @strStockCodesResult = ''
+    SET @n = dbo.fn_str_list_count(@strStockCodes)
+    SET @i = 1
+    WHILE @i <= @n
+    BEGIN
+        IF NOT EXISTS (SELECT * FROM tbl_gen_warranty WHERE mobile_slno = dbo.fn_str_list_item(@strStockCodes, @i))
+            SET @strStockCodesResult = @strStockCodesResult + CASE WHEN @strStockCodesResult = '' THEN '' ELSE ',' END + dbo.fn_str_list_item(@strStockCodes, @i)
+        SET @i = @i + 1
+    END
+GO
+
+-- Preview of requisition lines: stock codes, quantities and the remark of each line
+CREATE PROCEDURE spr_Get_req_receipt_data
+    @strStockCodes varchar(max), @strQtys varchar(max), @strRmks varchar(max)
+AS
+    DECLARE @i int
+    DECLARE @n int
+    DECLARE @lines TABLE (line_no int, stk_code varchar(35), qty int, remarks varchar(500))
+    SET @n = dbo.fn_str_list_count(@strStockCodes)
+    SET @i = 1
+    WHILE @i <= @n
+    BEGIN
+        INSERT INTO @lines (line_no, stk_code, qty, remarks)
+        VALUES (@i, dbo.fn_str_list_item(@strStockCodes, @i), CONVERT(int, dbo.fn_str_list_item(@strQtys, @i)), dbo.fn_str_list_item(@strRmks, @i))
+        SET @i = @i + 1
+    END
+    SELECT l.stk_code, s.stk_desc, l.qty, l.remarks
+    FROM @lines l INNER JOIN tbl_mst_stock s ON s.stk_code = l.stk_code
+    ORDER BY l.line_no
+GO
+
+-- Preview by serial: the serials, their stock and where they go
+CREATE PROCEDURE spr_Get_req_receipt_dataBySl
+    @strmlsn varchar(max), @strtoLoc varchar(20), @strRmks varchar(500)
+AS
+    SELECT w.mobile_slno, w.stk_code, s.stk_desc, w.loc_code AS from_loc_code, @strtoLoc AS to_loc_code, @strRmks AS remarks
+    FROM tbl_gen_warranty w INNER JOIN tbl_mst_stock s ON s.stk_code = w.stk_code
+    WHERE CHARINDEX(',' + w.mobile_slno + ',', ',' + REPLACE(@strmlsn, ' ', '') + ',') > 0
+    ORDER BY w.mobile_slno
+GO
+
+-- A showroom's requisition to a store: one row of tbl_gen_requisition per line, numbered RQ;
+-- no number when a stock code is unknown
+CREATE PROCEDURE spr_Generate_req_receipt_by_sl
+    @strStockCodes varchar(max), @strQtys varchar(max), @strRemarks varchar(max), @shwLocCode varchar(20),
+    @strUserCode varchar(20), @str_loc_code varchar(20), @strSessionUser varchar(20),
+    @strReceiptNo varchar(10) OUTPUT
+AS
+    DECLARE @bad varchar(6000)
+    DECLARE @i int
+    DECLARE @n int
+    SET @strReceiptNo = ''
+    EXEC spr_Validate_acc_receipt_data @strStockCodes, '', @bad OUTPUT
+    IF @bad <> '' OR dbo.fn_str_list_count(@strStockCodes) = 0
+        RETURN
+    EXEC spr_str_next_no 'RQ', @strReceiptNo OUTPUT
+    SET @n = dbo.fn_str_list_count(@strStockCodes)
+    SET @i = 1
+    WHILE @i <= @n
+    BEGIN
+        INSERT INTO tbl_gen_requisition (req_no, qty, req_remarks, str_remarks, stk_code, trn_dt, str_loc_code, loc_code)
+        VALUES (@strReceiptNo, CONVERT(int, dbo.fn_str_list_item(@strQtys, @i)), dbo.fn_str_list_item(@strRemarks, @i), '',
+                dbo.fn_str_list_item(@strStockCodes, @i), getdate(), @str_loc_code, @shwLocCode)
+        SET @i = @i + 1
+    END
+GO
+
+-- Stock pick list of the categories a user type may use
+CREATE PROCEDURE spr_get_stockList02
+    @category varchar(4000)
+AS
+    SELECT stk_code, stk_desc, model_code, cat_code FROM tbl_mst_stock
+    WHERE active = 'Y' AND dbo.fn_str_cat_allowed(cat_code, @category) = 1
+    ORDER BY stk_code
+GO
+
+-- Transfer lines of a period (dates inclusive) for a location (blank or All = any): @trfType I issued
+-- from it, R received at it, anything else both; @catCode one category, a quoted list, blank or All
+CREATE PROCEDURE spr_str_Transaction_Report
+    @dateFrom datetime, @dateTo datetime, @locCode varchar(20), @catCode varchar(4000), @trfType varchar(10),
+    @Brand varchar(20) = '', @showrooms int = 0
+AS
+    SELECT h.trf_no, h.trn_dt, h.yearly_sn, d.from_loc_code, lf.loc_name AS from_loc_name, d.to_loc_code, lt.loc_name AS to_loc_name,
+           d.stk_code, s.stk_desc, s.model_code, s.cat_code, d.mobile_slno, d.mobile_type, d.qty
+    FROM tbl_str_transfer_hdr h
+    INNER JOIN tbl_str_transfer_det d ON d.trf_no = h.trf_no
+    INNER JOIN tbl_mst_stock s ON s.stk_code = d.stk_code
+    LEFT OUTER JOIN tbl_mst_model m ON m.model_code = s.model_code
+    LEFT OUTER JOIN tbl_mst_location lf ON lf.loc_code = d.from_loc_code
+    LEFT OUTER JOIN tbl_mst_location lt ON lt.loc_code = d.to_loc_code
+    WHERE h.trn_dt >= @dateFrom AND h.trn_dt < DATEADD(dd, 1, @dateTo)
+      AND (ISNULL(@locCode, '') IN ('', 'All')
+           OR (@trfType = 'I' AND d.from_loc_code = @locCode)
+           OR (@trfType = 'R' AND d.to_loc_code = @locCode)
+           OR (ISNULL(@trfType, '') NOT IN ('I', 'R') AND (d.from_loc_code = @locCode OR d.to_loc_code = @locCode)))
+      AND dbo.fn_str_cat_allowed(s.cat_code, @catCode) = 1
+      AND (ISNULL(@Brand, '') IN ('', 'All') OR m.brand_code = @Brand)
+      AND (@showrooms = 0 OR lt.loc_type = 'S' OR lf.loc_type = 'S')
+    ORDER BY h.trf_no, d.line_no
+GO
+
+CREATE PROCEDURE spr_str_Transaction_Report_new
+    @dateFrom datetime, @dateTo datetime, @locCode varchar(20), @catCode varchar(4000), @trfType varchar(10), @Brand varchar(20)
+AS
+    EXEC spr_str_Transaction_Report @dateFrom, @dateTo, @locCode, @catCode, @trfType, @Brand, 0
+GO
+
+-- The same for transfers to or from showrooms (loc_type S)
+CREATE PROCEDURE spr_str_Transaction_Report_showrooms
+    @dateFrom datetime, @dateTo datetime, @locCode varchar(20), @catCode varchar(4000), @trfType varchar(10)
+AS
+    EXEC spr_str_Transaction_Report @dateFrom, @dateTo, @locCode, @catCode, @trfType, '', 1
+GO
+
+-- Totals per stock code of the transfer lines of spr_str_Transaction_Report
+CREATE PROCEDURE spr_str_Total_Report
+    @dateFrom datetime, @dateTo datetime, @locCode varchar(20), @catCode varchar(4000), @trfType varchar(10)
+AS
+    SELECT d.stk_code, s.stk_desc, s.cat_code, SUM(d.qty) AS qty
+    FROM tbl_str_transfer_hdr h
+    INNER JOIN tbl_str_transfer_det d ON d.trf_no = h.trf_no
+    INNER JOIN tbl_mst_stock s ON s.stk_code = d.stk_code
+    WHERE h.trn_dt >= @dateFrom AND h.trn_dt < DATEADD(dd, 1, @dateTo)
+      AND (ISNULL(@locCode, '') IN ('', 'All')
+           OR (@trfType = 'I' AND d.from_loc_code = @locCode)
+           OR (@trfType = 'R' AND d.to_loc_code = @locCode)
+           OR (ISNULL(@trfType, '') NOT IN ('I', 'R') AND (d.from_loc_code = @locCode OR d.to_loc_code = @locCode)))
+      AND dbo.fn_str_cat_allowed(s.cat_code, @catCode) = 1
+    GROUP BY d.stk_code, s.stk_desc, s.cat_code
+    ORDER BY d.stk_code
+GO
+
+-- Transfer lines of a yearly serial of a year
+CREATE PROCEDURE spr_str_Transaction_Sn_Wise_Report
+    @year varchar(4), @yearly_sn varchar(20), @locCode varchar(20), @catCode varchar(4000), @trfType varchar(10)
+AS
+    SELECT h.trf_no, h.trn_dt, h.yearly_sn, d.from_loc_code, d.to_loc_code, d.stk_code, s.stk_desc, s.cat_code, d.mobile_slno, d.qty
+    FROM tbl_str_transfer_hdr h
+    INNER JOIN tbl_str_transfer_det d ON d.trf_no = h.trf_no
+    INNER JOIN tbl_mst_stock s ON s.stk_code = d.stk_code
+    WHERE h.yearly_sn = @yearly_sn AND YEAR(h.trn_dt) = CONVERT(int, @year)
+      AND (ISNULL(@locCode, '') IN ('', 'All')
+           OR (@trfType = 'I' AND d.from_loc_code = @locCode)
+           OR (@trfType = 'R' AND d.to_loc_code = @locCode)
+           OR (ISNULL(@trfType, '') NOT IN ('I', 'R') AND (d.from_loc_code = @locCode OR d.to_loc_code = @locCode)))
+      AND dbo.fn_str_cat_allowed(s.cat_code, @catCode) = 1
+    ORDER BY h.trf_no, d.line_no
+GO
+
+-- Transfer lines of a model (one stock code of it unless All)
+CREATE PROCEDURE spr_str_rep_model_transfer
+    @dateFrom datetime, @dateTo datetime, @modelCode varchar(20), @locCode varchar(20), @trfType varchar(10),
+    @catCode varchar(4000), @stkCode varchar(35)
+AS
+    SELECT h.trf_no, h.trn_dt, d.from_loc_code, d.to_loc_code, d.stk_code, s.stk_desc, d.mobile_slno, d.qty
+    FROM tbl_str_transfer_hdr h
+    INNER JOIN tbl_str_transfer_det d ON d.trf_no = h.trf_no
+    INNER JOIN tbl_mst_stock s ON s.stk_code = d.stk_code
+    WHERE h.trn_dt >= @dateFrom AND h.trn_dt < DATEADD(dd, 1, @dateTo)
+      AND s.model_code = @modelCode AND (ISNULL(@stkCode, 'All') = 'All' OR d.stk_code = @stkCode)
+      AND (ISNULL(@locCode, '') IN ('', 'All')
+           OR (@trfType = 'I' AND d.from_loc_code = @locCode)
+           OR (@trfType = 'R' AND d.to_loc_code = @locCode)
+           OR (ISNULL(@trfType, '') NOT IN ('I', 'R') AND (d.from_loc_code = @locCode OR d.to_loc_code = @locCode)))
+      AND dbo.fn_str_cat_allowed(s.cat_code, @catCode) = 1
+    ORDER BY h.trf_no, d.line_no
+GO
+
+-- Receipt lines of a period (dates inclusive) at a location (blank or All = any)
+CREATE PROCEDURE spr_str_Receipt_Report
+    @dateFrom datetime, @dateTo datetime, @locCode varchar(20), @catCode varchar(4000)
+AS
+    SELECT h.rec_no, h.trn_dt, h.loc_code, d.stk_code, s.stk_desc, s.cat_code, d.mobile_slno, d.qty
+    FROM tbl_str_receipt_hdr h
+    INNER JOIN tbl_str_receipt_det d ON d.rec_no = h.rec_no
+    INNER JOIN tbl_mst_stock s ON s.stk_code = d.stk_code
+    WHERE h.trn_dt >= @dateFrom AND h.trn_dt < DATEADD(dd, 1, @dateTo)
+      AND (ISNULL(@locCode, '') IN ('', 'All') OR h.loc_code = @locCode)
+      AND dbo.fn_str_cat_allowed(s.cat_code, @catCode) = 1
+    ORDER BY h.rec_no, d.line_no
+GO
+
+-- Quantities received per location and stock code on a day (yyyy.MM.dd)
+CREATE PROCEDURE spr_str_stock_rec
+    @fromDate varchar(10)
+AS
+    SELECT h.loc_code, d.stk_code, s.stk_desc, SUM(d.qty) AS qty
+    FROM tbl_str_receipt_hdr h
+    INNER JOIN tbl_str_receipt_det d ON d.rec_no = h.rec_no
+    INNER JOIN tbl_mst_stock s ON s.stk_code = d.stk_code
+    WHERE CONVERT(varchar(10), h.trn_dt, 102) = @fromDate
+    GROUP BY h.loc_code, d.stk_code, s.stk_desc
+    ORDER BY h.loc_code, d.stk_code
+GO
+
+-- Stock on hand of the main stores (active locations of loc_type G)
+CREATE PROCEDURE spr_str_main_stock
+AS
+    SELECT l.loc_code, l.loc_name, h.stk_code, s.stk_desc, h.mobile_type, h.qty
+    FROM tbl_gen_stock_on_hand h
+    INNER JOIN tbl_mst_location l ON l.loc_code = h.loc_code
+    INNER JOIN tbl_mst_stock s ON s.stk_code = h.stk_code
+    WHERE l.loc_type = 'G' AND l.active = 'Y' AND h.qty <> 0
+    ORDER BY l.loc_code, h.stk_code
+GO
+
+-- Transfer note for printing: header values on every line
+CREATE PROCEDURE spr_str_Print_page
+    @traNo varchar(30)
+AS
+    SELECT h.trf_no, h.trn_dt, h.yearly_sn, h.remarks, h.drv_code, dr.drv_name, h.issue_loc_code, li.loc_name AS issue_loc_name,
+           h.receive_loc_code, lr.loc_name AS receive_loc_name, h.user_code,
+           d.line_no, d.stk_code, s.stk_desc, d.mobile_slno, d.mobile_type, d.qty
+    FROM tbl_str_transfer_hdr h
+    INNER JOIN tbl_str_transfer_det d ON d.trf_no = h.trf_no
+    LEFT OUTER JOIN tbl_mst_stock s ON s.stk_code = d.stk_code
+    LEFT OUTER JOIN tbl_mst_driver dr ON dr.drv_code = h.drv_code
+    LEFT OUTER JOIN tbl_mst_location li ON li.loc_code = h.issue_loc_code
+    LEFT OUTER JOIN tbl_mst_location lr ON lr.loc_code = h.receive_loc_code
+    WHERE h.trf_no = @traNo
+    ORDER BY d.line_no
 GO

@@ -564,3 +564,129 @@ Public Class StoresShippingTests
     End Sub
 
 End Class
+
+Public Class StoresAdjustmentInquiryTests
+
+    <Fact>
+    Public Sub FindsAndPrintsAnAdjustment()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("Q16A") : StoresData.Stock("Q16PH", "01", "Q16M") : StoresData.Stock("Q16AC", "03")
+                        StoresData.Receive("Q16A", "Q16S1", "Q16PH", "Q16AC", "5")
+                        Dim no As String = New clsStoreAcc_Trn().GenerateAdjustmentNo("U1", "R", "Q16S1", "", "Q16AC", "2", "O", "count", "Q16A", "U1").strAdjNo
+                        Dim inquiry As New clsStrAdjInquiryHandler
+                        Dim today As String = Date.Today.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
+                        Dim found = inquiry.GetAdjInqSrhResult("U1", "R", "", "O", today, today, "Q16S1", "", "", "Q16A").Tables(0)
+                        Assert.Equal(1, found.Rows.Count)
+                        Assert.Equal(no, found.Rows(0)("adj_no"))
+                        Assert.Equal(0, inquiry.GetAdjInqSrhResult("U1", "R", "", "I", today, today, "Q16S1", "", "", "Q16A").Tables(0).Rows.Count)
+                        Dim hdr = inquiry.GetAdjHdrDetail(no, "Q16A")
+                        Assert.Equal(1, hdr.intRecordCount)
+                        Assert.Equal("count", hdr.strRemarks)
+                        Assert.Equal("O"c, hdr.strAdjType)
+                        Assert.Equal(Date.Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), hdr.strTrnDate)
+                        Assert.Equal(0, inquiry.GetAdjHdrDetail(no, "ZZZ").intRecordCount)
+                        Dim print = inquiry.GetAdjHdrPrint(no)
+                        Assert.Equal("U1", print.strCreatedBy.Trim())
+                        Assert.Equal("Q16A", print.strLocCode.Trim())
+                        Dim lines As New List(Of String)
+                        Using reader = inquiry.GetAdjNoDetails(no, "Q16A", "")
+                            While reader.Read() : lines.Add(reader("stk_code").ToString() & ":" & reader("qty").ToString()) : End While
+                        End Using
+                        Assert.Equal(New String() {"Q16AC:-2", "Q16PH:-1"}, lines.ToArray())
+                        lines.Clear()
+                        Using reader = inquiry.GetAdjNoDetailsPrint(no)
+                            While reader.Read() : lines.Add(reader("mobile_slno").ToString() & ":" & reader("descp").ToString()) : End While
+                        End Using
+                        Assert.Contains("Q16S1:Q16PH item", lines)
+                        Using reader = inquiry.GetLocationReader()
+                            Assert.True(reader.Read())
+                        End Using
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresRequisitionTests
+
+    <Fact>
+    Public Sub ChecksPreviewsAndMakesARequisition()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("Q17S") : StoresData.Location("Q17G") : StoresData.Stock("Q17AC", "03") : StoresData.Stock("Q17PH", "01")
+                        StoresData.Receive("Q17G", "Q17S1", "Q17PH")
+                        Dim req As New clsShowroomCreate_Trn
+                        Assert.Equal("Q17XX", req.ValidateReqReceiptData("Q17AC,Q17XX"))
+                        Assert.Equal("Q17XX", req.ValidateReqReceiptDataBySL("Q17S1,Q17XX"))
+                        Using reader = req.GetRequestValidateData("Q17AC,Q17PH", "3,1", "urgent,")
+                            Assert.True(reader.Read())
+                            Assert.Equal("urgent", reader("remarks"))
+                            Assert.Equal(3, CInt(reader("qty")))
+                        End Using
+                        Using reader = req.GetRequestValidateDataBySl("Q17S1", "Q17S", "for display")
+                            Assert.True(reader.Read())
+                            Assert.Equal("Q17G", reader("from_loc_code"))
+                        End Using
+                        Dim no As String = req.GenerateReqReceiptNo("Q17AC,Q17PH", "3,1", "urgent,", "Q17S", "U1", "Q17G", "U1")
+                        Assert.StartsWith("RQ", no)
+                        Dim today As String = Date.Today.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
+                        Dim rows = New clsShwReqStatus().listData(today, "Q17S", "Q17G").Tables(0).Select("", "stk_code")
+                        Assert.Equal(2, rows.Length)
+                        Assert.Equal(3, CInt(rows(0)("qty")))
+                        Assert.Equal("", req.GenerateReqReceiptNo("Q17XX", "1", "", "Q17S", "U1", "Q17G", "U1"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresRequisitionStatusTests
+
+    <Fact>
+    Public Sub ListsTheStockOfTheUserTypeCategories()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Stock("Q18AC", "Q3") : StoresData.Stock("Q18PH", "Q1")
+                        SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, "insert into tbl_umt_usertype_category (user_type, cat_code) values ('UT18', 'Q3')")
+                        Dim codes = New clsShwReqStatus().getStkList("U1", "R", "", "UT18").Tables(0).Select("stk_code like 'Q18%'")
+                        Assert.Equal(1, codes.Length)
+                        Assert.Equal("Q18AC", codes(0)("stk_code"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresReportTests
+
+    <Fact>
+    Public Sub ReportsTransfersReceiptsAndStock()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        StoresData.Location("Q19A") : StoresData.Location("Q19B") : StoresData.Stock("Q19PH", "Q9P", "Q19M") : StoresData.Stock("Q19AC", "Q9A")
+                        Dim categories As New clsCategoryMasterHandler
+                        categories.InsertData("Q9P", "Phones", "U1") : categories.InsertData("Q9A", "Accessories", "U1")
+                        StoresData.Receive("Q19A", "Q19S1,Q19S2", "Q19PH", "Q19AC", "4")
+                        Dim no As String = New clsStoreAcc_Trn().GenerateTransferNo("U1", "R", "Q19S1,Q19S2", "SL,SL", "Q19AC", "3", "Q19Y", "", "", "Q19A", "Q19B", "Q19A", "U1", "UT0").strTransferNo
+                        Dim today As Date = Date.Today
+                        Assert.Equal(3, clsStoreReportsHandler.transferReport("U1", "R", today, today, "Q19A", "", "I").Tables(0).Rows.Count)
+                        Assert.Equal(0, clsStoreReportsHandler.transferReport("U1", "R", today, today, "Q19A", "", "R").Tables(0).Rows.Count)
+                        Assert.Equal(1, clsStoreReportsHandler.transferReport("U1", "R", today, today, "Q19B", "Q9A", "R").Tables(0).Rows.Count)
+                        Assert.Equal(2, clsStoreReportsHandler.transferReportNew("U1", "R", today, today, "Q19B", "'Q9P'", "R", "All").Tables(0).Rows.Count)
+                        Assert.Equal(0, clsStoreReportsHandler.transferReportShowrooms("U1", "R", today, today, "Q19B", "", "R").Tables(0).Rows.Count)
+                        Dim totals = clsStoreReportsHandler.TotaltransferReport(today, today, "Q19B", "", "R").Tables(0).Select("", "stk_code")
+                        Assert.Equal(3, CInt(totals(0)("qty")))
+                        Assert.Equal(2, CInt(totals(1)("qty")))
+                        Assert.Equal(3, clsStoreReportsHandler.transferReportSnWise("U1", "R", CStr(today.Year), "Q19Y", "Q19A", "", "I").Tables(0).Rows.Count)
+                        SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, "insert into tbl_umt_usertype_category (user_type, cat_code) values ('UT19', 'Q9P')")
+                        Dim byModel = CType(clsStoreReportsHandler.modelTransferReport("U1", "R", "Q19M", "All", "Q19A", "I", today, today, "UT19"), DataSet)
+                        Assert.Equal(2, byModel.Tables(0).Rows.Count)
+                        Assert.Equal(3, clsStoreReportsHandler.receiptReport("U1", "R", today, today, "Q19A", "").Tables(0).Rows.Count)
+                        Assert.Equal(4, CInt(clsStoreReportsHandler.receivedStocksReport(today).Tables(0).Select("loc_code = 'Q19A' and stk_code = 'Q19AC'")(0)("qty")))
+                        Assert.Equal(2, clsStoreReportsHandler.newStocksReport(today).Tables(0).Select("stk_code like 'Q19%'").Length)
+                        Assert.Equal(1, CInt(clsStoreReportsHandler.mainStoresStocks().Tables(0).Select("loc_code = 'Q19A' and stk_code = 'Q19AC'")(0)("qty")))
+                        Dim print = clsStoreReportsHandler.printOutput(no).Tables(0)
+                        Assert.Equal(3, print.Rows.Count)
+                        Assert.Equal("Store Q19B", print.Rows(0)("receive_loc_name"))
+                    End Sub)
+    End Sub
+
+End Class
