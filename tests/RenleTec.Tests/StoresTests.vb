@@ -690,3 +690,85 @@ Public Class StoresReportTests
     End Sub
 
 End Class
+
+Public Class StoresTransactionExportTests
+
+    <Fact>
+    Public Sub ListsTheTransactionsOfADay()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        For Each row As String() In New String()() {New String() {"X20A", "2026-03-03"}, New String() {"X20B", "2026-03-03"}, New String() {"X20C", "2026-04-03"}}
+                            SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, _
+                                "insert into tbl_fcc_export_trn_hdr (trn_no, trn_dt, custm_code, ware_code, cost_center) values (@no, @dt, 7, 'W1', 'CC1')", _
+                                New SqlParameter("@no", row(0)), New SqlParameter("@dt", Date.Parse(row(1), Globalization.CultureInfo.InvariantCulture)))
+                            SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, _
+                                "insert into tbl_fcc_export_trn_det (trn_no, line_no, stk_code, qty, net_value) values (@no, 1, 'X20STK', 2, 10)", New SqlParameter("@no", row(0)))
+                        Next
+                        Dim export As New clsExportTransactionHandler
+                        For Each hdr In New DataSet() {export.listDataTrnHdr(#3/3/2026#, #3/3/2026#), export.listDataTrnHdr2008(#3/3/2026#, #3/3/2026#)}
+                            Assert.Equal(New String() {"X20A", "X20B"}, hdr.Tables(0).Select("trn_no like 'X20%'", "trn_no").Select(Function(r) r("trn_no").ToString()).ToArray())
+                        Next
+                        For Each det In New DataSet() {export.listDataTrnDet(#3/3/2026#, #3/3/2026#), export.listDataTrnDet2008(#3/3/2026#, #3/3/2026#)}
+                            Dim rows = det.Tables(0).Select("stk_code = 'X20STK'")
+                            Assert.Equal(2, rows.Length)
+                            Assert.Equal("W1", rows(0)("ware_code"))
+                        Next
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresTransferExportTests
+
+    <Fact>
+    Public Sub ListsTheTransfersOfADay()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        For Each dt As Date In New Date() {#5/5/2026#, #5/5/2026 3:00:00 PM#, #6/5/2026#}
+                            SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, _
+                                "insert into tbl_fcc_export_transfer (trn_dt, stk_code, loc_code_from, loc_code_to, qty) values (@dt, 'X21STK', 'X21A', 'X21B', 1)", _
+                                New SqlParameter("@dt", dt))
+                        Next
+                        Dim rows = New clsExportTransferHandler().listData(#5/5/2026#, #5/5/2026#).Tables(0).Select("stk_code = 'X21STK'")
+                        Assert.Equal(2, rows.Length)
+                        Assert.Equal("X21B", rows(0)("loc_code_to"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class StoresServiceInvoiceExportTests
+
+    <Fact>
+    Public Sub ListsTheServiceInvoicesOfAWorkshop()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim run = Sub(sql As String) SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, sql)
+                        run("insert into tbl_sahli_store (loc_code, sahli_store_code) values ('W22', 'ST22')")
+                        run("insert into tbl_sahli_customer (loc_code, sahli_customer_code) values ('S22', 'CU22')")
+                        run("insert into tbl_sahli_account (shw_code, wksp_code, sahli_account_code, service_project_code) values ('S22', 'W22', 'AC22', 'PR22')")
+                        For Each no As String In New String() {"O22A", "O22B"}
+                            SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, _
+                                "insert into tbl_ser_order (ord_no, wksp_code, loc_code, loc_code_deliv) values (@no, 'W22', 'S22', 'S22')", New SqlParameter("@no", no))
+                            SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, _
+                                "insert into tbl_ser_invoice_hdr (inv_no, ord_no, trn_dt, loc_code, cash, labour_charge) values (@inv, @no, @dt, 'S22', 5, 3)", _
+                                New SqlParameter("@inv", "I" & no), New SqlParameter("@no", no), New SqlParameter("@dt", #7/7/2026#))
+                            SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, _
+                                "insert into tbl_ser_invoice_det (inv_no, line_no, stk_code, qty, price, chargeable) values (@inv, 1, 'SP22', 1, 2.5, 'Y')", _
+                                New SqlParameter("@inv", "I" & no))
+                        Next
+                        Dim integration As New clsIntegration
+                        For Each ds In New DataSet() {integration.GetServiceInvoicesToSahli(#7/1/2026#, #7/31/2026#, "W22"), integration.GetServiceInvoicesToSahli2008(#7/1/2026#, #7/31/2026#, "W22")}
+                            Dim rows = ds.Tables(0).Select("", "inv_no")
+                            Assert.Equal(2, rows.Length)
+                            Assert.Equal("IO22A", rows(0)("inv_no"))
+                            Assert.Equal("ST22", rows(0)("sahli_store_code"))
+                            Assert.Equal("AC22", rows(0)("sahli_account_code"))
+                            Assert.Equal("CU22", rows(0)("sahli_customer_code"))
+                            Assert.Equal("SP22", rows(1)("stk_code"))
+                        Next
+                        Assert.Equal(0, integration.GetServiceInvoicesToSahli(#8/1/2026#, #8/31/2026#, "W22").Tables(0).Rows.Count)
+                    End Sub)
+    End Sub
+
+End Class
