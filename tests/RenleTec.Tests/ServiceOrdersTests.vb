@@ -1,0 +1,148 @@
+Imports System.Data.SqlClient
+
+''' <summary>
+''' Rows the service-order jobs read that no job of theirs writes (customers, locations, users,
+''' drivers, groups, stock), parameterised inserts; and an order booked through the showroom's own
+''' booking job, as the booking page fills it.
+''' </summary>
+Friend Module ServiceOrderRows
+
+    Function Connection() As String
+        Return System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString())
+    End Function
+
+    Sub Insert(ByVal table As String, ByVal columns As String, ByVal ParamArray values() As Object)
+        Dim names As New List(Of String)
+        Dim parameters As New List(Of SqlParameter)
+        For i As Integer = 0 To values.Length - 1
+            names.Add("@p" & i)
+            parameters.Add(New SqlParameter("@p" & i, values(i)))
+        Next
+        SqlHelper.ExecuteNonQuery(Connection(), CommandType.Text, _
+            "insert into " & table & " (" & columns & ") values (" & String.Join(",", names) & ")", parameters.ToArray())
+    End Sub
+
+    ''' <summary>A value read back with a parameterised query.</summary>
+    Function Value(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Dim parameters As New List(Of SqlParameter)
+        For i As Integer = 0 To values.Length - 1
+            parameters.Add(New SqlParameter("@p" & i, values(i)))
+        Next
+        Return SqlHelper.ExecuteScalar(Connection(), CommandType.Text, sql, parameters.ToArray())
+    End Function
+
+    Sub Location(ByVal code As String, ByVal name As String, Optional ByVal level As Integer = 1)
+        Insert("tbl_mst_location", "loc_code,loc_name,loc_type,wksp_level", code, name, code.Substring(0, 1), level)
+    End Sub
+
+    Sub User(ByVal code As String, ByVal loc As String, ByVal type As String)
+        Insert("tbl_mst_user", "user_code,user_name,loc_code,user_type,active", code, "Name " & code, loc, type, "Y")
+    End Sub
+
+    ''' <summary>Books an order through InsertData and brings it to the status given.</summary>
+    Function Book(ByVal shw As String, ByVal wksp As String, ByVal serial As String, ByVal custm As Integer, _
+                  Optional ByVal status As Integer = 1, Optional ByVal tech As String = "") As String
+        If CInt(Value("select count(*) from tbl_mst_customer where custm_code = @p0", custm)) = 0 Then
+            Insert("tbl_mst_customer", "custm_code,custm_name,phone1,phone2", custm, "Customer " & custm, "555" & custm, "")
+        End If
+        Dim order As New clsSerOrder
+        For Each p As Reflection.PropertyInfo In GetType(clsSerOrder).GetProperties()
+            If p.PropertyType Is GetType(String) AndAlso p.CanWrite Then p.SetValue(order, "", Nothing)
+        Next
+        order.custm_code = custm
+        order.billing_type = "W"
+        order.stk_code = "STK" & serial
+        order.mobile_slno = serial
+        order.model_code = "MD1"
+        order.estimate = "0"
+        order.rpt_problem = "No power"
+        order.loc_code_deliv = shw
+        order.wksp_code = wksp
+        order.atchmt = "N"
+        order.tech_code = tech
+        order.status = 1
+        order.loc_code = shw
+        order.user_code = "U1"
+        order.created_by = "U1"
+        order.backupreq = "N"
+        order.deliv_date = Date.Today.AddDays(3).ToString()
+        Dim warranty As New clsgenWarranty
+        warranty.fcc_set = "F1"
+        warranty.void_wty = "N"
+        warranty.upd_by = "U1"
+        warranty.upd_dt = Date.Now
+        warranty.wty_pop = "12:00:00 AM"
+        Dim first As New clsSerOrderStatus
+        first.department = "Showroom"
+        first.event_seq_no = 1
+        first.login_dt = Date.Now
+        Dim handler As New clsSerOrderHandler
+        Dim ordNo As String = handler.InsertData(order, warranty, first)
+        If status <> 1 Then
+            Dim hdr As New clsSerOrdEstimateHdr
+            hdr.ord_no = ordNo
+            hdr.user_code = "U1"
+            hdr.loc_code = wksp
+            handler.UpdateStatus(hdr, 1, status, "Technician")
+        End If
+        Return ordNo
+    End Function
+
+    ''' <summary>An estimate header and line as the estimate page fills them.</summary>
+    Function Estimate(ByVal ordNo As String, ByRef line As clsSerOrdEstimateDet, ByVal lineNo As Integer, ByVal part As String) As clsSerOrdEstimateHdr
+        Dim hdr As New clsSerOrdEstimateHdr
+        hdr.ord_no = ordNo
+        hdr.ser_code = "SC1"
+        hdr.ser_level = "1"
+        hdr.labour_charge = 5
+        hdr.total_spares_charge = 12.5
+        hdr.custm_approved = "N"
+        hdr.qlty_approved_status = "N"
+        hdr.tech_rmk = "Board"
+        hdr.loc_code = "W9"
+        hdr.user_code = "T1"
+        line = New clsSerOrdEstimateDet
+        line.line_no = lineNo.ToString()
+        line.sympt_code = "SY1"
+        line.fault_code = "FA1"
+        line.part_code = part
+        line.qty_estimate = "2"
+        line.qty_received = "0"
+        line.spares_charge = "6.25"
+        line.chargeable = "Y"
+        line.show_in_bill = "Y"
+        line.model_code = "MD1"
+        Return hdr
+    End Function
+
+End Module
+
+Public Class ServiceOrdersBookingTests
+
+    <Fact>
+    Public Sub BooksOrdersAtAShowroomAReceptionAndAyarWithWarrantyAndFirstStatus()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerOrderHandler
+                        Assert.Equal("S1B0000001", handler.GetNextServiceOrderNumber("S1B"))
+                        Dim first As String = Book("S1B", "W1B", "SN1B1", 101)
+                        Assert.Equal("S1B0000001", first)
+                        Dim order As New clsSerOrder With {.ord_no = first}
+                        handler.LoadData(order)
+                        Dim warranty As New clsgenWarranty With {.fcc_set = "F2", .void_wty = "Y", .upd_by = "U2", .upd_dt = Date.Now, .wty_pop = "12:00:00 AM"}
+                        Dim status As New clsSerOrderStatus With {.department = "Reception", .event_seq_no = 1, .login_dt = Date.Now}
+                        order.ord_no = ""
+                        order.mobile_slno = "SN1B2"
+                        order.deliv_date = Date.Today.ToString()
+                        Assert.Equal("S1B0000002", handler.RecInsertData(order, warranty, status))
+                        order.mobile_slno = "SN1B3"
+                        Assert.Equal("S1B0000003", handler.InsertDataAyar(order, warranty, status))
+                        Assert.Equal("S1B0000004", handler.GetNextServiceOrderNumber("S1B"))
+                        Assert.Equal("F2", Value("select fcc_set from tbl_gen_warranty where mobile_slno = @p0", "SN1B3"))
+                        Assert.Equal("S1B0000003", Value("select last_ser_ord_no from tbl_gen_warranty where mobile_slno = @p0", "SN1B3"))
+                        Assert.Equal("Reception", Value("select department from tbl_ser_order_status where ord_no = @p0 and event_seq_no = 1", "S1B0000002"))
+                        Assert.Equal(1, handler.CheckForUpdate("S1B0000002", "1"))
+                    End Sub)
+    End Sub
+
+End Class
