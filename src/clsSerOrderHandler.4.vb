@@ -119,10 +119,11 @@ Partial Public Class clsSerOrderHandler
 
             Dim arParams(1) As SqlParameter
 
-            arParams(0) = New SqlParameter("@ord_no ", ord_no)
+            arParams(0) = New SqlParameter("@ord_no", ord_no)
             arParams(1) = New SqlParameter("@deliv_date", DateTime.Parse(deliv_date))
 
             SqlHelper.ExecuteNonQuery(ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "spr_update_deliv_date", arParams)
+            Return True
 
         Catch objException As Exception
             Dim FCCException As New fccException

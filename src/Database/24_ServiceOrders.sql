@@ -158,10 +158,16 @@ CREATE PROCEDURE spr_Get_CCT_RepairModule
     @sCCT varchar(1000) OUTPUT,
     @sRepairModule varchar(1000) OUTPUT
 AS
-    SELECT @sCCT = '', @sRepairModule = ''
-    SELECT @sCCT = @sCCT + CASE WHEN @sCCT = '' THEN '' ELSE ',' END + cct_ref,
-           @sRepairModule = @sRepairModule + CASE WHEN @sRepairModule = '' THEN '' ELSE ',' END + repair_module
-    FROM tbl_ser_cct_ref WHERE stk_code = @sPartcode AND model_code = @sModelcode
+    DECLARE @last varchar(30), @cct varchar(30), @module varchar(30)
+    SELECT @sCCT = '', @sRepairModule = '', @last = ''
+    WHILE EXISTS (SELECT cct_ref FROM tbl_ser_cct_ref WHERE stk_code = @sPartcode AND model_code = @sModelcode AND cct_ref > @last)
+    BEGIN
+        SELECT TOP 1 @cct = cct_ref, @module = ISNULL(repair_module, '') FROM tbl_ser_cct_ref
+        WHERE stk_code = @sPartcode AND model_code = @sModelcode AND cct_ref > @last ORDER BY cct_ref
+        SELECT @sCCT = @sCCT + CASE WHEN @last = '' THEN '' ELSE ',' END + @cct,
+               @sRepairModule = @sRepairModule + CASE WHEN @last = '' THEN '' ELSE ',' END + @module,
+               @last = @cct
+    END
 GO
 
 -- Whether a CCT reference and a repair module belong to a part in a model: 'Y' or 'N' each

@@ -146,3 +146,124 @@ Public Class ServiceOrdersBookingTests
     End Sub
 
 End Class
+
+Public Class ServiceOrdersRecordTests
+
+    <Fact>
+    Public Sub LoadsListsAndChangesAnOrder()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S2A", "W2A", "SN2A1", 201)
+                        Dim order As New clsSerOrder With {.ord_no = ordNo}
+                        Assert.True(handler.LoadData(order))
+                        Assert.Equal("SN2A1", order.mobile_slno)
+                        order.remarks = "Screen cracked"
+                        order.fwd_drv_alloc_dt = Date.Now
+                        order.logistic_in_dt = Date.Now
+                        order.logistic_out_dt = Date.Now
+                        Assert.True(handler.UpdateData(order))
+                        Assert.True(handler.update_deliv_date(ordNo, New Date(2026, 3, 7).ToString()))
+                        Assert.Equal(1, handler.ChangeBillingType(ordNo, "C"))
+                        Dim row = handler.listData().Tables(0).Select("ord_no = '" & ordNo & "'")(0)
+                        Assert.Equal("Screen cracked", row("remarks"))
+                        Assert.Equal("C", row("billing_type"))
+                        handler.LoadData(order)
+                        Assert.Equal(New Date(2026, 3, 7), CDate(order.deliv_date))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ChecksAnOrderItsPhoneAndItsWorkshop()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Location("W2B", "Workshop 2B", 2)
+                        Insert("tbl_mst_brand", "brand_code,brand_name", "BR2", "Brand 2")
+                        Insert("tbl_mst_model", "model_code,model_desc,brand_code", "MD1", "Model 1", "BR2")
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S2B", "W2B", "SN2B1", 202)
+                        Dim ds As DataSet = handler.ValidateOrder(ordNo)
+                        Assert.Equal("Workshop 2B", ds.Tables(0).Rows(0)("loc_name"))
+                        Assert.Equal(0, handler.ValidateOrder("NOSUCH").Tables(0).Rows.Count)
+                        Assert.Equal("BR2", handler.getBrand(ordNo))
+                        Assert.Equal(1, handler.CheckClosedSO("SN2B1"))
+                        Assert.True(handler.chekc_mobl_slno("SN2B1"))
+                        Assert.False(handler.chekc_mobl_slno("SN2B9"))
+                        Assert.Equal(0, handler.CheckExists(ordNo))
+                        Assert.Equal(1, handler.CheckForUpdate(ordNo, "1,2"))
+                        Assert.Equal(0, handler.CheckForUpdate(ordNo, "2,3"))
+                        Assert.Equal("2", handler.GetLocationWkspLevel("W2B"))
+                        Assert.Equal("000", handler.GetLocationWkspLevel("W2Z"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersJobCardTests
+
+    <Fact>
+    Public Sub ShowsTheJobCardTechniciansAndLastLine()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        User("T3A", "W3A", "U006")
+                        User("T3B", "W3A", "U006")
+                        User("T3C", "W3A", "U010")
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S3A", "W3A", "SN3A1", 301, 4, "T3A")
+                        Dim reader As SqlDataReader = handler.listSOTechnician(ordNo)
+                        Assert.True(reader.Read())
+                        Assert.Equal("Name T3A", reader("tech_name"))
+                        Assert.Equal(4, reader("lastStatus"))
+                        Assert.Equal(1, reader("statusCount"))
+                        Assert.Equal("F1", reader("fcc_set"))
+                        reader.Close()
+                        reader = handler.listSOTechnicianNOL(ordNo)
+                        Assert.True(reader.Read())
+                        Assert.Equal(DBNull.Value, reader("wty_nol_start_dt"))
+                        reader.Close()
+                        Dim techs = handler.GetAyarTech("W3A").Tables(0)
+                        Assert.Equal(2, techs.Rows.Count)
+                        Assert.Equal("T3B", techs.Rows(1)("user_code"))
+                        Assert.Equal(0, handler.GetMaxLineNo(ordNo))
+                        Dim line As clsSerOrdEstimateDet = Nothing
+                        Assert.True(handler.InsertSOEstimateData(Estimate(ordNo, line, 7, "P3"), line, 4, 4, "Technician", "", ""))
+                        Assert.Equal(7, handler.GetMaxLineNo(ordNo))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersEstimateCheckTests
+
+    <Fact>
+    Public Sub ChecksEstimateLinesAndCctReferences()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        For Each g As String() In {New String() {"symp", "SY4A", "No power"}, New String() {"symp", "SY4B", "No sound"}, New String() {"faul", "FA4A", "Board"}}
+                            Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", g(0), g(1), g(2))
+                        Next
+                        Insert("tbl_mst_stock", "stk_code,cat_code,stk_desc,sel_price,upd_by,lty_per", "P4A", "02", "Charger IC", 3.5, "U1", 0)
+                        Insert("tbl_gen_stock_on_hand", "loc_code,stk_code,mobile_type,qty", "W4A", "P4A", "N", 2)
+                        Insert("tbl_ser_cct_ref", "model_code,stk_code,cct_ref,repair_module", "MD4", "P4A", "C100", "RM1")
+                        Insert("tbl_ser_cct_ref", "model_code,stk_code,cct_ref,repair_module", "MD4", "P4A", "C200", "RM2")
+                        Dim handler As New clsSerOrderHandler
+                        Dim result = handler.ValidateSODetails("SY4A,SY4B", "FA4A,FA4B", "P4A,P4A", "2,3", "W4A")
+                        Assert.Equal("Y,Y", result.sSymptomCodeResult)
+                        Assert.Equal("No power,No sound", result.sSymptomCodeDesc)
+                        Assert.Equal("Y,N", result.sFaultCodeResult)
+                        Assert.Equal("Y,Y", result.sPartCodeResult)
+                        Assert.Equal("3.500,3.500", result.sPartCodePrice)
+                        Assert.Equal("Y,N", result.sQtyResult)
+                        Assert.Equal("True", result.sError)
+                        Assert.Equal("False", handler.ValidateSODetails2("SY4A", "FA4A", "P4A", "1", "W4A").sError)
+                        Dim cct As String = "", modules As String = ""
+                        handler.GetCCTRepairModules("P4A", "MD4", cct, modules)
+                        Assert.Equal("C100,C200", cct)
+                        Assert.Equal("RM1,RM2", modules)
+                        handler.ValidateCCTRepairModules("P4A", "MD4", "C200", "RM9", cct, modules)
+                        Assert.Equal("Y", cct)
+                        Assert.Equal("N", modules)
+                    End Sub)
+    End Sub
+
+End Class
