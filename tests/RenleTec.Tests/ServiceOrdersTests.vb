@@ -267,3 +267,292 @@ Public Class ServiceOrdersEstimateCheckTests
     End Sub
 
 End Class
+
+Public Class ServiceOrdersEstimateTests
+
+    <Fact>
+    Public Sub SavesChangesAndDeletesEstimateLinesAtBothLevels()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S5A", "W5A", "SN5A1", 501, 4)
+                        Dim line As clsSerOrdEstimateDet = Nothing
+                        Assert.True(handler.InsertSOEstimateData(Estimate(ordNo, line, 1, "P5A"), line, 4, 4, "Technician", "", "", "Y", "SN5A1"))
+                        Assert.True(handler.RecInsertSOEstimateData(Estimate(ordNo, line, 2, "P5B"), line, 4, 4, "Technician", "", ""))
+                        Assert.True(handler.InsertSOEstimateData_Level2(Estimate(ordNo, line, 3, "P5C"), line, 4, 4, "Technician", "", "", "F5", "N", "SN5A1"))
+                        Assert.True(handler.RecInsertSOEstimateData_Level2(Estimate(ordNo, line, 4, "P5D"), line, 4, 4, "Technician", "", "", "F5", "N", "SN5A1"))
+                        Assert.True(handler.InsertSOEstimateData_Level2_(Estimate(ordNo, line, 5, "P5E"), line, 4, 4, "Technician", "", "", "F5", "N", "SN5A1"))
+                        Dim hdr As clsSerOrdEstimateHdr = Estimate(ordNo, line, 1, "P5F")
+                        line.qty_estimate = "3"
+                        Assert.True(handler.RecUpdateSOEstimateData(hdr, line, 4, 4, "Technician"))
+                        Assert.True(handler.UpdateSOEstimateData_Level2(Estimate(ordNo, line, 6, "P5G"), line, 4, 4, "Technician"))
+                        Assert.True(handler.RecUpdateSOEstimateData_Level2(Estimate(ordNo, line, 6, "P5H"), line, 4, 4, "Technician"))
+                        hdr.tech_rmk = "Board and IC"
+                        Assert.True(handler.UpdateSOEstimateData(hdr, line, 4, 8, "Technician", "", "", "", "", "Waiting approval", "S5B"))
+                        Assert.True(handler.DeleteSOEstimateData(ordNo, "2", "T1"))
+                        Assert.False(handler.DeleteSOEstimateData(ordNo, "2", "T1"))
+                        handler.ClearPartCode(ordNo, "P5C", "1", "T1", "W5A")
+                        Assert.Equal(1, handler.CheckForUpdate(ordNo, "8"))
+                        Assert.Equal("P5F", Value("select part_code from tbl_ser_ord_estimate_det where ord_no = @p0 and line_no = 1", ordNo))
+                        Assert.Equal(3, Value("select qty_estimate from tbl_ser_ord_estimate_det where ord_no = @p0 and line_no = 1", ordNo))
+                        Assert.Equal("P5H", Value("select part_code from tbl_ser_ord_estimate_det where ord_no = @p0 and line_no = 6", ordNo))
+                        Assert.Equal("", Value("select part_code from tbl_ser_ord_estimate_det where ord_no = @p0 and line_no = 3", ordNo))
+                        Assert.Equal("N", Value("select active from tbl_ser_ord_estimate_det where ord_no = @p0 and line_no = 2", ordNo))
+                        Assert.Equal("Board and IC", Value("select tech_rmk from tbl_ser_ord_estimate_hdr where ord_no = @p0", ordNo))
+                        Assert.Equal("S5B", Value("select loc_code_deliv from tbl_ser_order where ord_no = @p0", ordNo))
+                        Assert.Equal("F5", Value("select fcc_set from tbl_gen_warranty where mobile_slno = @p0", "SN5A1"))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RefusesAnEstimateForAnOrderAtAnotherStatus()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S5C", "W5C", "SN5C1", 502, 3)
+                        Dim line As clsSerOrdEstimateDet = Nothing
+                        Assert.False(handler.InsertSOEstimateData(Estimate(ordNo, line, 1, "P5A"), line, 4, 8, "Technician", "", ""))
+                        Assert.Equal(0, handler.CheckExists(ordNo))
+                        Assert.Equal(1, handler.CheckForUpdate(ordNo, "3"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersRepairPartsTests
+
+    <Fact>
+    Public Sub AddsAndDeletesTheRepairPartsOfAnOrder()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerOrderHandler
+                        handler.InsertRepairStocks("S6A0000001", New String() {"SY1,FA1,Y,P6A,C1,RM1", ",,,,,", "SY2,FA2,N,P6B,C2,RM2", ",,,,,", ",,,,,"}, "W6A")
+                        Assert.Equal(2, Value("select count(*) from tbl_ser_repair_parts where ord_no = @p0", "S6A0000001"))
+                        Assert.Equal("P6B", Value("select part_code from tbl_ser_repair_parts where ord_no = @p0 and line_no = 3", "S6A0000001"))
+                        handler.DeleteRepairStocks("S6A0000001")
+                        Assert.Equal(0, Value("select count(*) from tbl_ser_repair_parts where ord_no = @p0", "S6A0000001"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersWorkQueueTests
+
+    <Fact>
+    Public Sub ListsTheQueuesAndMovesOrders()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Location("W7A", "Workshop 7A")
+                        Location("W7B", "Workshop 7B")
+                        User("T7A", "W7A", "U006")
+                        User("T7B", "W7A", "U006")
+                        Dim handler As New clsSerOrderHandler
+                        Dim mine As String = Book("S7A", "W7A", "SN7A1", 701, 4, "T7A")
+                        Dim other As String = Book("S7A", "W7A", "SN7A2", 701, 4, "T7B")
+                        Assert.Equal(2, handler.listDataforUserStatus("SUP", "U001", 4, "W7A").Tables(0).Rows.Count)
+                        Dim rows = handler.listDataforUserStatus("T7A", "U006", 4, "W7A").Tables(0).Rows
+                        Assert.Equal(1, rows.Count)
+                        Assert.Equal("Workshop 7A", rows(0)("loc_name"))
+                        Assert.Equal(1, handler.listDataforUserStatusSO("T7B", "U051", 4, "W7A", other).Tables(0).Rows.Count)
+                        Assert.Equal(0, handler.listDataforUserStatusSO("T7B", "U051", 4, "W7A", mine).Tables(0).Rows.Count)
+                        Dim hdr As New clsSerOrdEstimateHdr With {.ord_no = mine, .user_code = "T7A", .loc_code = "W7A"}
+                        Assert.True(handler.UpdateStatus(hdr, 4, 22, "Technician"))
+                        Assert.False(handler.UpdateStatus(hdr, 4, 22, "Technician"))
+                        Assert.Equal(mine, handler.listDataforUserStatusForGeneralSpare("", "", 0, "").Tables(0).Select("ord_no = '" & mine & "'")(0)("ord_no"))
+                        Assert.True(handler.UpdateLogisticsStatus(hdr, 22, 21, "Logistics_Out"))
+                        Assert.Equal("Logistics_Out", Value("select department from tbl_ser_order_status where ord_no = @p0 and status = 21", mine))
+                        Assert.Equal(1, Value("select count(*) from tbl_ser_order_status where ord_no = @p0 and logout_dt is null", mine))
+                        Assert.Equal("", handler.ChangeWorkshop(mine, "W7B", "SUP", "W7A"))
+                        Assert.Equal("W7B", handler.ValidateOrder(mine).Tables(0).Rows(0)("wksp_code"))
+                        Assert.Equal("NOT FOUND", handler.ChangeWorkshop("S7A9999999", "W7B", "SUP", "W7A"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersQualityTests
+
+    <Fact>
+    Public Sub PassesOrdersThroughTheQualityCheck()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        User("T8A", "W8A", "U006")
+                        Insert("tbl_gen_stock_on_hand", "loc_code,stk_code,mobile_type,qty", "W8A", "P8A", "N", 2)
+                        Insert("tbl_gen_stock_on_hand", "loc_code,stk_code,mobile_type,qty", "W8B", "P8A", "N", 3)
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S8A", "W8A", "SN8A1", 801, 4, "T8A")
+                        Dim line As clsSerOrdEstimateDet = Nothing
+                        Dim hdr As clsSerOrdEstimateHdr = Estimate(ordNo, line, 1, "P8A")
+                        handler.InsertSOEstimateData(hdr, line, 4, 4, "Technician", "", "")
+                        hdr.user_code = Nothing
+                        handler.UpdateStatus(hdr, 4, 20, "Quality")
+                        Dim rows = handler.listSOQuality("Q8", "W8A").Tables(0).Rows
+                        Assert.Equal(1, rows.Count)
+                        Assert.Equal("Name T8A", rows(0)("user_name"))
+                        hdr.user_code = "Q8"
+                        hdr.qlty_rmk = "Passed"
+                        hdr.qlty_approved_status = "Y"
+                        hdr.sticker_Y_N = "Y"
+                        Assert.True(handler.UpdateSOEstimateData_Quality(hdr, 20, 12, "Quality"))
+                        Assert.False(handler.UpdateSOEstimateData_Quality(hdr, 20, 12, "Quality"))
+                        Assert.Equal("Passed", Value("select qlty_rmk from tbl_ser_ord_estimate_hdr where ord_no = @p0", ordNo))
+                        Assert.Equal("Y", Value("select qlty_approved_status from tbl_ser_order where ord_no = @p0", ordNo))
+                        Assert.Equal(1, handler.InsertNotAvailableParts_Quality(ordNo, "P8B"))
+                        Assert.Equal("P8B", Value("select asked_stk_code from tbl_ser_general_spare_request where asked_ord_no = @p0", ordNo))
+                        Assert.Equal(5, handler.CheckSpareStockAvailability_Quality("P8A"))
+                        Assert.Equal(0, handler.CheckSpareStockAvailability_Quality("P8Z"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersCallCenterTests
+
+    <Fact>
+    Public Sub ListsOrdersAwaitingApprovalAndRecordsTheAnswer()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S9A", "W9A", "SN9A1", 901, 4)
+                        Dim line As clsSerOrdEstimateDet = Nothing
+                        Dim hdr As clsSerOrdEstimateHdr = Estimate(ordNo, line, 1, "P9A")
+                        hdr.callcenter_rmk = "Customer called on Sunday, no answer yet"
+                        handler.InsertSOEstimateData(hdr, line, 4, 8, "Technician", "", "")
+                        Dim rows = handler.listDataforCallCenter(8, "W9A").Tables(0).Rows
+                        Assert.Equal(1, rows.Count)
+                        Assert.Equal("Customer 901", rows(0)("custm_name"))
+                        Assert.Equal("mer called on Sunday, no answer yet", rows(0)("callcenter_rmk"))
+                        rows = handler.listDataforCallCenterUpd_dt(8, "W9A").Tables(0).Rows
+                        Assert.Equal(1, rows.Count)
+                        Assert.IsType(Of Date)(rows(0)("login_dt"))
+                        hdr.callcenter_rmk = "Approved by phone"
+                        hdr.custm_approved = "Y"
+                        hdr.user_code = "CC9"
+                        Assert.True(handler.UpdateSOEstimateData_CallCenter(hdr, ""))
+                        Assert.Equal("Y", Value("select custm_approved from tbl_ser_ord_estimate_hdr where ord_no = @p0", ordNo))
+                        Assert.True(handler.UpdateSOEstimateData_CallCenter(hdr, 8, 4, "CallCenter", "S9B"))
+                        Assert.False(handler.UpdateSOEstimateData_CallCenter(hdr, 8, 4, "CallCenter", "S9B"))
+                        Assert.Equal(0, handler.listDataforCallCenter(8, "W9A").Tables(0).Rows.Count)
+                        Assert.Equal("S9B", Value("select loc_code_deliv from tbl_ser_order where ord_no = @p0", ordNo))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersForwardLogisticsTests
+
+    <Fact>
+    Public Sub SendsOrdersFromTheShowroomToTheWorkshop()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Location("W10A", "Workshop 10A")
+                        Location("S10A", "Showroom 10A")
+                        Insert("tbl_mst_driver", "drv_code,drv_name", "D10", "Driver 10")
+                        Dim handler As New clsSerOrderHandler
+                        Dim a As String = Book("S10A", "W10A", "SN10A1", 1001)
+                        Dim b As String = Book("S10A", "W10A", "SN10A2", 1001)
+                        Dim rows = handler.listDatatoallocDriverShowroom("S10A").Tables(0).Rows
+                        Assert.Equal(2, rows.Count)
+                        Assert.Equal("Workshop 10A", rows(0)("loc_name"))
+                        Assert.True(handler.updateAllocateDriverShowroom(a, 1, 2, "S10A", "U1", "D10"))
+                        Assert.True(handler.updateAllocateDriverShowroom(b, 1, 2, "S10A", "U1", "D10"))
+                        Assert.False(handler.updateAllocateDriverShowroom(b, 1, 2, "S10A", "U1", "D10"))
+                        Assert.Equal(0, handler.listDatatoallocDriverShowroom("S10A").Tables(0).Rows.Count)
+                        rows = handler.listDatatoallocatedDriverShowroom(a & "','" & b).Tables(0).Rows
+                        Assert.Equal(2, rows.Count)
+                        Assert.Equal("Driver 10", rows(1)("drv_name"))
+                        Assert.Equal(2, handler.listAllocatedForwardDrivers("S10A", "D10", Date.Today.ToString()).Tables(0).Rows.Count)
+                        SqlHelper.ExecuteNonQuery(Connection(), CommandType.Text, "update tbl_ser_order set fwd_drv_alloc_dt = @p0 where ord_no = @p1", _
+                            New SqlParameter("@p0", Date.Today.AddHours(14)), New SqlParameter("@p1", a))
+                        rows = handler.listAllocatedForwardDriversInterval("S10A", "D10", Date.Today.ToString(), Date.Today.ToString()).Tables(0).Rows
+                        Assert.Equal(a, rows(0)("ord_no"))
+                        Assert.Equal(2, handler.listDatatoacceptDriverLogistics("W10A", "D10").Tables(0).Rows.Count)
+                        Assert.True(handler.updateAcceptDriverLogistic(a, 2, 3, "W10A", "L10", "Box sealed"))
+                        Assert.Equal("Box sealed", Value("select logistic_rmk from tbl_ser_order where ord_no = @p0", a))
+                        rows = handler.listDatatoacceptDriverLogistics("W10A", "D10").Tables(0).Rows
+                        Assert.Equal(1, rows.Count)
+                        Assert.Equal("Showroom 10A", rows(0)("sh"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersTechnicianTests
+
+    <Fact>
+    Public Sub AllocatesReallocatesAndAcceptsTechnicians()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Location("W11A", "Workshop 11A")
+                        Insert("tbl_mst_driver", "drv_code,drv_name", "D11", "Driver 11")
+                        User("T11A", "W11A", "U006")
+                        User("T11B", "W11A", "U006")
+                        Dim handler As New clsSerOrderHandler
+                        Dim a As String = Book("S11A", "W11A", "SN11A1", 1101, 3)
+                        Dim b As String = Book("S11A", "W11A", "SN11A2", 1101, 3)
+                        Dim c As String = Book("S11A", "W11A", "SN11A3", 1101, 2)
+                        Assert.Equal(c, handler.listDatatoAllocateTechnicianLevel2("W11A").Tables(0).Rows(0)("ord_no"))
+                        Assert.Equal(2, handler.listDatatoAllocateTechnicianLogistics("W11A").Tables(0).Rows.Count)
+                        Assert.True(handler.updateAllocateTechnicianLogistic(a, 3, 19, "W11A", "L11", "T11A", "", New Date(2026, 5, 4)))
+                        Assert.True(handler.RecupdateAllocateTechnicianLogistic(b, 3, 19, "W11A", "L11", "T11A", "", New Date(2026, 5, 4)))
+                        Assert.True(handler.updateAllocateTechnicianLogistic(c, 2, 19, "W11A", "L11", "T11B", ""))
+                        Assert.Equal(New Date(2026, 5, 4), Value("select deliv_date from tbl_ser_order where ord_no = @p0", a))
+                        Assert.Equal(2, handler.listDatatoAcceptTechnician("W11A", "T11A").Tables(0).Rows.Count)
+                        Assert.Equal(3, handler.listDatatoReallocateTechnicianLogistics("W11A").Tables(0).Rows.Count)
+                        Assert.True(handler.updateReallocateTechnicianLogistic(b, 19, 19, "W11A", "L11", "T11B", New Date(2026, 5, 6)))
+                        Assert.Equal(1, handler.listDatatoAcceptTechnician("W11A", "T11A").Tables(0).Rows.Count)
+                        Assert.Equal(1, handler.listDatatoAcceptTechnicianSO("W11A", "T11B", b).Tables(0).Rows.Count)
+                        Assert.True(handler.updateAcceptTechnician(a, 19, 4, "W11A", "T11A", "Y", "Starting"))
+                        Assert.True(handler.RecupdateAcceptTechnician(b, 19, 4, "W11A", "T11B", "N", "Not my model"))
+                        Assert.False(handler.updateAcceptTechnician(b, 19, 4, "W11A", "T11B", "N", "Again"))
+                        Assert.Equal(4, Value("select status from tbl_ser_order where ord_no = @p0", a))
+                        Assert.Equal(5, Value("select status from tbl_ser_order where ord_no = @p0", b))
+                        Assert.Equal("R", Value("select tech_accept from tbl_ser_order_alloc where ord_no = @p0 and alloc_count = 2", b))
+                        Assert.Equal(0, handler.listDatatoAcceptTechnician("W11A", "T11A").Tables(0).Rows.Count)
+                        SqlHelper.ExecuteNonQuery(Connection(), CommandType.Text, "update tbl_ser_order set fwd_drv = @p0 where ord_no in (@p1, @p2)", _
+                            New SqlParameter("@p0", "D11"), New SqlParameter("@p1", a), New SqlParameter("@p2", c))
+                        Assert.Equal("Driver 11", handler.listDatatoallocatedDriverAllocation(c).Tables(0).Rows(0)("drv_name"))
+                        Assert.Equal(0, handler.listDatatoallocatedDriverAllocation(a).Tables(0).Rows.Count)
+                        Assert.Equal(1, handler.listDatatoallocatedDriverAllocation(a, "Y").Tables(0).Rows.Count)
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersReturnLogisticsTests
+
+    <Fact>
+    Public Sub ReturnsRepairedOrdersToTheShowroom()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Location("W12A", "Workshop 12A")
+                        Location("S12A", "Showroom 12A")
+                        Insert("tbl_mst_driver", "drv_code,drv_name", "D12", "Driver 12")
+                        Dim handler As New clsSerOrderHandler
+                        Dim a As String = Book("S12A", "W12A", "SN12A1", 1201, 12)
+                        Dim b As String = Book("S12A", "W12A", "SN12A2", 1201, 12)
+                        Dim rows = handler.listDatatoallocDriverLogistics("W12A").Tables(0).Rows
+                        Assert.Equal(2, rows.Count)
+                        Assert.Equal("Showroom 12A", rows(0)("del"))
+                        Assert.True(handler.updateAllocateDriverLogistic(a, 12, 13, "W12A", "L12", "D12", "AWB12"))
+                        Assert.True(handler.updateAllocateDriverLogistic(b, 12, 13, "W12A", "L12", "D12"))
+                        Assert.False(handler.updateAllocateDriverLogistic(b, 12, 13, "W12A", "L12", "D12"))
+                        rows = handler.listDatatoallocatedDriverLogistic("W12A", a & "','" & b).Tables(0).Rows
+                        Assert.Equal(2, rows.Count)
+                        Assert.Equal("Customer 1201", rows(0)("custName"))
+                        Assert.Equal(2, handler.listAllocatedReturnDrivers("W12A", "D12", Date.Today.ToString()).Tables(0).Rows.Count)
+                        SqlHelper.ExecuteNonQuery(Connection(), CommandType.Text, "update tbl_ser_order set logistic_out_dt = @p0 where ord_no = @p1", _
+                            New SqlParameter("@p0", Date.Today.AddHours(21)), New SqlParameter("@p1", b))
+                        rows = handler.listAllocatedReturnDriversInterval("W12A", "D12", Date.Today.ToString(), Date.Today.ToString()).Tables(0).Rows
+                        Assert.Equal(a, rows(0)("ord_no"))
+                        Assert.Equal(2, handler.listDatatoacceptDriverShowroom("S12A", "D12").Tables(0).Rows.Count)
+                        Assert.True(handler.updateAcceptDriverShowroom(a, 13, 14, "S12A", "U1"))
+                        Assert.True(handler.updateAcceptDriverShowroom(b, 13, 14, "S12A", "U1"))
+                        rows = handler.listDatatoChangeBoxNoDriverShowroom("S12A", "D12").Tables(0).Rows
+                        Assert.Equal(2, rows.Count)
+                        Assert.True(handler.update_boxno(a, "BX12"))
+                        Assert.Equal(b, handler.listDatatoChangeBoxNoDriverShowroom("S12A", "D12").Tables(0).Rows(0)("ord_no"))
+                    End Sub)
+    End Sub
+
+End Class
