@@ -144,6 +144,7 @@ BEGIN
   IF t ~ '^\d{8}$' THEN RETURN to_timestamp(t, 'YYYYMMDD')::timestamp; END IF;
   IF t ~ '^\d{4}[-/.]' THEN RETURN ts_todt_ymd(replace(t, '.', '-')); END IF;
   IF style IN (3, 4, 5, 13, 103, 104, 105, 113, 131) THEN RETURN ts_todt_dmy(replace(t, '.', '/')); END IF;
+  IF style IN (2, 11, 102, 111) AND t ~ '^\d{1,2}[-/.]\d{1,2}[-/.]\d{4}' THEN RETURN ts_todt_mdy(replace(t, '.', '/')); END IF;
   IF style IN (2, 11, 102, 111) THEN RETURN ts_todt_ymd(replace(t, '.', '/')); END IF;
   RETURN ts_todt_mdy(replace(t, '.', '/'));
 END $f$;
