@@ -1609,8 +1609,8 @@ AS
     RETURN 0
 GO
 
--- An order's phone and its latest swap (GetServiceOrderDataForSwap); swap status 'N' and empty
--- swap fields when it has none, all empty when the order is unknown
+-- An order's phone and its latest swap, with the phone that swap gave (GetServiceOrderDataForSwap);
+-- swap status 'N' and empty swap fields when it has none, all empty when the order is unknown
 CREATE PROCEDURE spr_Get_ser_ord_dataforswap
     @strSerOrderNo varchar(30),
     @strSerMobileSlno varchar(20) OUTPUT,
@@ -1629,9 +1629,9 @@ AS
     SELECT @strSerMobileSlno = mobile_slno, @strSerModelCode = model_code, @strSerStockCode = stk_code,
         @strSerOrdStatus = convert(varchar(10), status), @strSwapStatus = ISNULL(swap_status, 'N')
     FROM tbl_ser_order WHERE ord_no = @strSerOrderNo
-    SELECT TOP 1 @strSwappedMobileSlno = i.swap_mobile_slno, @strSwappedModelCode = ISNULL(r.model_code, ''),
+    SELECT TOP 1 @strSwappedMobileSlno = i.ser_mobile_slno, @strSwappedModelCode = o.model_code,
         @strSwappedDt = convert(varchar(10), i.swap_dt, 101), @strSwappedRemarks = ISNULL(i.remarks, '')
-    FROM tbl_ser_swap_isu i LEFT OUTER JOIN tbl_ser_swap_rec r ON r.mobile_slno = i.swap_mobile_slno
+    FROM tbl_ser_swap_isu i INNER JOIN tbl_ser_order o ON o.ord_no = i.ord_no
     WHERE i.ord_no = @strSerOrderNo
     ORDER BY i.swap_dt DESC
 GO
@@ -1651,9 +1651,9 @@ AS
 GO
 
 -- Swaps the phone of an order for pool phone @swapMobileNo (SwappingMobiles): the swap is recorded
--- (the order's phone from then on is the pool phone), the order is marked swapped, and the
--- customer's phone takes the pool phone's place at @strLocation with repair status
--- @serRepaireStatus. Returns 0 when done, 1 when the order is unknown or the phone not in the pool.
+-- (the order's phone from then on is the pool phone), the order is marked swapped, and the phone
+-- the customer held (his own, or the one an earlier swap gave him) takes the pool phone's place at
+-- @strLocation with repair status @serRepaireStatus. Returns 0 when done, 1 when the order is unknown or the phone not in the pool.
 CREATE PROCEDURE spr_ser_swapping_mobile
     @strSerOrderNo varchar(30),
     @serRepaireStatus varchar(20),
@@ -1666,6 +1666,7 @@ AS
     SELECT @old = mobile_slno, @model = model_code, @stk = stk_code FROM tbl_ser_order WHERE ord_no = @strSerOrderNo
     IF @old IS NULL OR NOT EXISTS (SELECT mobile_slno FROM tbl_ser_swap_rec WHERE mobile_slno = @swapMobileNo)
         RETURN 1
+    SELECT TOP 1 @old = ser_mobile_slno FROM tbl_ser_swap_isu WHERE ord_no = @strSerOrderNo ORDER BY swap_dt DESC
     INSERT INTO tbl_ser_swap_isu (swap_mobile_slno, ord_no, ser_mobile_slno, swap_dt, swap_reason, remarks, loc_code, user_code)
     VALUES (@old, @strSerOrderNo, @swapMobileNo, getdate(), '', @strRemarks, @strLocation, @strUserCode)
     UPDATE tbl_ser_order SET swap_status = 'Y', upd_by = @strUserCode, upd_dt = getdate() WHERE ord_no = @strSerOrderNo
@@ -1691,6 +1692,7 @@ AS
     SELECT @old = mobile_slno, @model = model_code, @stk = stk_code FROM tbl_ser_order WHERE ord_no = @strSerOrderNo
     IF @old IS NULL OR NOT EXISTS (SELECT mobile_slno FROM tbl_ser_swap_rec WHERE mobile_slno = @swapMobileNo)
         RETURN 1
+    SELECT TOP 1 @old = ser_mobile_slno FROM tbl_ser_swap_isu WHERE ord_no = @strSerOrderNo ORDER BY swap_dt DESC
     INSERT INTO tbl_ser_swap_isu (swap_mobile_slno, ord_no, ser_mobile_slno, swap_dt, swap_reason, remarks, loc_code, user_code)
     VALUES (@old, @strSerOrderNo, @swapMobileNo, getdate(), @swapReason, @strRemarks, @strLocation, @strUserCode)
     UPDATE tbl_ser_order SET swap_status = 'Y', upd_by = @strUserCode, upd_dt = getdate() WHERE ord_no = @strSerOrderNo

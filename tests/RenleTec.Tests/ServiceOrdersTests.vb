@@ -59,6 +59,7 @@ Friend Module ServiceOrderRows
         order.loc_code_deliv = shw
         order.wksp_code = wksp
         order.atchmt = "N"
+        order.swap_status = "N"
         order.tech_code = tech
         order.status = 1
         order.loc_code = shw
@@ -552,6 +553,252 @@ Public Class ServiceOrdersReturnLogisticsTests
                         Assert.Equal(2, rows.Count)
                         Assert.True(handler.update_boxno(a, "BX12"))
                         Assert.Equal(b, handler.listDatatoChangeBoxNoDriverShowroom("S12A", "D12").Tables(0).Rows(0)("ord_no"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersWaitingTests
+
+    <Fact>
+    Public Sub SetsAndReadsTheWaitingFlag()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerOrderHandler
+                        Assert.Equal("000", handler.getWaiting("S13A0000001"))
+                        Assert.Equal(0, handler.setWaiting("S13A0000001", "Y"))
+                        Assert.Equal("Y", handler.getWaiting("S13A0000001"))
+                        handler.setWaiting("S13A0000001", "N")
+                        Assert.Equal("N", handler.getWaiting("S13A0000001"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersAccessoryTests
+
+    <Fact>
+    Public Sub ExchangesTheAccessoryOfAnOrder()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Insert("tbl_gen_stock_on_hand", "loc_code,stk_code,mobile_type,qty", "S14A", "ACC14S", "N", 4)
+                        Insert("tbl_gen_stock_on_hand", "loc_code,stk_code,mobile_type,qty", "S14A", "STKSN14A1", "N", 0)
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S14A", "W14A", "SN14A1", 1401)
+                        Assert.Equal(1, handler.adjust_ser_order_Acc("S14A", "ACC14S", "STKSN14A1", "SN14A1", ordNo))
+                        Assert.Equal("ACC14S", Value("select stk_code from tbl_ser_order where ord_no = @p0", ordNo))
+                        Assert.Equal(3, Value("select qty from tbl_gen_stock_on_hand where loc_code = 'S14A' and stk_code = @p0", "ACC14S"))
+                        Assert.Equal(1, Value("select qty from tbl_gen_stock_on_hand where loc_code = 'S14A' and stk_code = @p0", "STKSN14A1"))
+                        Assert.Equal(0, handler.adjust_ser_order_Acc("S14A", "ACC14S", "STKSN14A1", "SN14A1", ordNo))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersCorrectionTests
+
+    <Fact>
+    Public Sub CorrectsOpenOrdersOnly()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S15A", "W15A", "SN15A1", 1501, 4)
+                        Dim line As clsSerOrdEstimateDet = Nothing
+                        handler.InsertSOEstimateData(Estimate(ordNo, line, 1, "P15"), line, 4, 4, "Technician", "", "")
+                        Dim hdr As New clsSerOrdEstimateHdr With {.ord_no = ordNo, .user_code = "T1", .loc_code = "W15A"}
+                        handler.UpdateStatus(hdr, 4, 20, "Quality")
+                        handler.UpdateStatus(hdr, 20, 12, "Logistics_Out")
+                        Assert.Equal("-1", handler.fixErrorsOrderCheck("S15A9999999").Tables(0).Rows(0)("result"))
+                        Assert.Equal("1", handler.fixErrorsOrderCheck(ordNo).Tables(0).Rows(0)("result"))
+                        handler.fixErrorsOrder(ordNo, "remarks = 'Fixed'", "ADM")
+                        handler.fixErrorsModelStock(ordNo, "model_code = 'MD15'", "ADM")
+                        handler.fixErrorsEstimate(ordNo, "labour_charge = 7", "ADM")
+                        Assert.Equal("Fixed", Value("select remarks from tbl_ser_order where ord_no = @p0", ordNo))
+                        Assert.Equal("MD15", Value("select model_code from tbl_ser_order where ord_no = @p0", ordNo))
+                        Assert.Equal(7D, CDec(Value("select labour_charge from tbl_ser_ord_estimate_hdr where ord_no = @p0", ordNo)))
+                        handler.fixOrderStatus(ordNo, "4")
+                        Assert.Equal(4, Value("select status from tbl_ser_order where ord_no = @p0", ordNo))
+                        Assert.Equal(2, Value("select max(event_seq_no) from tbl_ser_order_status where ord_no = @p0", ordNo))
+                        Assert.Equal(1, Value("select count(*) from tbl_ser_order_status where ord_no = @p0 and logout_dt is null", ordNo))
+                        handler.fixOrderStatus(ordNo, "14")
+                        Assert.Equal(14, Value("select status from tbl_ser_order where ord_no = @p0", ordNo))
+                        SqlHelper.ExecuteNonQuery(Connection(), CommandType.Text, "update tbl_ser_order set status = 15 where ord_no = @p0", New SqlParameter("@p0", ordNo))
+                        Assert.Equal("0", handler.fixErrorsOrderCheck(ordNo).Tables(0).Rows(0)("result"))
+                        handler.fixErrorsOrder(ordNo, "remarks = 'Late'", "ADM")
+                        Assert.Equal("Fixed", Value("select remarks from tbl_ser_order where ord_no = @p0", ordNo))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersReportTests
+
+    <Fact>
+    Public Sub ReportsChargesAndStockAuditTrail()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S16A", "W16A", "SN16A1", 1601, 4)
+                        Dim line As clsSerOrdEstimateDet = Nothing
+                        handler.InsertSOEstimateData(Estimate(ordNo, line, 1, "P16"), line, 4, 4, "Technician", "", "")
+                        Dim today As String = Date.Today.ToString("dd/MM/yyyy")
+                        Dim row = handler.OrdersCharges(today, today).Tables(0).Select("ord_no = '" & ordNo & "'")(0)
+                        Assert.Equal(17.5D, CDec(row("total_charge")))
+                        Assert.Equal(0, handler.OrdersCharges2008(Date.Today.AddDays(1).ToString("dd/MM/yyyy"), Date.Today.AddDays(2).ToString("dd/MM/yyyy")).Tables(0).Select("ord_no = '" & ordNo & "'").Length)
+                        Insert("audit_tbl_gen_stock_on_hand", "audit_changed,audit_log_type,audit_stk_code,audit_qty,audit_loc_code,audit_user", Date.Today.AddDays(-1).AddHours(9), "UPDATE", "P16", 3, "W16A", "U1")
+                        Insert("audit_tbl_gen_stock_on_hand", "audit_changed,audit_log_type,audit_stk_code,audit_qty,audit_loc_code,audit_user", Date.Today.AddHours(10), "INSERT", "P16", 5, "W16A", "U1")
+                        Insert("audit_tbl_gen_stock_on_hand", "audit_changed,audit_log_type,audit_stk_code,audit_qty,audit_loc_code,audit_user", Date.Today.AddDays(-5), "INSERT", "P16", 1, "W16A", "U1")
+                        Dim rows = handler.auditReport("W16A", "P16", Date.Today.AddDays(-1).ToString("dd/MM/yyyy"), today).Tables(0).Rows
+                        Assert.Equal(2, rows.Count)
+                        Assert.Equal(5, rows(0)("audit_qty"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersEstimateViewTests
+
+    <Fact>
+    Public Sub ShowsTheEstimateHeaderAndLines()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        For Each g As String() In {New String() {"symp", "SY17", "No power"}, New String() {"faul", "FA17", "Board"}}
+                            Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", g(0), g(1), g(2))
+                        Next
+                        Insert("tbl_mst_stock", "stk_code,cat_code,stk_desc,upd_by,lty_per", "P17A", "02", "Charger IC", "U1", 0)
+                        Insert("tbl_mst_stock", "stk_code,cat_code,stk_desc,upd_by,lty_per", "P17B", "02", "Speaker", "U1", 0)
+                        Dim handler As New clsSerOrderHandler
+                        Dim ordNo As String = Book("S17A", "W17A", "SN17A1", 1701, 4)
+                        Dim line As clsSerOrdEstimateDet = Nothing
+                        For i As Integer = 1 To 2
+                            Dim hdr As clsSerOrdEstimateHdr = Estimate(ordNo, line, i, If(i = 1, "P17A", "P17B"))
+                            line.sympt_code = "SY17"
+                            line.fault_code = "FA17"
+                            line.qty_received = CStr(i)
+                            handler.InsertSOEstimateData(hdr, line, 4, 4, "Technician", "", "")
+                        Next
+                        Dim reader As SqlDataReader = New clsSerOrdEstimateHdrHandler().listdata(ordNo)
+                        Assert.True(reader.Read())
+                        Assert.Equal("Board", reader("tech_rmk"))
+                        reader.Close()
+                        reader = New clsSerOrdEstimateDetHandler().listdata(ordNo)
+                        Assert.True(reader.Read())
+                        Assert.Equal("No power", reader("sympt_desc"))
+                        Assert.Equal("Board", reader("fault_Desc"))
+                        Assert.True(reader.Read())
+                        Assert.False(reader.Read())
+                        reader.Close()
+                        Dim rows = New clsSerOrdEstimateDetHandler().ListDataforSONum(ordNo).Tables(0).Rows
+                        Assert.Equal(1, rows.Count)
+                        Assert.Equal("Charger IC", rows(0)("stk_desc"))
+                        Assert.Equal(1, rows(0)("qty_request"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersClosedRepairTests
+
+    <Fact>
+    Public Sub BooksAClosedRepairWithItsInvoice()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim cso As New clsCSO With {.custm_name = "Walk-in 18", .custm_phone = "5551800", .mobile_slno = "SN18A1", .model_code = "MD1", _
+                            .line_no = "1", .strSymptomCode = "SY1", .strFaultcode = "FA1", .strPartcode = "P18", .strQty = "1", .spares_charge = "4", _
+                            .chargeable = "Y", .show_in_bill = "Y", .loc_code = "S18A", .wksp_code = "S18A", .shwLocCode = "S18A", .created_by = "U1", _
+                            .user_code = "U1", .tech_code = "T18", .labor_cost = 3, .spares_total_cost = 4, .billing_type = "C"}
+                        Dim handler As New clsCSOHandler
+                        handler.InsertData(cso)
+                        Assert.Equal("", cso.error_msg)
+                        Assert.Equal("S18A000001", cso.strordno)
+                        Assert.Equal(15, Value("select status from tbl_ser_order where ord_no = @p0", cso.strordno))
+                        Assert.Equal(7D, CDec(Value("select grand_total from tbl_ser_invoice_hdr where inv_no = @p0 and ord_no = @p1", cso.strinvno, cso.strordno)))
+                        Assert.Equal("P18", Value("select stk_code from tbl_ser_invoice_det where inv_no = @p0", cso.strinvno))
+                        Assert.Equal("Walk-in 18", Value("select c.custm_name from tbl_mst_customer c inner join tbl_ser_order o on o.custm_code = c.custm_code where o.ord_no = @p0", cso.strordno))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RefusesAPhoneWithAnOpenOrder()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Book("S18B", "W18B", "SN18B1", 1801)
+                        Dim cso As New clsCSO With {.custm_name = "Walk-in", .mobile_slno = "SN18B1", .line_no = "1", .strQty = "1", .spares_charge = "0", .shwLocCode = "S18B"}
+                        Call New clsCSOHandler().InsertData(cso)
+                        Assert.NotEqual("", cso.error_msg)
+                        Assert.Equal("", cso.strordno)
+                        Assert.Equal(1, Value("select count(*) from tbl_ser_order where mobile_slno = @p0", "SN18B1"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersFollowUpTests
+
+    <Fact>
+    Public Sub RecordsTheFollowUpAndItsAnswers()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerCCHdrHandler
+                        Dim follow As New clsSerCCHdr With {.ord_no = "S19A0000001", .trn_dt = Date.Today, .custm_code = 1901, .cross_sel_access = "Case", _
+                            .cross_sel_model = "MD2", .cross_sel_atchmt = "N", .cross_sel_remarks = "Wants a case", .loc_code = "S19A", .user_code = "CC1"}
+                        Assert.Equal(0, handler.CheckExist("S19A0000001"))
+                        Assert.True(handler.InsertData(follow, "Q1", "Good"))
+                        Assert.True(handler.InsertData(follow, "Q2", "Fast"))
+                        Assert.Equal(1, handler.CheckExist("S19A0000001"))
+                        Assert.Equal(2, Value("select count(*) from tbl_ser_cc_det where ord_no = @p0", "S19A0000001"))
+                        Dim loaded As New clsSerCCHdr With {.ord_no = "S19A0000001"}
+                        handler.LoadData(loaded)
+                        Assert.Equal("Wants a case", loaded.cross_sel_remarks)
+                        Assert.Equal(1901, loaded.custm_code)
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceOrdersSwapTests
+
+    <Fact>
+    Public Sub ListsThePoolAndSwapsAPhoneOnAnOrder()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Location("W20A", "Workshop 20A")
+                        For Each p As String() In {New String() {"SW20A", "BX1"}, New String() {"SW20B", ""}, New String() {"SW20C", ""}}
+                            Insert("tbl_ser_swap_rec", "mobile_slno,loc_code,model_code,stk_code,box_no,repair_status_type", p(0), "W20A", "MD1", "STK20", p(1), "OK")
+                        Next
+                        Insert("tbl_mst_stock", "stk_code,cat_code,stk_desc,upd_by,lty_per", "P20", "02", "Antenna", "U1", 0)
+                        Dim handler As New clsSwapTransationHandler
+                        Assert.Equal(3, handler.GetSwapPhoneList("W20A", "MD1", "OK", "", "").Tables(0).Rows.Count)
+                        Assert.Equal(2, handler.GetSwapPhoneListGenWty("W20A", "", "", "N", "").Tables(0).Rows.Count)
+                        Assert.Equal(3, CType(handler.list_swap_wks("OK", "MD1", "", "W"), DataSet).Tables(0).Rows.Count)
+                        Assert.True(handler.UpdateSwapRecord("SW20B", "BX2", "OK", "U1"))
+                        Assert.True(handler.__UpdateSwapRecord("W20A", "SW20C", "", "REPAIR", "U1"))
+                        Assert.False(handler.UpdateSwapRecord("SW20Z", "BX9", "OK", "U1"))
+                        Dim detail = handler.GetSwapRecPhoneDetail("SW20B")
+                        Assert.Equal("BX2", detail.strBoxNo)
+                        Assert.Equal("W20A", detail.strLocCode)
+                        Dim ordNo As String = Book("S20A", "W20A", "SN20A1", 2001, 4)
+                        Assert.Equal(1, CType(handler.list_swap_wks_order2008("4", "MD1", "W20A", "N"), DataSet).Tables(0).Rows.Count)
+                        Assert.Equal("N", handler.GetServiceOrderDataForSwap(ordNo).strSwapStatus)
+                        Assert.False(handler.SwappingMobiles(ordNo, "FAULTY", "SW20Z", "", "W20A", "U1"))
+                        Assert.True(handler.SwappingMobiles(ordNo, "FAULTY", "SW20A", "Same model", "W20A", "U1"))
+                        Assert.Equal("SW20A", New clsSerOrderHandler().GetMobSlNoAfterSwap(ordNo))
+                        Dim data = handler.GetServiceOrderDataForSwap(ordNo)
+                        Assert.Equal("Y", data.strSwapStatus)
+                        Assert.Equal("SW20A", data.strSwappedMobileSlno)
+                        Assert.Equal("Same model", data.strSwappedRemarks)
+                        Assert.Equal("FAULTY", handler.GetSwapRecPhoneDetail("SN20A1").strRepairedStatus)
+                        Assert.Equal("", handler.GetSwapRecPhoneDetail("SW20A").strModelCode)
+                        Assert.Equal(1, CType(handler.list_swap_wks_order("4", "MD1", "W20A", "Y"), DataSet).Tables(0).Rows.Count)
+                        Assert.True(handler.SwappingMobilesReason(ordNo, "FAULTY", "SW20B", "", "W20A", "U1", "No parts", "Y"))
+                        Assert.Equal("FAULTY", handler.GetSwapRecPhoneDetail("SW20A").strRepairedStatus)
+                        Assert.Equal("SW20B", New clsSerOrderHandler().GetMobSlNoAfterSwap(ordNo))
+                        Assert.True(handler.IsSparePart("P20"))
+                        Assert.False(handler.IsSparePart("SW20B"))
+                        Dim line As clsSerOrdEstimateDet = Nothing
+                        Call New clsSerOrderHandler().InsertSOEstimateData(Estimate(ordNo, line, 1, "P20"), line, 4, 4, "Technician", "", "")
+                        handler.ChangeSerLevelSerCode(ordNo, "2", "SC2")
+                        Assert.Equal("SC2", Value("select ser_code from tbl_ser_ord_estimate_hdr where ord_no = @p0", ordNo))
                     End Sub)
     End Sub
 
