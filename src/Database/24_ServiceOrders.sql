@@ -1520,7 +1520,7 @@ GO
 
 -- Swap phones (clsSwapTransationHandler). tbl_ser_swap_rec is the pool of phones a workshop can
 -- give a customer instead of his own; tbl_ser_swap_isu records each swap on an order, with the
--- phone the order carries from then on (ser_mobile_slno) and the customer's phone (swap_mobile_slno).
+-- phone the order carries from then on (ser_mobile_slno) and the one it gave up (swap_mobile_slno).
 
 -- Pool phones of a model and repair status at a location, or at every location of type @locType
 -- when @loc_code is empty (list_swap_wks)
@@ -1653,7 +1653,8 @@ GO
 -- Swaps the phone of an order for pool phone @swapMobileNo (SwappingMobiles): the swap is recorded
 -- (the order's phone from then on is the pool phone), the order is marked swapped, and the phone
 -- the customer held (his own, or the one an earlier swap gave him) takes the pool phone's place at
--- @strLocation with repair status @serRepaireStatus. Returns 0 when done, 1 when the order is unknown or the phone not in the pool.
+-- @strLocation with repair status @serRepaireStatus. Returns 0 when done, 1 when the order is
+-- unknown or the phone not in the pool.
 CREATE PROCEDURE spr_ser_swapping_mobile
     @strSerOrderNo varchar(30),
     @serRepaireStatus varchar(20),
