@@ -1500,8 +1500,8 @@ Public NotInheritable Class clsShowroom
             parameters(0) = New SqlClient.SqlParameter("@offer_loc_type", offer_loc_type)
             parameters(1) = New SqlClient.SqlParameter("@offer_name", offer_name)
             parameters(2) = New SqlClient.SqlParameter("@offer_desc", offer_description)
-            parameters(3) = New SqlClient.SqlParameter("@offer_start_dt", offer_start_date)
-            parameters(4) = New SqlClient.SqlParameter("@offer_end_dt", offer_end_date)
+            parameters(3) = New SqlClient.SqlParameter("@offer_start_dt", clsCommonFunctions.InvertDateMonth(offer_start_date))
+            parameters(4) = New SqlClient.SqlParameter("@offer_end_dt", clsCommonFunctions.InvertDateMonth(offer_end_date))
             parameters(5) = New SqlClient.SqlParameter("@user_code", user_code)
             parameters(6) = New SqlClient.SqlParameter("@active", offer_activation)
             parameters(7) = New SqlClient.SqlParameter("@offer_no", offer_no)
@@ -1763,7 +1763,7 @@ Public NotInheritable Class clsShowroom
             strSQL &= " from tbl_gen_expense where loc_code = @loc_code "
             strSQL &= "and convert(datetime,expense_dt,103) between " & _
                         " convert(datetime,@exp_date,103) and " & _
-                        "convert(datetime,'" & CDate(exp_date).AddDays(1).ToString.Substring(0, 10) & "',103)"
+                        "convert(datetime,'" & Date.ParseExact(exp_date, "d/M/yyyy", Globalization.CultureInfo.InvariantCulture).AddDays(1).ToString("dd/MM/yyyy") & "',103)"
 
             Return SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, _
                 New SqlClient.SqlParameter("@loc_code", If(loc_code, "")), _
