@@ -1466,7 +1466,7 @@ CREATE PROCEDURE spr_Insert_tbl_ser_order_closed
     @spares_total_cost int, @mobile_psn varchar(9), @billing_type char(1), @rpt_problem varchar(500),
     @qulaity_app_sts char(1), @tech_rmks varchar(500), @mobile_vfy varchar(9)
 AS
-    DECLARE @custm_code int, @n int
+    DECLARE @custm_code int
     SELECT @error = '', @strordno = '', @strinvno = ''
     IF EXISTS (SELECT ord_no FROM tbl_ser_order WHERE mobile_slno = @mobile_slno AND status NOT IN (15, 18))
     BEGIN
@@ -1501,13 +1501,7 @@ AS
     VALUES (@strordno, @line_no, @strSymptomCode, @strFaultcode, @strPartcode, @strKey_repair, @strQty,
         @strQty, @spares_charge, @CCT, @repair_module, @chargeable, @show_in_bill, @billing_type, @model_code, @loc_code,
         @created_by, @created_by)
-    SELECT @n = COUNT(*) + 1 FROM tbl_ser_invoice_hdr
-    SET @strinvno = 'SI' + right('00000000' + convert(varchar(8), @n), 8)
-    WHILE EXISTS (SELECT inv_no FROM tbl_ser_invoice_hdr WHERE inv_no = @strinvno)
-    BEGIN
-        SET @n = @n + 1
-        SET @strinvno = 'SI' + right('00000000' + convert(varchar(8), @n), 8)
-    END
+    SELECT @strinvno = convert(varchar(10), isnull(max(convert(int, inv_no)), 0) + 1) FROM tbl_ser_invoice_hdr
     INSERT INTO tbl_ser_invoice_hdr (inv_no, loc_code, ord_no, trn_dt, labour_charge, spare_charge_total, model_code,
         mobile_slno, custm_code, custm_name, phone1, grand_total, user_code, created_by, upd_by)
     VALUES (@strinvno, @loc_code, @strordno, @create_date, @labor_cost, @spares_total_cost, @model_code,
