@@ -159,7 +159,8 @@ BEGIN
   IF t ~ '^\d{8}$' THEN RETURN to_timestamp(t, 'YYYYMMDD')::timestamp; END IF;
   IF t ~ '^\d{4}[-/.]' THEN RETURN ts_todt_ymd(replace(t, '.', '-')); END IF;
   IF style IN (3, 4, 5, 13, 103, 104, 105, 113, 131) THEN RETURN ts_todt_dmy(replace(t, '.', '/')); END IF;
-  IF style IN (2, 11, 102, 111) THEN RETURN ts_todt_ymd(replace(t, '.', '/')); END IF;
+  -- a year-first style given text that ends in a four-digit year reads it month-first
+  IF style IN (2, 11, 102, 111) AND t !~ '\d{4}$' THEN RETURN ts_todt_ymd(replace(t, '.', '/')); END IF;
   RETURN ts_todt_mdy(replace(t, '.', '/'));
 END $f$;
 CREATE OR REPLACE FUNCTION ts_todt(a timestamp, style int DEFAULT 0) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT a';
