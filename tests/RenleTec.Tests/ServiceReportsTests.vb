@@ -133,3 +133,206 @@ Public Class ServiceReportsLookupTests
     End Sub
 
 End Class
+
+Public Class ServiceReportsTechnicianTests
+
+    <Fact>
+    Public Sub CountsAndListsTheOrdersOfTechnicians()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RD1W", "W")
+                        ServiceReportsData.User("RDT1", "U006", "RD1W")
+                        ServiceReportsData.User("RDT2", "U006", "RD1W")
+                        ServiceReportsData.Order("RD1", "RD-SN1", "RDM1", "RD1W", 15, "RDT1", #4/1/2026#)
+                        ServiceReportsData.Order("RD2", "RD-SN2", "RDM1", "RD1W", 4, "RDT1", #4/2/2026#)
+                        ServiceReportsData.Order("RD3", "RD-SN3", "RDM2", "RD1W", 15, "RDT1", #4/2/2026#)
+                        ServiceReportsData.Order("RD4", "RD-SN4", "RDM2", "RD1W", 15, "RDT2", #4/2/2026#)
+                        ProductsData.Exec("insert into tbl_ser_ord_estimate_hdr (ord_no, labour_charge, total_spares_charge) values ('RD3', 5, 12)")
+                        Dim handler As New clsSerReportHandler
+                        Dim modelwise As DataTable = handler.GetTechModelwiseRep("RDT1", #4/1/2026#, #4/2/2026#).Tables(0)
+                        Assert.Equal({"RDM1", "RDM2"}, ServiceReportsData.Column(modelwise, "model_code"))
+                        Assert.Equal({"2", "1"}, {CStr(modelwise.Rows(0)("total")), CStr(modelwise.Rows(0)("done"))})
+                        Dim tech As DataRow = Assert.Single(handler.GetTechnicianRep("RDT1", #4/2/2026#, #4/2/2026#).Tables(0).Rows)
+                        Assert.Equal({"2", "1", "1"}, {CStr(tech("total")), CStr(tech("done")), CStr(tech("pending"))})
+                        Dim orders As DataTable = handler.get_tech_rpt_new("2026-04-02", "2026-04-30", "RDT1 name").Tables(0)
+                        Assert.Equal({"RD2", "RD3"}, ServiceReportsData.Column(orders, "ord_no"))
+                        Assert.Equal(12D, CDec(orders.Rows(1)("total_spares_charge")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsWorkshopDailyTests
+
+    <Fact>
+    Public Sub ReportsMaintenanceDailyAndOrderSummaries()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RE1W", "W")
+                        ServiceReportsData.Location("RE1S", "S")
+                        ServiceReportsData.Order("RE1", "RE-SN1", "REM", "RE1W", 15, "", #5/3/2026 9:00:00 AM#, "RE1S", "F")
+                        ServiceReportsData.Order("RE2", "RE-SN2", "REM", "RE1W", 4, "", #5/3/2026 3:00:00 PM#, "RE1S", "W")
+                        ServiceReportsData.Order("RE3", "RE-SN3", "REM", "RE1W", 4, "", #5/4/2026#, "RE1S", "W")
+                        ServiceReportsData.SetOrder("RE1", "logistic_out_dt", #5/4/2026#)
+                        ProductsData.Exec("insert into tbl_ser_ord_estimate_hdr (ord_no, labour_charge, wksp_charge, total_spares_charge, maintenance_disc) values ('RE1', 5, 1, 10, -2)")
+                        ProductsData.Exec("insert into tbl_gen_warranty (mobile_slno, fcc_set) values ('RE-SN1', 'Y'), ('RE-SN2', 'N')")
+                        Dim handler As New clsSerReportHandler
+                        Using maintenance As SqlDataReader = handler.GetMaintenanceDetails("RE1W", #5/3/2026#, #5/3/2026#)
+                            Assert.True(maintenance.Read())
+                            Assert.Equal(14D, CDec(maintenance("net_estimate")))
+                            Assert.True(maintenance.Read())
+                            Assert.False(maintenance.Read())
+                        End Using
+                        Dim days As DataTable = handler.GetDailyMaintananceRep("RE1W", #5/3/2026#, #5/4/2026#, "RE1S").Tables(0)
+                        Assert.Equal({"2026-05-03", "2026-05-04"}, ServiceReportsData.Column(days, "trn_day"))
+                        Assert.Equal({"2", "1", "1"}, {CStr(days.Rows(0)("received")), CStr(days.Rows(0)("full_charge")), CStr(days.Rows(0)("done"))})
+                        Using details As SqlDataReader = handler.GetdDailyDetails(#5/4/2026#, #5/4/2026#)
+                            Dim found As Boolean
+                            While details.Read()
+                                If CStr(details("loc_code")) = "RE1W" Then found = True : Assert.Equal({1, 1}, {CInt(details("received")), CInt(details("sent_out"))})
+                            End While
+                            Assert.True(found)
+                        End Using
+                        Dim summary As DataRow = Assert.Single(handler.GetOrderSummaryRep("RE1S", "2026-05-01", "2026-05-03").Tables(0).Rows)
+                        Assert.Equal({"2", "1", "1", "1"}, {CStr(summary("total")), CStr(summary("warranty")), CStr(summary("done")), CStr(summary("pending"))})
+                        Dim sets As New List(Of String)
+                        Using orders As SqlDataReader = handler.GetOrderDetails("2026-05-03", "2026-05-03")
+                            While orders.Read()
+                                If CStr(orders("loc_code")) = "RE1S" Then sets.Add(CStr(orders("fcc_set")))
+                            End While
+                        End Using
+                        sets.Sort()
+                        Assert.Equal({"N", "Y"}, sets.ToArray())
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsVoidWarrantyTests
+
+    <Fact>
+    Public Sub ListsWarrantiesBySetVoidFlagAndDate()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ProductsData.Exec("insert into tbl_gen_warranty (mobile_slno, fcc_set, void_wty, upd_dt) values ('RF-SN1', 'RFS', 'Y', @p0), ('RF-SN2', 'RFS', 'Y', @p1), ('RF-SN3', 'RFS', 'N', @p0)", #6/10/2026 4:00:00 PM#, #6/20/2026#)
+                        Dim handler As New clsSerReportHandler
+                        Assert.Equal({"RF-SN1", "RF-SN2"}, ServiceReportsData.Column(handler.serviceVoidWarranty("RFS", "Y", "", "", "").Tables(0), "mobile_slno"))
+                        Assert.Equal({"RF-SN1"}, ServiceReportsData.Column(handler.serviceVoidWarranty("RFS", "Y", "06/01/2026", "06/10/2026", "").Tables(0), "mobile_slno"))
+                        Assert.Equal({"RF-SN3"}, ServiceReportsData.Column(handler.serviceVoidWarranty("RFS", "", "", "", "RF-SN3").Tables(0), "mobile_slno"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsPendingTests
+
+    <Fact>
+    Public Sub ListsPendingDelayedWaitingAndDuePhones()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RG1W", "W")
+                        ServiceReportsData.Location("RG1S", "S")
+                        ServiceReportsData.User("RGT1", "U006", "RG1W")
+                        ServiceReportsData.Order("RG1", "RG-SN1", "RGM", "RG1W", 4, "RGT1", #7/1/2026#, "RG1S")
+                        ServiceReportsData.Order("RG2", "RG-SN2", "RGM", "RG1W", 15, "RGT1", #7/1/2026#, "RG1S")
+                        ServiceReportsData.Order("RG3", "RG-SN3", "RGM", "RG1W", 5, "", #7/2/2026#, "RG1S")
+                        ServiceReportsData.SetOrder("RG1", "deliv_date", Today.AddDays(-2))
+                        ServiceReportsData.SetOrder("RG3", "deliv_date", Today.AddDays(3))
+                        ProductsData.Exec("update tbl_ser_order set custm_code = 9301 where ord_no = 'RG1'")
+                        ProductsData.Exec("insert into tbl_mst_customer (custm_code, custm_name, phone1) values (9301, 'RG customer', '555')")
+                        ProductsData.Exec("insert into tbl_ser_order_waiting (ord_no, wait_status) values ('RG3', 'Y'), ('RG2', 'Y')")
+                        Dim handler As New clsSerReportHandler
+                        Assert.Equal({"RG1", "RG3"}, ServiceReportsData.Column(handler.GetPendingOrderRep("RG1S", "RG1W", #7/1/2026#, #7/2/2026#).Tables(0), "ord_no"))
+                        Assert.Equal({"RG1"}, ServiceReportsData.Column(handler.GetPendingPhoneRep("RG1W", "RGT1").Tables(0), "ord_no"))
+                        Assert.Equal({"RG customer"}, ServiceReportsData.Column(handler.GetPendingPhoneRepNew("RG1W", "RGT1").Tables(0), "custm_name"))
+                        Dim late As DataRow = Assert.Single(handler.GetDelayRep("RG1W", "All").Tables(0).Rows)
+                        Assert.Equal({"RG1", "2"}, {CStr(late("ord_no")), CStr(late("days_late"))})
+                        Assert.Equal({"RG3"}, ServiceReportsData.Column(handler.GetWaitingRep("RG1W", "").Tables(0), "ord_no"))
+                        Assert.Equal({"RG1"}, ServiceReportsData.Column(handler.GetDuePhoneRep("RG1W", "", "N").Tables(0), "ord_no"))
+                        Assert.Equal({"RG1", "RG3"}, ServiceReportsData.Column(handler.GetDuePhoneRep("RG1W", "", "Y").Tables(0), "ord_no"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsSpareOrderTests
+
+    <Fact>
+    Public Sub ListsOpenSparePurchaseOrdersAndChecksNumbers()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ProductsData.NewStock("RH-P1", "RHM", "02", "3")
+                        ProductsData.NewStock("RH-P2", "RHM", "02", "3")
+                        ProductsData.Exec("insert into tbl_ser_pur_ord (pur_ord_no, stk_code, model_code, pur_ord_qty, total_rec_qty) values ('RH1', 'RH-P1', 'RHM', 10, 4), ('RH1', 'RH-P2', 'RHM', 5, 5)")
+                        ServiceReportsData.Order("RH9", "RH-SN1", "RHM", "", 4, "", Today)
+                        ProductsData.Exec("insert into tbl_ser_swap_rec (mobile_slno) values ('RH-SW1')")
+                        ProductsData.Exec("insert into tbl_mst_tool_equip_hdr (equip_no) values ('RH-EQ1')")
+                        Dim handler As New clsSerReportHandler
+                        Dim open As DataRow = Assert.Single(handler.GetPendingSparesOrdRep(" and pu.pur_ord_no = 'RH1'").Tables(0).Rows)
+                        Assert.Equal({"RH-P1", "RH-P1 item", "6"}, {CStr(open("stk_code")), CStr(open("stk_desc")), CStr(open("balqty"))})
+                        Assert.Equal({1, 2, 1, 1, 1, 1}, {handler.listStockNumber("RH-P1"), handler.listPurNumber("RH1"), handler.listSerOrdNumber("RH9"),
+                                                          handler.listCustNumber("RH-SN1"), handler.listSwapNumber("RH-SW1"), handler.listEqptNumber("RH-EQ1")})
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UnknownNumbersCountNone()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsSerReportHandler
+                        Assert.Equal({0, 0, 0, 0, 0, 0}, {handler.listStockNumber("RH-NONE"), handler.listPurNumber("RH-NONE"), handler.listSerOrdNumber("RH-NONE"),
+                                                          handler.listCustNumber("RH-NONE"), handler.listSwapNumber("RH-NONE"), handler.listEqptNumber("RH-NONE")})
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsDispatchTests
+
+    <Fact>
+    Public Sub ListsOrdersSentOutWithADriver()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RI1W", "W")
+                        ServiceReportsData.Location("RI1S", "S")
+                        ProductsData.Exec("insert into tbl_mst_driver (drv_code, drv_name, active) values ('RID1', 'RI driver', 'Y'), ('RID2', 'RI other', 'Y')")
+                        ServiceReportsData.Order("RI1", "RI-SN1", "RIM", "RI1W", 14, "", #8/1/2026#)
+                        ServiceReportsData.Order("RI2", "RI-SN2", "RIM", "RI1W", 14, "", #8/1/2026#)
+                        ServiceReportsData.Order("RI3", "RI-SN3", "RIM", "RI1W", 14, "", #8/1/2026#)
+                        For Each o As String() In {New String() {"RI1", "RID1", "2026-08-05 18:00"}, New String() {"RI2", "RID2", "2026-08-05"}, New String() {"RI3", "RID1", "2026-08-07"}}
+                            ProductsData.Exec("update tbl_ser_order set ret_drv = @p1, logistic_out_dt = @p2, loc_code_deliv = 'RI1S' where ord_no = @p0", o(0), o(1), CDate(o(2)))
+                        Next
+                        Dim sent As DataRow = Assert.Single(New clsSerReportHandler().GetDispatchRep("RID1", "RI1W", #8/5/2026#, #8/6/2026#).Tables(0).Rows)
+                        Assert.Equal({"RI1", "RI driver", "RI1W place", "RI1S place"}, {CStr(sent("ord_no")), CStr(sent("drv_name")), CStr(sent("workshop")), CStr(sent("deliver_to"))})
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsSwapTests
+
+    <Fact>
+    Public Sub ReportsSwapHistoryModelsAndInventory()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RJ1W", "W")
+                        ServiceReportsData.Order("RJ1", "RJ-SN1", "RJM1", "RJ1W", 15, "", #9/1/2026#)
+                        ServiceReportsData.Order("RJ2", "RJ-SN2", "RJM1", "RJ1W", 15, "", #9/1/2026#)
+                        ServiceReportsData.Order("RJ3", "RJ-SN3", "RJM2", "RJ1W", 15, "", #9/1/2026#)
+                        ProductsData.Exec("insert into tbl_ser_swap_isu (ord_no, ser_mobile_slno, swap_mobile_slno, swap_dt, swap_reason) values " &
+                                          "('RJ1', 'RJ-SN1', 'RJ-NEW1', @p0, 'dead'), ('RJ2', 'RJ-SN2', 'RJ-NEW2', @p0, 'water'), ('RJ3', 'RJ-SN3', 'RJ-NEW3', @p1, 'dead')", #9/2/2026#, #9/9/2026#)
+                        ProductsData.Exec("insert into tbl_ser_ord_estimate_hdr (ord_no, labour_charge, wksp_charge, total_spares_charge, maintenance_disc) values ('RJ1', 3, 1, 6, 0)")
+                        ProductsData.Exec("insert into tbl_ser_swap_rec (mobile_slno, loc_code, box_no, model_code, repair_status_type) values ('RJ-SW1', 'RJ1W', 'B1', 'RJM1', 'OK')")
+                        Dim handler As New clsSerReportHandler
+                        Assert.Equal({"RJ1", "RJ3"}, ServiceReportsData.Column(handler.GetSwapHistoryRep(" and ord.wksp_code = 'RJ1W' and swap.swap_reason = 'dead'").Tables(0), "ord_no"))
+                        Dim net As DataTable = handler.GetSwapHistoryRep2008withNetEstimate(" and swap.ord_no in ('RJ1', 'RJ2')").Tables(0)
+                        Assert.Equal({10D, 0D}, (From r As DataRow In net.Rows Select CDec(r("net_estimate"))).ToArray())
+                        Dim models As DataTable = handler.GetSwapModelwiseRep("RJ1W", #9/1/2026#, #9/5/2026#, "", "W").Tables(0)
+                        Assert.Equal({"RJM1:2"}, (From r As DataRow In models.Rows Select r("model_code") & ":" & r("swaps")).ToArray())
+                        Assert.Equal({"RJM2"}, ServiceReportsData.Column(handler.GetSwapModelwiseRep("All", #9/1/2026#, #9/30/2026#, " and swap.swap_reason = 'dead' and ord.model_code = 'RJM2'", "W").Tables(0), "model_code"))
+                        Dim inventory As DataRow = Assert.Single(handler.GetSwapInventoryRep(" where location.loc_code = 'RJ1W'").Tables(0).Rows)
+                        Assert.Equal({"RJ-SW1", "B1", "OK"}, {CStr(inventory("mobile_slno")), CStr(inventory("box_no")), CStr(inventory("repair_status_type"))})
+                    End Sub)
+    End Sub
+
+End Class
