@@ -541,8 +541,8 @@ AS
     ORDER BY det.part_code
 GO
 
--- Quantity of each part estimated on the orders of a location (of type @locType) against its
--- stock there
+-- Quantity of each part estimated on the orders of a location (of type @locTYpe) against its
+-- stock there; the callers send the part code in @catCode too, so only @strPartCode filters
 CREATE PROCEDURE spr_ser_spare_estimate_qty
     @strDateFrom varchar(10),
     @strDateTo varchar(10),
@@ -563,7 +563,6 @@ AS
     WHERE wksp.loc_type = @locTYpe
       AND (@strloc IN ('', 'All') OR o.wksp_code = @strloc)
       AND (isnull(@strPartCode, '') = '' OR det.part_code = @strPartCode)
-      AND (isnull(@catCode, '') = '' OR stk.cat_code = @catCode)
       AND o.trn_dt >= convert(datetime, @strDateFrom, 120)
       AND o.trn_dt < dateadd(day, 1, convert(datetime, @strDateTo, 120))
     GROUP BY o.wksp_code, wksp.loc_name, det.part_code, stk.stk_desc

@@ -27,9 +27,10 @@ Friend Module ServiceReportsData
         ProductsData.Exec("update tbl_ser_order set " & column & " = @p1 where ord_no = @p0", ord, value)
     End Sub
 
+    ''' <summary>A part line of an order, issued at the order's workshop.</summary>
     Sub Part(ByVal ord As String, ByVal line As Integer, ByVal part As String, ByVal qty As Integer, ByVal charge As Decimal, Optional ByVal billing As String = "W")
-        ProductsData.Exec("insert into tbl_ser_ord_estimate_det (ord_no, line_no, part_code, qty_estimate, qty_received, spares_charge, chargeable, show_in_bill, billing_type, active) " &
-                          "values (@p0, @p1, @p2, @p3, @p3, @p4, 'Y', 'Y', @p5, 'Y')", ord, line, part, qty, charge, billing)
+        ProductsData.Exec("insert into tbl_ser_ord_estimate_det (ord_no, line_no, part_code, qty_estimate, qty_received, spares_charge, chargeable, show_in_bill, billing_type, active, loc_code, model_code) " &
+                          "select @p0, @p1, @p2, @p3, @p3, @p4, 'Y', 'Y', @p5, 'Y', wksp_code, model_code from tbl_ser_order where ord_no = @p0", ord, line, part, qty, charge, billing)
     End Sub
 
     Function Column(ByVal table As DataTable, ByVal name As String, Optional ByVal filter As String = "") As String()
@@ -332,6 +333,164 @@ Public Class ServiceReportsSwapTests
                         Assert.Equal({"RJM2"}, ServiceReportsData.Column(handler.GetSwapModelwiseRep("All", #9/1/2026#, #9/30/2026#, " and swap.swap_reason = 'dead' and ord.model_code = 'RJM2'", "W").Tables(0), "model_code"))
                         Dim inventory As DataRow = Assert.Single(handler.GetSwapInventoryRep(" where location.loc_code = 'RJ1W'").Tables(0).Rows)
                         Assert.Equal({"RJ-SW1", "B1", "OK"}, {CStr(inventory("mobile_slno")), CStr(inventory("box_no")), CStr(inventory("repair_status_type"))})
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsSpareStockTests
+
+    <Fact>
+    Public Sub ListsSpareStockCurrentAndAuditedByDate()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RK1W", "W")
+                        ServiceReportsData.Location("RK1G", "G")
+                        ServiceReportsData.Location("RK1S", "S")
+                        ProductsData.NewStock("RK-P1", "RKM", "02", "3")
+                        ProductsData.NewStock("RK-P2", "RKM", "02", "3")
+                        ProductsData.Exec("insert into tbl_gen_stock_on_hand (loc_code, stk_code, mobile_type, qty) values ('RK1W', 'RK-P1', 'SL', 4), ('RK1G', 'RK-P1', 'SL', 6), " &
+                                          "('RK1S', 'RK-P1', 'SL', 9), ('RK1W', 'RK-P2', 'AD', 2), ('RK1W', 'RK-P2', 'SL', 0)")
+                        ProductsData.Exec("insert into tbl_str_snapshot (loc_code, stk_code, mobile_type, qty, created_dt) values ('RK1W', 'RK-P1', 'SL', 4, @p0), ('RK1G', 'RK-P1', 'SL', 6, @p1)", #10/1/2026 8:00:00 PM#, #10/2/2026#)
+                        ServiceReportsData.Order("RK1", "RK-SN1", "RKM", "RK1W", 4, "", #10/5/2026#)
+                        ServiceReportsData.Part("RK1", 1, "RK-P1", 2, 0)
+                        ServiceReportsData.Part("RK1", 2, "RK-P2", 1, 0)
+                        Dim handler As New clsSerReportHandler
+                        Assert.Equal({"RK1G:6", "RK1W:4"}, (From r As DataRow In handler.ListTotalSpares("RK-P1").Tables(0).Rows Order By CStr(r("loc_code")) Select r("loc_code") & ":" & r("qty")).ToArray())
+                        Assert.Equal(3, handler.ListTotalSpares(model_code:="RKM").Tables(0).Rows.Count)
+                        Assert.Equal({"RK1W"}, ServiceReportsData.Column(handler.ListTotalSparesAudit("RK-P1", "", "01/10/2026").Tables(0), "loc_code"))
+                        Assert.Equal(2, handler.ListTotalSpares2("RK1W", model_code:="RKM").Tables(0).Rows.Count)
+                        Dim audited As DataRow = Assert.Single(handler.ListTotalSpares2Audit("RK1G", "", "RKM", "02/10/2026").Tables(0).Rows)
+                        Assert.Equal({"RK-P1", "6"}, {CStr(audited("stk_code")), CStr(audited("qty"))})
+                        Dim estimated As DataRow = Assert.Single(handler.listTotalSparesQtyLoc("RK1W", "RK-P1", "2026-10-01", "2026-10-31", "W").Tables(0).Rows)
+                        Assert.Equal({"2", "4"}, {CStr(estimated("qty_estimate")), CStr(estimated("qty_on_hand"))})
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsConsumptionTests
+
+    <Fact>
+    Public Sub ReportsTheSparesOrdersConsumed()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RL1W", "W")
+                        ServiceReportsData.Location("RL1S", "S")
+                        ServiceReportsData.User("RLT1", "U006", "RL1W")
+                        ProductsData.NewStock("RL-P1", "RLM", "02", "3")
+                        ProductsData.NewStock("RL-P2", "RLM", "02", "3")
+                        ServiceReportsData.Order("RL1", "RL-SN1", "RLM", "RL1W", 4, "RLT1", #11/3/2026#, "RL1S")
+                        ServiceReportsData.Order("RL2", "RL-SN2", "RLM", "RL1W", 15, "RLT1", #11/4/2026#, "RL1S", "F")
+                        ServiceReportsData.Part("RL1", 1, "RL-P1", 2, 0)
+                        ServiceReportsData.Part("RL1", 2, "RL-P2", 1, 0)
+                        ServiceReportsData.Part("RL2", 1, "RL-P1", 1, 4, "F")
+                        ServiceReportsData.SetOrder("RL2", "logistic_out_dt", #11/5/2026 5:00:00 PM#)
+                        ProductsData.Exec("insert into tbl_ser_ord_estimate_hdr (ord_no, labour_charge, wksp_charge, total_spares_charge, maintenance_disc) values ('RL2', 2, 1, 4, 0)")
+                        ProductsData.Exec("insert into tbl_gen_warranty (mobile_slno, fcc_set) values ('RL-SN2', 'Y')")
+                        Dim handler As New clsSerReportHandler
+                        Assert.Equal({"RL-P1", "RL-P2"}, ServiceReportsData.Column(handler.GetTechSparesRep("RL1W", "RLT1").Tables(0), "part_code"))
+                        Assert.Equal({"RL2"}, ServiceReportsData.Column(handler.GetDetailedConsumptionRep("RL1S", "RL1W", "01/11/2026", "30/11/2026", "RL-P1", "15", "W").Tables(0), "ord_no"))
+                        Assert.Equal({"RL-P1", "RL-P2"}, ServiceReportsData.Column(handler.GetDetailedConsumptionWithRep("RL1S", "RL1W", #11/3/2026#, #11/3/2026#, "", "W").Tables(0), "part_code"))
+                        Dim consumed As DataTable = handler.GetSpareConsumedRep("RL1W", "2026-11-01", "2026-11-30", "W").Tables(0)
+                        Assert.Equal({"RL-P1:3", "RL-P2:1"}, (From r As DataRow In consumed.Rows Select r("part_code") & ":" & r("qty")).ToArray())
+                        Dim statistics As DataRow = handler.GetSpareConsumedStatisticsRep("RL1W", "2026-11-01", "2026-11-30").Tables(0).Rows(0)
+                        Assert.Equal({"RL-P1", "2", "3", "4"}, {CStr(statistics("part_code")), CStr(statistics("orders")), CStr(statistics("qty")), CDec(statistics("charge")).ToString("0")})
+                        Assert.Equal(2, handler.GetSpareConsumedStatisticsRep2("RL1W", "", "2026-11-01", "2026-11-30").Tables(0).Rows.Count)
+                        Assert.Equal({"RL-P2 item"}, ServiceReportsData.Column(handler.GetSpareConsumedStatisticsRep2("RL1W", "RL-P2", "2026-11-01", "2026-11-30").Tables(0), "stk_desc"))
+                        Dim byPart As DataRow = handler.GetSpareConsumedRep2("RL1S", "RL1W", "2026-11-01", "2026-11-30", "S").Tables(0).Select("part_code = 'RL-P1'")(0)
+                        Assert.Equal({"RL1W place", "RL1S place", "1", "2", "3"}, {CStr(byPart("Workshop")), CStr(byPart("Showroom")), CStr(byPart("Full_Charge")), CStr(byPart("Warranty")), CStr(byPart("Total"))})
+                        Dim line As DataRow = Assert.Single(handler.GetTechSpareConsumedRep("RL1W", #11/5/2026#, "F", "Y", "Y", "W").Tables(0).Rows)
+                        Assert.Equal({"RL2", "RL1W place", "RLT1 name", "RL-P1", "7"}, {CStr(line("ord_no")), CStr(line("wksp_code")), CStr(line("user_name")), CStr(line("part_code")), CStr(line("net_estimate"))})
+                        Assert.Single(handler.GetTechSpareConsumedRep("All", #11/5/2026#, "", "", "", "").Tables(0).Select("ord_no = 'RL2'"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsNotInvoicedTests
+
+    <Fact>
+    Public Sub SumsSparesOfOrdersNotYetInvoiced()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RM1W", "W")
+                        ProductsData.NewStock("RM-P1", "RMM", "02", "3")
+                        ServiceReportsData.Order("RM1", "RM-SN1", "RMM", "RM1W", 13, "", #1/5/2026#)
+                        ServiceReportsData.Order("RM2", "RM-SN2", "RMM", "RM1W", 14, "", #1/5/2026#)
+                        ServiceReportsData.Order("RM3", "RM-SN3", "RMM", "RM1W", 15, "", #1/5/2026#)
+                        ServiceReportsData.Part("RM1", 1, "RM-P1", 1, 0)
+                        ServiceReportsData.Part("RM2", 1, "RM-P1", 2, 0)
+                        ServiceReportsData.Part("RM3", 1, "RM-P1", 5, 0)
+                        Dim issued As DataRow = Assert.Single(New clsSerReportHandler().GetSparesNotInvoiced("RM-P1").Tables(0).Rows)
+                        Assert.Equal({"RM1W", "RMM", "3"}, {CStr(issued("loc_code")), CStr(issued("model_code")), CStr(issued("issued_qty"))})
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsReorderTests
+
+    <Fact>
+    Public Sub PlansReordersFromConsumptionAndTheBulletin()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RN1W", "W")
+                        ProductsData.NewModel("RNM", "RN phone", "RNB")
+                        ProductsData.NewStock("RN-P1", "RNM", "02", "3")
+                        ServiceReportsData.Order("RN1", "RN-SN1", "RNM", "RN1W", 15, "", Today.AddMonths(-1))
+                        ServiceReportsData.Part("RN1", 1, "RN-P1", 3, 0)
+                        ProductsData.Exec("insert into tbl_gen_stock_on_hand (loc_code, stk_code, mobile_type, qty) values ('RN1W', 'RN-P1', 'SL', 1)")
+                        ProductsData.Exec("insert into tbl_mst_ranges (description, type_code, range1, range2, given_value) values ('RN discontinued', 'disDate', 1, 2, 3)")
+                        Dim handler As New clsSerReportHandler
+                        Assert.Equal(0, handler.UploadBulletin("RN-P1", "2"))
+                        Assert.Equal(0, handler.UploadBulletin("RN-P1", "5"))
+                        Dim from As String = Today.AddMonths(-2).ToString("yyyy-MM-dd")
+                        Dim plan As DataRow = Assert.Single(handler.GetSpareMinQty("RN1W", from, Today.ToString("yyyy-MM-dd")).Tables(0).Rows)
+                        Assert.Equal({"3", "1", "5", "4"}, {CStr(plan("consumed")), CStr(plan("on_hand")), CStr(plan("min_level")), CStr(plan("order_qty"))})
+                        Dim estimate As DataRow = handler.GetEstimateOrder().Tables(0).Select("stk_code = 'RN-P1'")(0)
+                        Assert.Equal({"RN phone", "3", "5", "5", "-4"}, {CStr(estimate("model_desc")), CStr(estimate("lastMonth")), CStr(estimate("HOT")), CStr(estimate("eval")), CStr(estimate("onHand-eval"))})
+                        Assert.Single(handler.GetOrderDetails().Tables(0).Select("description = 'RN discontinued'"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsLifetimeTests
+
+    <Fact>
+    Public Sub GivesThePhoneAgeAtEachOrder()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RP1W", "W")
+                        ServiceReportsData.Order("RP1", "RP-SN1", "RPM", "RP1W", 15, "", #3/2/2026#)
+                        ServiceReportsData.Order("RP2", "RP-SN1", "RPM", "RP1W", 15, "", #3/20/2026#)
+                        ProductsData.Exec("insert into tbl_gen_warranty (mobile_slno, wty_start_dt) values ('RP-SN1', @p0)", #1/1/2026#)
+                        Dim orders As DataTable = New clsSerReportHandler().GetMobileLifetime("RP1W", #3/1/2026#, #3/2/2026#, "W").Tables(0)
+                        Assert.Equal({"RP1:60"}, (From r As DataRow In orders.Rows Select r("ord_no") & ":" & r("lifetime_days")).ToArray())
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsWorkshopChangeTests
+
+    <Fact>
+    Public Sub ListsOrdersMovedToAnotherWorkshop()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RQ1W", "W")
+                        ServiceReportsData.Location("RQ2W", "W")
+                        ServiceReportsData.Order("RQ1", "RQ-SN1", "RQM", "RQ1W", 18, "", #12/1/2026#, billing:="C")
+                        ServiceReportsData.Order("RQ2", "RQ-SN1", "RQM", "RQ2W", 4, "", #12/2/2026#)
+                        ServiceReportsData.SetOrder("RQ1", "ord_no_new", "RQ2")
+                        ServiceReportsData.SetOrder("RQ2", "ord_no_prev", "RQ1")
+                        ProductsData.Exec("insert into tbl_ser_order_status (ord_no, event_seq_no, status, logout_dt) values ('RQ1', 1, 17, @p0)", #12/2/2026 6:00:00 PM#)
+                        Dim handler As New clsSerReportHandler
+                        Dim moved As DataRow = Assert.Single(handler.GetWorkshopChangeRep(#12/2/2026#, #12/2/2026#, "W").Tables(0).Rows)
+                        Assert.Equal({"RQ-SN1", "RQ1", "RQ1W place", "RQ2", "RQ2W place"}, {CStr(moved(1)), CStr(moved(2)), CStr(moved(3)), CStr(moved(4)), CStr(moved(5))})
+                        Assert.Equal("C", Assert.Single(handler.GetWorkshopChangeRepNew(#12/1/2026#, #12/2/2026#, "W").Tables(0).Rows)("billing_type"))
+                        Assert.Empty(handler.GetWorkshopChangeRep(#12/3/2026#, #12/9/2026#, "W").Tables(0).Rows)
                     End Sub)
     End Sub
 
