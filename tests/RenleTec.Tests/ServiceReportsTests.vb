@@ -495,3 +495,132 @@ Public Class ServiceReportsWorkshopChangeTests
     End Sub
 
 End Class
+
+Public Class ServiceReportsCalibrationTests
+
+    <Fact>
+    Public Sub ListsEquipmentDueForCalibration()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RS1W", "W")
+                        ProductsData.Exec("insert into tbl_mst_tool_equip_hdr (equip_no, equip_desc) values ('RS-EQ1', 'Oscilloscope'), ('RS-EQ2', 'Power supply')")
+                        ProductsData.Exec("insert into tbl_mst_tool_equip_det (equip_no, equip_slno, loc_code, calib_due_dt) values ('RS-EQ1', 'S1', 'RS1W', @p0), ('RS-EQ2', 'S2', 'RS1W', @p1), ('RS-EQ1', 'S3', 'RS1W', @p2)",
+                                          #2/28/2026 3:00:00 PM#, #2/10/2026#, #3/1/2026#)
+                        Dim handler As New clsSerReportHandler
+                        Dim due As DataTable = handler.GetCallibrationRep("RS1W", "", "2026-02-01", "2026-02-28").Tables(0)
+                        Assert.Equal({"S2", "S1"}, ServiceReportsData.Column(due, "equip_slno"))
+                        Assert.Equal({"Oscilloscope"}, ServiceReportsData.Column(handler.GetCallibrationRep("All", "RS-EQ1", "2026-02-01", "2026-02-28").Tables(0), "equip_desc"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsCallCenterTests
+
+    <Fact>
+    Public Sub ShowsACustomersOrdersAndInvoices()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ProductsData.Exec("insert into tbl_mst_customer (custm_code, custm_name, phone1) values (9401, 'RT customer', '777')")
+                        ServiceReportsData.Order("RT1", "RT-SN1", "RTM", "", 15, "", #1/10/2026#)
+                        ServiceReportsData.Order("RT2", "RT-SN2", "RTM", "", 4, "", #1/12/2026#)
+                        ProductsData.Exec("update tbl_ser_order set custm_code = 9401 where ord_no in ('RT1', 'RT2')")
+                        ProductsData.Exec("insert into tbl_ser_invoice_hdr (inv_no, ord_no, custm_code, mobile_slno, model_code, pmt_amt) values ('RT-I1', 'RT1', 9401, 'RT-SN1', 'RTM', 12.5)")
+                        ProductsData.Exec("insert into tbl_ser_invoice_det (inv_no, line_no, stk_code, stk_desc) values ('RT-I1', 1, 'RT-P1', 'Screen'), ('RT-I1', 2, 'RT-P2', 'Battery')")
+                        Dim handler As New clsSerReportHandler
+                        Dim history As DataTable = handler.GetCallCenterRep("9401", "", "").Tables(0)
+                        Assert.Equal({"RT2", "RT1"}, ServiceReportsData.Column(history, "ord_no"))
+                        Assert.Equal("RT customer", history.Rows(0)("custm_name"))
+                        Assert.Equal({"RT2"}, ServiceReportsData.Column(handler.GetCallCenterRep("9401", "RT-SN2", "P").Tables(0), "ord_no"))
+                        Assert.Empty(handler.GetCallCenterRep("", "RT-SN1", "P").Tables(0).Rows)
+                        Assert.Equal({"Screen", "Battery"}, ServiceReportsData.Column(handler.GetCallCenterInvoiceRep("", "RT-SN1").Tables(0), "stk_desc"))
+                        Assert.Equal(2, handler.GetCallCenterInvoiceRep("9401", "").Tables(0).Rows.Count)
+                        Assert.Equal(12.5D, CDec(handler.GetCallCenterInvoiceRep("9401", "RT-SN1").Tables(0).Rows(0)("pmt_amt")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsTechArgsTests
+
+    <Fact>
+    Public Sub ClearsAndFillsTheTechnicianScores()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ProductsData.Exec("insert into tbl_mst_ranges (type_code, range1, range2, given_value) values ('bounce', 9000, 9050, 10), ('bounce', 9051, 9100, 5), ('cs', 9000, 9100, 8)")
+                        Dim handler As New clsSerReportHandler
+                        Assert.True(handler.FillTechArgs("RU0", "901", "901", "1", "N", ""))
+                        Assert.True(handler.ClearTechArgs())
+                        Assert.Equal(0, CInt(ProductsData.Scalar("select count(*) from tbl_mst_args_user")))
+                        Assert.True(handler.FillTechArgs("RU1", "907.5", "902", "2.5", "Y", "manual score"))
+                        Dim score As String = CStr(ProductsData.Scalar("select convert(varchar(10), bounce) + '/' + convert(varchar(10), cs) + '/' + manual + '/' + reason from tbl_mst_args_user where sahli_code = 'RU1'"))
+                        Assert.Equal("5/8/Y/manual score", score)
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsSerialReceiptTests
+
+    <Fact>
+    Public Sub FindsTheReceiptAndCustomsOfSerials()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RV1G", "G")
+                        ProductsData.Exec("insert into tbl_str_receipt_hdr (rec_no, loc_code, trn_dt) values ('RV-R1', 'RV1G', @p0), ('RV-R2', 'RV1G', @p1)", #2/1/2026#, #2/5/2026#)
+                        ProductsData.Exec("insert into tbl_str_receipt_det (rec_no, mobile_slno) values ('RV-R1', 'RV-SN1'), ('RV-R2', 'RV-SN2'), ('RV-R2', 'RV-SN3')")
+                        ProductsData.Exec("insert into tbl_gen_warranty (mobile_slno, customs_info) values ('RV-SN1', 11), ('RV-SN2', 22), ('RV-SN3', 33)")
+                        Dim found As DataTable = New clsSerReportHandler().FillInfoBySn("('RV-SN1','RV-SN2')").Tables(0)
+                        Assert.Equal({"RV-SN2", "RV-SN1"}, ServiceReportsData.Column(found, "mobile_slno"))
+                        Assert.Equal({"RV-R2", "RV1G place", "22"}, {CStr(found.Rows(0)("rec_no")), CStr(found.Rows(0)("loc_name")), CStr(found.Rows(0)("customs_info"))})
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ServiceReportsRepairOrderTests
+
+    <Fact>
+    Public Sub ReportsRepairOrdersTheirPartsAndTheStsExtract()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ServiceReportsData.Location("RW1W", "W")
+                        ServiceReportsData.User("RWT1", "U006", "RW1W")
+                        ServiceReportsData.User("RWQ1", "U006", "RW1W")
+                        ProductsData.NewStock("RW-P1", "RWM", "02", "3")
+                        ProductsData.Exec("insert into tbl_mst_customer (custm_code, custm_name, phone1) values (9501, 'RW customer', '0965')")
+                        ServiceReportsData.Order("RW1", "RW-SN1", "RWM", "RW1W", 15, "RWT1", #6/1/2026#)
+                        ServiceReportsData.Order("RW2", "RW-SN2", "RWM", "RW1W", 18, "RWT1", #6/2/2026#)
+                        ProductsData.Exec("update tbl_ser_order set custm_code = 9501, logistic_in_dt = @p0, logistic_out_dt = @p1, upd_dt = @p1 where ord_no in ('RW1', 'RW2')", #6/3/2026#, #6/15/2026 7:00:00 PM#)
+                        ProductsData.Exec("update tbl_ser_order set logistic_out_dt = null where ord_no = 'RW2'")
+                        ProductsData.Exec("insert into tbl_ser_ord_estimate_hdr (ord_no, ser_code, ser_level, labour_charge, tech_rmk) values ('RW1', 'SC1', 'L2', 4, 'fixed'), ('RW2', 'SC2', 'L1', 0, 'moved')")
+                        ProductsData.Exec("insert into tbl_ser_order_alloc (ord_no, tech_code, product_code) values ('RW1', 'RWT1', 'PRD-1')")
+                        ProductsData.Exec("insert into tbl_gen_warranty (mobile_slno, wty_start_dt, wty_nol_start_dt) values ('RW-SN1', @p0, @p0)", #1/2/2026#)
+                        ProductsData.Exec("insert into tbl_ser_swap_isu (ord_no, ser_mobile_slno, swap_dt, swap_reason) values ('RW1', 'RW-NEW', @p0, 'dead')", #6/10/2026#)
+                        ProductsData.Exec("insert into tbl_ser_invoice_hdr (inv_no, ord_no, grand_total, labour_charge) values ('RW-I1', 'RW1', 20, 4)")
+                        ProductsData.Exec("insert into tbl_ser_order_status (ord_no, event_seq_no, status, user_code, login_dt) values ('RW1', 1, 11, 'RWT1', @p0), ('RW1', 2, 11, 'RWQ1', @p1)", #6/5/2026#, #6/6/2026#)
+                        ServiceReportsData.Part("RW1", 1, "RW-P1", 1, 6)
+                        ProductsData.Exec("update tbl_ser_ord_estimate_det set chargeable = 'N', sympt_code = 'RWS', fault_code = 'RWF' where ord_no = 'RW1'")
+                        ProductsData.Exec("insert into tbl_ser_repair_parts (ord_no, line_no, sympt_code, fault_code, part_code, qty) values ('RW1', 1, 'RWS', 'RWF', 'RW-P1', 1)")
+                        ProductsData.Exec("insert into tbl_mst_group (gp_code_def, gp_code, gp_desc) values ('symp', 'RWS', 'No power'), ('faul', 'RWF', 'Board')")
+                        Dim handler As New clsSerNokiaRepHandler
+                        Dim header As DataRow = Assert.Single(handler.ListDataHeader(#6/15/2026#, #6/15/2026#).Tables(0).Rows)
+                        Assert.Equal({"RW1", "SC1", "PRD-1", "01/06/2026", "RW customer", "14"}, {CStr(header(0)), CStr(header(1)), CStr(header(5)), CStr(header(10)), CStr(header(16)), CStr(header(17))})
+                        Dim nol As DataRow = Assert.Single(handler.ListDataHeaderNOL(#6/15/2026#, #6/15/2026#).Tables(0).Rows)
+                        Assert.Equal(#1/2/2026#, nol(nol.Table.Columns.Count - 1))
+                        Assert.Equal("dead", Assert.Single(handler.ListDataHeaderNOL2008(#6/15/2026#, #6/15/2026#).Tables(0).Rows)("swap_reason"))
+                        Dim report As DataRow = Assert.Single(handler.ListDataHeaderNokiaReport(#6/1/2026#, #6/30/2026#).Tables(0).Rows)
+                        Assert.Equal({"SR", "RWQ1 name", "RWT1 name", "6", "20", "25"}, {CStr(report("cust_type")), CStr(report("QC_tech")), CStr(report("tech_name")),
+                                     CDec(report("spare_charge_total_not_invoiced")).ToString("0"), CDec(report("inv_amt")).ToString("0"), CStr(report("week_"))})
+                        Assert.Equal("dead", Assert.Single(handler.ListDataHeaderNokiaReport2008(#6/1/2026#, #6/30/2026#).Tables(0).Rows)("swap_reason"))
+                        Assert.Equal("RW2", Assert.Single(handler.ListDataHeaderNOLCloseForLannodex(#6/15/2026#, #6/15/2026#).Tables(0).Rows)("ord_no"))
+                        Assert.Equal("RW-P1", Assert.Single(handler.ListDetails("RW1").Tables(0).Rows)("part_code"))
+                        Assert.Equal(1, CInt(Assert.Single(handler.ListDetailsNokiaReport("RW1").Tables(0).Rows)("part_replaced")))
+                        Dim repaired As DataRow = Assert.Single(handler.ListDetailsNew("RW1").Tables(0).Rows)
+                        Assert.Equal({"No power", "Board", "RW-P1 item"}, {CStr(repaired("sympt_desc")), CStr(repaired("fault_Desc")), CStr(repaired("part_desc"))})
+                        Dim sts As DataRow = Assert.Single(handler.GetSTSData("06/15/2026", "06/15/2026").Tables(0).Rows)
+                        Assert.Equal({"RW1", "PRD-1", "L2"}, {CStr(sts("ord_no")), CStr(sts("product_code")), CStr(sts("ser_level"))})
+                    End Sub)
+    End Sub
+
+End Class
