@@ -183,7 +183,7 @@ AS
     FROM tbl_gen_warranty w
     WHERE (isnull(@mobile_slno, '') = '' OR w.mobile_slno = @mobile_slno)
       AND (isnull(@fset, '') IN ('', 'All') OR w.fcc_set = @fset)
-      AND (isnull(@wty, '') IN ('', 'A') OR w.void_wty = @wty)
+      AND (isnull(@wty, '') = '' OR w.void_wty = @wty)
       AND (isnull(@fromDate, '') = '' OR w.upd_dt >= convert(datetime, @fromDate, 101))
       AND (isnull(@toDate, '') = '' OR w.upd_dt < dateadd(day, 1, convert(datetime, @toDate, 101)))
     ORDER BY w.mobile_slno
