@@ -376,7 +376,7 @@ Partial Public Class clsShowroomReportHandler
             strSQL += " order by CONVERT(varchar,trn_dt,103)"
             Dim params(2) As SqlParameter
             params(0) = New SqlParameter("@fromDate", clsCommonFunctions.InvertDateMonth(dateFrom))
-            params(1) = New SqlParameter("@toDate", clsCommonFunctions.InvertDateMonth(Today))
+            params(1) = New SqlParameter("@toDate", clsCommonFunctions.InvertDateMonth(dateTo))
             ' If(wksCode, "") turns Nothing into an empty string. A parameter whose Value is
             ' Nothing is not sent, and the text query would then fail for lack of @wksCode. An
             ' empty code matches only rows whose workshop code is empty.
@@ -406,7 +406,7 @@ Partial Public Class clsShowroomReportHandler
             strSQL += " order by CONVERT(varchar,trn_dt,103),tbl_ser_order.loc_code"
             Dim params(1) As SqlParameter
             params(0) = New SqlParameter("@fromDate", clsCommonFunctions.InvertDateMonth(dateFrom))
-            params(1) = New SqlParameter("@toDate", clsCommonFunctions.InvertDateMonth(Today))
+            params(1) = New SqlParameter("@toDate", clsCommonFunctions.InvertDateMonth(dateTo))
             dssearch = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, params)
             Return (dssearch)
         Catch ex As Exception

@@ -173,10 +173,9 @@ Partial Public Class clsShowroomReportHandler
             ' The codes only ever reach the statement as parameters. The SQL text itself only
             ' receives the generated names.
             strSql = strSql + " where   invoiceDetails.cat_code IN ( " + BuildCodeInList(cat_code, "@cat_code", prams) + " )"
-            ' This second list is also tested against invoiceDetails.cat_code, so a row must
-            ' appear in both lists to be counted. An empty brand_code list therefore empties the
-            ' whole result.
-            strSql = strSql + " and   invoiceDetails.cat_code IN ( " + BuildCodeInList(brand_code, "@brand_code", prams) + " ) "
+            ' The brand list is matched through the brand of the line's model. An empty brand_code
+            ' list empties the whole result.
+            strSql = strSql + " and   invoiceDetails.model_code IN (select model_code from tbl_mst_model where brand_code IN ( " + BuildCodeInList(brand_code, "@brand_code", prams) + " )) "
             ' Only locations whose loc_type is 's' are included.
             strSql = strSql + " and   location.loc_type = 's' "
             ' Both the stored trn_dt and the caller's strings are parsed with style 103, so
@@ -238,7 +237,7 @@ Partial Public Class clsShowroomReportHandler
             strSql = strSql + "   "
 
             strSql = strSql + " where   invoiceDetails.cat_code IN ( " + BuildCodeInList(cat_code, "@cat_code", prams) + " )"
-            strSql = strSql + " and   invoiceDetails.cat_code IN ( " + BuildCodeInList(brand_code, "@brand_code", prams) + " ) "
+            strSql = strSql + " and   invoiceDetails.model_code IN (select model_code from tbl_mst_model where brand_code IN ( " + BuildCodeInList(brand_code, "@brand_code", prams) + " )) "
             strSql = strSql + " and   location.loc_type = 's' "
             strSql = strSql + " and   convert(datetime,trn_dt,103) between "
             strSql = strSql + " convert(datetime,@dateFrom,103) and convert(datetime,@dateTo,103) + 1 "
