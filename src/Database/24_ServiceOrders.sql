@@ -1501,7 +1501,7 @@ AS
     VALUES (@strordno, @line_no, @strSymptomCode, @strFaultcode, @strPartcode, @strKey_repair, @strQty,
         @strQty, @spares_charge, @CCT, @repair_module, @chargeable, @show_in_bill, @billing_type, @model_code, @loc_code,
         @created_by, @created_by)
-    SELECT @strinvno = convert(varchar(10), isnull(max(convert(int, inv_no)), 0) + 1) FROM tbl_ser_invoice_hdr
+    SELECT @strinvno = convert(varchar(10), isnull(max(convert(int, inv_no)), 0) + 1) FROM tbl_ser_invoice_hdr WHERE isnumeric(inv_no) = 1
     INSERT INTO tbl_ser_invoice_hdr (inv_no, loc_code, ord_no, trn_dt, labour_charge, spare_charge_total, model_code,
         mobile_slno, custm_code, custm_name, phone1, grand_total, user_code, created_by, upd_by)
     VALUES (@strinvno, @loc_code, @strordno, @create_date, @labor_cost, @spares_total_cost, @model_code,

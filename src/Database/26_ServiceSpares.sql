@@ -26,7 +26,7 @@ AS
     WHERE ord_no = @ord_no AND req_no NOT IN (SELECT req_no FROM tbl_ser_spares_req_isu WHERE ord_no = @ord_no AND issued_qty IS NOT NULL)
     IF @req_no IS NULL
     BEGIN
-        SELECT @req_no = convert(varchar(10), isnull(max(convert(int, req_no)), 0) + 1) FROM tbl_ser_spares_req_isu
+        SELECT @req_no = convert(varchar(10), isnull(max(convert(int, req_no)), 0) + 1) FROM tbl_ser_spares_req_isu WHERE isnumeric(req_no) = 1
         SET @req_dt = getdate()
     END
     ELSE

@@ -441,7 +441,7 @@ Public Class ServiceReportsReorderTests
                         ServiceReportsData.Order("RN1", "RN-SN1", "RNM", "RN1W", 15, "", Today.AddMonths(-1))
                         ServiceReportsData.Part("RN1", 1, "RN-P1", 3, 0)
                         ProductsData.Exec("insert into tbl_gen_stock_on_hand (loc_code, stk_code, mobile_type, qty) values ('RN1W', 'RN-P1', 'SL', 1)")
-                        ProductsData.Exec("insert into tbl_mst_ranges (description, type_code, range1, range2, given_value) values ('RN discontinued', 'disDate', 1, 2, 3)")
+                        ProductsData.Exec("update tbl_mst_ranges set description = 'RN discontinued', range1 = 1, range2 = 2, given_value = 3 where type_code = 'disDate'")
                         Dim handler As New clsSerReportHandler
                         Assert.Equal(0, handler.UploadBulletin("RN-P1", "2"))
                         Assert.Equal(0, handler.UploadBulletin("RN-P1", "5"))
