@@ -347,6 +347,8 @@ Public Class ShowroomReportsTwoCardTests
                         Dim report As New clsShowroomReportHandler("")
                         Dim check As DataRow = Rows(report.jscSalesCheck(), "custm_name LIKE 'S2 *'").Single()
                         Assert.Equal(New Object() {"S2SN1", "S2SN1", "S2J1 item"}, New Object() {check("smart_slno"), check("update_slno"), check("stk_desc")})
+                        Dim sold = Rows(report.jscSales("05/12/2031", "07/12/2031"), "custm_name LIKE 'S2 *'")
+                        Assert.Equal("S2 Ann", Assert.Single(sold)("custm_name"))
                     End Sub)
     End Sub
 
