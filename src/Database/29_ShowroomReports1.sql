@@ -114,8 +114,8 @@ AS
     SET @qty = CONVERT(int, @inputQty)
     SET @price = CONVERT(decimal(18,3), @inputPrice)
     SELECT o.offer_no, o.offer_desc, @stk_code AS stk_code, @qty AS qty, @price AS price,
-           CASE d.value_type WHEN '%' THEN @price * @qty * d.value / 100 ELSE ISNULL(d.value, 0) END AS discount,
-           @price * @qty - CASE d.value_type WHEN '%' THEN @price * @qty * d.value / 100 ELSE ISNULL(d.value, 0) END AS net_price
+           CONVERT(decimal(18,3), CASE d.value_type WHEN '%' THEN @price * @qty * d.value / 100 ELSE ISNULL(d.value, 0) END) AS discount,
+           CONVERT(decimal(18,3), @price * @qty - CASE d.value_type WHEN '%' THEN @price * @qty * d.value / 100 ELSE ISNULL(d.value, 0) END) AS net_price
     FROM tbl_mst_new_offer_hdr o
          INNER JOIN tbl_mst_new_offer_det d ON (d.offer_no = o.offer_no AND d.line_kind = 'D')
     WHERE o.active = 'Y'
@@ -159,7 +159,7 @@ CREATE PROCEDURE spr_shw_offer_discount
 AS
     SET NOCOUNT ON
     SELECT o.offer_no, o.offer_desc, s.stk_code, CONVERT(int, q.item) AS qty,
-           CASE d.value_type WHEN '%' THEN s.sel_price * CONVERT(int, q.item) * d.value / 100 ELSE ISNULL(d.value, 0) END AS offer_discount
+           CONVERT(decimal(18,3), CASE d.value_type WHEN '%' THEN s.sel_price * CONVERT(int, q.item) * d.value / 100 ELSE ISNULL(d.value, 0) END) AS offer_discount
     FROM dbo.udf_split_list(@stock_codes) c
          INNER JOIN dbo.udf_split_list(@Qtys) q ON (q.pos = c.pos)
          INNER JOIN tbl_mst_stock s ON (s.stk_code = c.item)

@@ -48,6 +48,14 @@ Friend Module ShowroomReportsOneData
              inv, stk, qty, price, model, cat, slno)
     End Sub
 
+    Function Scalar(ByVal sql As String, ByVal ParamArray values() As Object) As Object
+        Dim parms(values.Length - 1) As SqlParameter
+        For i As Integer = 0 To values.Length - 1
+            parms(i) = New SqlParameter("@p" & i, values(i))
+        Next
+        Return SqlHelper.ExecuteScalar(Connection(), CommandType.Text, sql, parms)
+    End Function
+
     ''' <summary>The values of one column of a table, in row order.</summary>
     Function Column(ByVal table As DataTable, ByVal name As String) As String()
         Return (From r As DataRow In table.Rows Select Convert.ToString(r(name))).ToArray()
@@ -82,6 +90,125 @@ Public Class ShowroomReportsOneCashBookTests
                         End Using
                         Assert.Equal({"01", "02"}, (From r As DataRow In lines.Rows Order By r("cat_code") Select CStr(r("cat_code"))).ToArray())
                         Assert.Equal(100D, CDec(lines.Compute("sum(final_price)", "")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneOfferEngineTests
+
+    <Fact>
+    Public Sub PricesABasketUnderTheOffersItMeets()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Location("OE1", "S", "R")
+                        ShowroomReportsOneData.Location("OE2", "S", "R")
+                        ShowroomReportsOneData.Model("OEM", "OEB")
+                        ShowroomReportsOneData.Stock("OE-A", "OEM", "O1", 200D)
+                        ShowroomReportsOneData.Stock("OE-B", "OEX", "O1", 50D)
+                        ShowroomReportsOneData.OnHand("OE1", "OE-A", "SL", 1)
+                        ShowroomReportsOneData.OnHand("OE2", "OE-A", "SL", 4)
+                        Dim shop As New clsShowroom
+                        ' 10% off an OE-A bought with at least 2; 15 off any item of the model OEM
+                        shop.addOffer("OE percent", "2014-01-01", "2099-12-31", "P", "1", "", "", "", "", "", "OE-A", "2", "N", "", "", "", "", "", "", "", "%", "10")
+                        shop.addOffer("OE amount", "2014-01-01", "2099-12-31", "P", "1", "", "", "", "", "OEM", "", "", "N", "", "", "", "", "", "", "", "A", "15")
+                        Dim percent As Integer = CInt(ShowroomReportsOneData.Scalar("select offer_no from tbl_mst_new_offer_hdr where offer_desc = 'OE percent'"))
+                        Dim report As New clsShowroomReportHandler("'O1'")
+                        Dim offers As DataTable = report.getOffers("OE-A", "2", "200")
+                        Assert.Equal({"OE percent", "OE amount"}, ShowroomReportsOneData.Column(offers, "offer_desc"))
+                        Assert.Equal({"40.000", "15.000"}, ShowroomReportsOneData.Column(offers, "discount"))
+                        Assert.Equal(0, report.getOffers("OE-A", "1", "200").Select("offer_desc = 'OE percent'").Length)
+                        Dim applied As DataTable = report.applayOffers("OE-A", "2", "200", percent.ToString())
+                        Assert.Equal(360D, CDec(applied.Rows(0)("net_price")))
+                        Assert.Equal(0, report.applayOffers("OE-B", "2", "50", percent.ToString()).Rows.Count)
+                        Dim basket As DataTable = report.offerDiscount("'OE-A','OE-B'", "2,1", "OE1").Tables(0)
+                        Assert.Equal({"40.000", "15.000"}, ShowroomReportsOneData.Column(basket, "offer_discount"))
+                        Dim prices As DataTable = report.getItemPrice("'OE-A','OE-B'").Tables(0)
+                        Assert.Equal({"200.000", "50.000"}, (From r As DataRow In prices.Rows Order By r("stk_code") Select CStr(r("sel_price"))).ToArray())
+                        Assert.Equal({"OE2 shop", "OE1 shop"}, ShowroomReportsOneData.Column(report.getStockAvailability("OE-A").Tables(0), "Location"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneOfferReportTests
+
+    <Fact>
+    Public Sub ListsOffersAndTheDiscountsAShowroomGaveAndTookBack()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim shop As New clsShowroom
+                        shop.addNewOffer("OR_USER", "V", "OR open", "OR open offer", "1/1/2014", "31/12/2099", "Y", "P", "", "5", "1", "")
+                        shop.addNewOffer("OR_USER", "V", "OR closed", "OR closed offer", "1/1/2014", "31/12/2099", "N", "P", "", "5", "1", "")
+                        Dim report As New clsShowroomReportHandler("'01'")
+                        Dim offers As DataTable = report.offerActive("V", "Y").Tables(0)
+                        Assert.Contains("OR open offer", ShowroomReportsOneData.Column(offers, "offer_desc"))
+                        Assert.DoesNotContain("OR closed offer", ShowroomReportsOneData.Column(offers, "offer_desc"))
+                        ShowroomReportsOneData.Invoice("OR-I1", "OR1", #3/7/2014 10:00#, "ORU", 100D)
+                        ShowroomReportsOneData.Invoice("OR-I2", "OR1", #3/7/2014 11:00#, "ORU", 100D)
+                        ShowroomReportsOneData.Exec("update tbl_sal_invoice_hdr set offer_discount = 12 where inv_no in ('OR-I1', 'OR-I2')")
+                        ShowroomReportsOneData.Exec("insert into tbl_sal_return_hdr (ret_no, loc_code, custm_inv_no, trn_dt) values ('OR-R1', 'OR1', 'OR-I2', @p0)", #3/9/2014 12:00#)
+                        Assert.Equal(24D, CDec(report.offerDiscountShw("OR1", #3/7/2014#).Tables(0).Rows(0)("offer_discount")))
+                        Assert.Equal(12D, CDec(report.offerDiscountReturnShw("OR1", #3/9/2014#).Tables(0).Rows(0)("offer_discount")))
+                        Assert.Equal(0D, CDec(report.offerDiscountReturnShw("OR1", #3/7/2014#).Tables(0).Rows(0)("offer_discount")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneSavingTests
+
+    <Fact>
+    Public Sub AddsUpTheSavingOfABasketAndOfTheSales()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_province (province_code, branch_code) values ('SVP', 'SVB')")
+                        ShowroomReportsOneData.Location("SV1", "S", "R")
+                        ShowroomReportsOneData.Location("SV2", "S", "R")
+                        ShowroomReportsOneData.Exec("update tbl_mst_location set province_code = 'SVP' where loc_code = 'SV1'")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name) values ('SVU', 'SV seller')")
+                        ShowroomReportsOneData.Stock("SV-A", "SVM", "01", 100D, 5D)
+                        ShowroomReportsOneData.Stock("SV-B", "SVM", "01", 100D, 2D)
+                        Dim report As New clsShowroomReportHandler("'01'")
+                        Assert.Equal(12D, CDec(report.saving("'SV-A','SV-A','SV-B'").Tables(0).Rows(0)("saving")))
+                        ShowroomReportsOneData.Invoice("SV-I1", "SV1", #3/7/2014 10:00#, "SVU", 200D)
+                        ShowroomReportsOneData.InvoiceLine("SV-I1", "SV-A", "SVM", "01", 2, 200D)
+                        ShowroomReportsOneData.Invoice("SV-I2", "SV1", #3/8/2014 10:00#, "SVU", 100D)
+                        ShowroomReportsOneData.InvoiceLine("SV-I2", "SV-B", "SVM", "01", 1, 100D)
+                        ShowroomReportsOneData.Invoice("SV-I3", "SV2", #3/8/2014 10:00#, "SVU", 100D)
+                        ShowroomReportsOneData.InvoiceLine("SV-I3", "SV-B", "SVM", "01", 1, 100D)
+                        Dim byShop As DataTable = report.savingReport("7/3/2014", "8/3/2014", "SVB").Tables(0)
+                        Assert.Equal({"SV1"}, ShowroomReportsOneData.Column(byShop, "loc_code"))
+                        Assert.Equal(12D, CDec(byShop.Rows(0)("saving")))
+                        Assert.Equal(10D, CDec(report.savingReport2008("7/3/2014", "7/3/2014", "SVB").Tables(0).Rows(0)("saving")))
+                        Dim bySeller As DataTable = report.savingSalesReport("7/3/2014", "8/3/2014", "").Tables(0)
+                        Assert.Equal({"SV seller", "SV seller"}, ShowroomReportsOneData.Column(bySeller, "user_name"))
+                        Assert.Equal({"12.000", "2.000"}, ShowroomReportsOneData.Column(bySeller, "saving"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneProductWiseTests
+
+    <Fact>
+    Public Sub AddsUpEachProductOverTheShowroomsChosen()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Location("PW1", "S", "R")
+                        ShowroomReportsOneData.Location("PW2", "S", "R")
+                        ShowroomReportsOneData.Location("PWG", "G", "R")
+                        ShowroomReportsOneData.Stock("PW-A", "PWM", "01", 10D)
+                        ShowroomReportsOneData.Stock("PW-B", "PWM", "01", 10D)
+                        ShowroomReportsOneData.OnHand("PW1", "PW-A", "SL", 2)
+                        ShowroomReportsOneData.OnHand("PW2", "PW-A", "SL", 3)
+                        ShowroomReportsOneData.OnHand("PWG", "PW-A", "SL", 50)
+                        ShowroomReportsOneData.OnHand("PW2", "PW-B", "SL", 1)
+                        Dim report As New clsShowroomReportHandler("'01'")
+                        Dim all As DataTable = report.listShwProdWiseReport("", "PWM", "", "").Tables(0)
+                        Assert.Equal({"PW-A", "PW-B"}, ShowroomReportsOneData.Column(all, "stk_code"))
+                        Assert.Equal({"5", "1"}, ShowroomReportsOneData.Column(all, "qty"))
+                        Assert.Equal({"3", "1"}, ShowroomReportsOneData.Column(report.listShwProdWiseReport2008("", "PWM", "PW2", "").Tables(0), "qty"))
                     End Sub)
     End Sub
 
