@@ -21,7 +21,7 @@ Friend Module ShowroomReportsOneData
     End Sub
 
     Sub Location(ByVal code As String, ByVal type As String, ByVal type2 As String, Optional ByVal warehouse As String = Nothing)
-        Exec("insert into tbl_mst_location (loc_code, loc_name, loc_type, loc_type2, active, warehouse_code) values (@p0, @p1, @p2, @p3, 'Y', @p4)",
+        Exec("insert into tbl_mst_location (loc_code, loc_name, loc_type, loc_type2, active, warehouse_code, int7) values (@p0, @p1, @p2, @p3, 'Y', @p4, 0)",
              code, code & " shop", type, type2, warehouse)
     End Sub
 
@@ -55,6 +55,17 @@ Friend Module ShowroomReportsOneData
         Next
         Return SqlHelper.ExecuteScalar(Connection(), CommandType.Text, sql, parms)
     End Function
+
+    Sub Serial(ByVal slno As String, ByVal loc As String, ByVal stk As String, ByVal model As String, ByVal created As Date)
+        Exec("insert into tbl_gen_warranty (mobile_slno, stk_code, loc_code, mobile_type, model_code, created_dt) values (@p0, @p1, @p2, 'SL', @p3, @p4)",
+             slno, stk, loc, model, created)
+    End Sub
+
+    Sub UserTypeCategories(ByVal userType As String, ByVal ParamArray cats() As String)
+        For Each cat As String In cats
+            Exec("insert into tbl_umt_usertype_category (user_type, cat_code) values (@p0, @p1)", userType, cat)
+        Next
+    End Sub
 
     ''' <summary>The values of one column of a table, in row order.</summary>
     Function Column(ByVal table As DataTable, ByVal name As String) As String()
@@ -209,6 +220,144 @@ Public Class ShowroomReportsOneProductWiseTests
                         Assert.Equal({"PW-A", "PW-B"}, ShowroomReportsOneData.Column(all, "stk_code"))
                         Assert.Equal({"5", "1"}, ShowroomReportsOneData.Column(all, "qty"))
                         Assert.Equal({"3", "1"}, ShowroomReportsOneData.Column(report.listShwProdWiseReport2008("", "PWM", "PW2", "").Tables(0), "qty"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneShowroomStockTests
+
+    Private Shared Sub MakeStock()
+        ShowroomReportsOneData.Location("SH1", "S", "R")
+        ShowroomReportsOneData.Location("SH2", "S", "R")
+        ShowroomReportsOneData.Model("SHM", "SHB")
+        ShowroomReportsOneData.Stock("SH-A", "SHM", "S1", 10D)
+        ShowroomReportsOneData.Stock("SH-B", "SHM", "S2", 10D)
+        ShowroomReportsOneData.Stock("SH-C", "SHN", "S1", 10D)
+        ShowroomReportsOneData.OnHand("SH1", "SH-A", "SL", 3)
+        ShowroomReportsOneData.OnHand("SH2", "SH-A", "LO", 1)
+        ShowroomReportsOneData.OnHand("SH2", "SH-B", "SL", 2)
+        ShowroomReportsOneData.OnHand("SH1", "SH-B", "SP", 0)
+        ShowroomReportsOneData.UserTypeCategories("SHT", "S1", "S2")
+    End Sub
+
+    <Fact>
+    Public Sub ListsWhatTheShowroomsHaveAndHaveNot()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        MakeStock()
+                        Dim report As New clsShowroomReportHandler("'S1','S2'", "")
+                        Dim available As DataTable = report.listShwStockOnHand("SHU", "R", "", "", "", "", "S1", "").Tables(0)
+                        Assert.Equal({"SH1/SH-A/3", "SH2/SH-A/1"}, (From r As DataRow In available.Rows Select r("loc_code") & "/" & r("stk_code") & "/" & r("qty")).ToArray())
+                        Assert.Equal({"SH-B"}, ShowroomReportsOneData.Column(report.listShwStockOnHand("SHU", "R", "", "", "", "", "S2", "SHB").Tables(0), "stk_code"))
+                        Dim zero As DataTable = report.listShwStockOnHandWithoutService("SHU", "R", "", "", "SH1", "", "S2", "", "SP").Tables(0)
+                        Assert.Equal({"0"}, ShowroomReportsOneData.Column(zero, "qty"))
+                        Assert.Equal(0, report.listShwStockOnHandWithoutService("SHU", "R", "", "", "SH1", "", "S2", "", "SP", 1).Tables(0).Rows.Count)
+                        Assert.Equal({"SH-C"}, ShowroomReportsOneData.Column(report.listShwStockOnHandNot("SHU", "R", "", "", "SH1", "", "S1", "").Tables(0), "stk_code"))
+                        Assert.Equal({"SH-A", "SH-B", "SH-C"}, ShowroomReportsOneData.Column(report.listShwStockOnHandNotWithoutServiceOption("SHU", "R", "", "", "SH1", "", "ZZ", "", "SP").Tables(0), "stk_code"))
+                        Assert.Equal({"SH2/SH-A"}, (From r As DataRow In report.listShwStockOnHandLoaner("SHU", "R", "", "", "", "", "SHT").Tables(0).Rows Select r("loc_code") & "/" & r("stk_code")).ToArray())
+                        Assert.Equal(0, report.listShwStockOnHandLoaner2008("SHU", "R", "", "", "SH1", "", "SHT").Tables(0).Rows.Count)
+                        Dim filtered As DataTable = report.listFilterStockQuantity("SHU", "R", "", "SHM", "", "SHT").Tables(0)
+                        Assert.Equal({"SH-A/4", "SH-B/2"}, (From r As DataRow In filtered.Rows Select r("stk_code") & "/" & r("qty")).ToArray())
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneCompanyStockTests
+
+    <Fact>
+    Public Sub ListsTheStockOnHandNowThenAndByBrand()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Location("CS1", "S", "R")
+                        ShowroomReportsOneData.Location("CS2", "G", "R")
+                        ShowroomReportsOneData.Model("CSM", "CSB")
+                        ShowroomReportsOneData.Model("CSN", "CSC")
+                        ShowroomReportsOneData.Stock("CS-A", "CSM", "C1", 10D)
+                        ShowroomReportsOneData.Stock("CS-B", "CSN", "C1", 10D)
+                        ShowroomReportsOneData.Stock("CS-C", "CSN", "C2", 10D)
+                        ShowroomReportsOneData.OnHand("CS1", "CS-A", "SL", 2)
+                        ShowroomReportsOneData.OnHand("CS2", "CS-A", "SL", 5)
+                        ShowroomReportsOneData.OnHand("CS2", "CS-B", "SL", 1)
+                        ShowroomReportsOneData.OnHand("CS2", "CS-C", "SL", 9)
+                        ShowroomReportsOneData.Exec("insert into tbl_umt_location (user_code, loc_code) values ('CSU', 'CS2')")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name, loc_code) values ('CSU', 'CS user', 'CS1')")
+                        ShowroomReportsOneData.Exec("insert into tbl_str_snapshot (loc_code, stk_code, qty, mobile_type, created_dt) values ('CS2', 'CS-A', 8, 'SL', @p0)", #3/7/2014 20:00#)
+                        ShowroomReportsOneData.UserTypeCategories("CST", "C1")
+                        Dim report As New clsShowroomReportHandler("'C1'")
+                        Dim total As DataTable = report.listTotalStkOnHandReport("", "R", "", "", "", "C1", "CST").Tables(0)
+                        Assert.Equal({"CS-A/7", "CS-B/1"}, (From r As DataRow In total.Rows Select r("stk_code") & "/" & r("qty")).ToArray())
+                        Assert.Equal({"CS2/CS-A/5", "CS2/CS-B/1"}, (From r As DataRow In report.ListStkOnHandDataSet("CSU", "R", "", "", "", "C1", "CST").Tables(0).Rows Select r("loc_code") & "/" & r("stk_code") & "/" & r("qty")).ToArray())
+                        Dim listed As New DataTable
+                        Using reader As SqlDataReader = report.ListStkOnHandReader("CSU", "R", "", "", "CS1", "C1", "CST")
+                            listed.Load(reader)
+                        End Using
+                        Assert.Equal({"CS-A"}, ShowroomReportsOneData.Column(listed, "stk_code"))
+                        Assert.Equal({"8"}, ShowroomReportsOneData.Column(report.ListStkOnHandDataSetHistory("", "R", "", "", "", "C1", "7/3/2014", "CST").Tables(0), "qty"))
+                        Assert.Equal(0, report.ListStkOnHandDataSetHistory2008("", "R", "", "", "", "C1", "8/3/2014", "CST").Tables(0).Rows.Count)
+                        Assert.Equal({"CS-B"}, ShowroomReportsOneData.Column(report.ListStkOnHandDataSetBrand("", "R", "", "", "", "C1", "CSC", "CST").Tables(0), "stk_code"))
+                        Assert.Equal({"CS-A", "CS-A"}, ShowroomReportsOneData.Column(report.ListStkOnHandDataSetBrand2008("", "R", "", "", "", "C1", "CSB", "CST").Tables(0), "stk_code"))
+                        Assert.Equal({"CS-A/2"}, (From r As DataRow In report.listSalableStockOnHand("CSU", "").Tables(0).Rows Select r("stk_code") & "/" & r("qty")).ToArray())
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneUnsoldTests
+
+    <Fact>
+    Public Sub ListsUnsoldSerialsModelsAndAgedStock()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Location("US1", "S", "R")
+                        ShowroomReportsOneData.Location("US2", "S", "R")
+                        ShowroomReportsOneData.Model("USM", "USB")
+                        ShowroomReportsOneData.Model("USN", "USC")
+                        ShowroomReportsOneData.Stock("US-A", "USM", "U1", 10D)
+                        ShowroomReportsOneData.Stock("US-B", "USN", "U1", 10D)
+                        ShowroomReportsOneData.Serial("US-S1", "US1", "US-A", "USM", Today.AddDays(-40))
+                        ShowroomReportsOneData.Serial("US-S2", "US1", "US-A", "USM", Today.AddDays(-5))
+                        ShowroomReportsOneData.Serial("US-S3", "US2", "US-B", "USN", Today.AddDays(-100))
+                        Dim report As New clsShowroomReportHandler("'U1'")
+                        Dim serials As DataTable = report.listShwNotSoldSLNO("US1", "U1").Tables(0)
+                        Assert.Equal({"US-S1", "US-S2"}, ShowroomReportsOneData.Column(serials, "mobile_slno"))
+                        Assert.Equal({"40", "5"}, ShowroomReportsOneData.Column(serials, "dif"))
+                        Assert.Equal({"US-A/2"}, (From r As DataRow In report.listShwNotSoldSLNO2("US1", "U1").Tables(0).Rows Select r("stk_code") & "/" & r("qty")).ToArray())
+                        Assert.Equal(1, report.listShwNotSoldSLNO22008("US2", "U1").Tables(0).Rows.Count)
+                        Assert.Equal({"US-S3"}, ShowroomReportsOneData.Column(report.listShwNotSoldSLNOByModel("U1", "USC", "").Tables(0), "mobile_slno"))
+                        Assert.Equal({"US-S3", "US-S1", "US-S2"}, ShowroomReportsOneData.Column(report.listShwNotSoldSLNOByModelNoProcedure("U1", {"'USB',", "'USC'"}).Tables(0), "mobile_slno"))
+                        ShowroomReportsOneData.OnHand("US1", "US-A", "SL", 2)
+                        ShowroomReportsOneData.OnHand("US2", "US-B", "SL", 1)
+                        ShowroomReportsOneData.Invoice("US-I1", "US1", Today.AddDays(-3), "USU", 10D)
+                        ShowroomReportsOneData.InvoiceLine("US-I1", "US-A", "USM", "U1", 1, 10D)
+                        Assert.Equal({"US2/USN"}, (From r As DataRow In CType(report.notSoldModels(30, "'US1','US2'"), DataSet).Tables(0).Rows Select r("loc_code") & "/" & r("model_code")).ToArray())
+                        Assert.Equal(2, report.notSoldModels2008(2, "'US1','US2'").Tables(0).Rows.Count)
+                        Dim aged As DataTable = report.showroomAgedStocks("U1", "", "US1").Tables(0)
+                        Assert.Equal({"1", "1", "0"}, {aged.Rows(0)("days_0_30").ToString(), aged.Rows(0)("days_31_60").ToString(), aged.Rows(0)("days_over_90").ToString()})
+                        Assert.Equal({"1"}, ShowroomReportsOneData.Column(report.showroomAgedStocks2008("U1", "USC", "").Tables(0), "days_over_90"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneMovementTests
+
+    <Fact>
+    Public Sub TracesWhereASerialWent()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Exec("insert into tbl_str_transfer_hdr (trf_no, trn_dt) values ('MV-T1', @p0)", #3/1/2014#)
+                        ShowroomReportsOneData.Exec("insert into tbl_str_transfer_det (mobile_slno, from_loc_code, to_loc_code, trf_no, qty, stk_code) values ('MV-S1', 'MVG', 'MV1', 'MV-T1', 1, 'MV-A')")
+                        ShowroomReportsOneData.Invoice("MV-I1", "MV1", #3/5/2014#, "MVU", 10D)
+                        ShowroomReportsOneData.InvoiceLine("MV-I1", "MV-A", "MVM", "01", 1, 10D, "MV-S1")
+                        Dim line As Integer = CInt(ShowroomReportsOneData.Scalar("select line_no from tbl_sal_invoice_det where inv_no = 'MV-I1'"))
+                        ShowroomReportsOneData.Exec("insert into tbl_sal_return_hdr (ret_no, loc_code, custm_inv_no, trn_dt) values ('MV-R1', 'MV1', 'MV-I1', @p0)", #3/6/2014#)
+                        ShowroomReportsOneData.Exec("insert into tbl_sal_return_det (ret_no, inv_line_no, stk_code) values ('MV-R1', @p0, 'MV-A')", line)
+                        ShowroomReportsOneData.Exec("insert into tbl_ser_order (ord_no, mobile_slno, loc_code, wksp_code, trn_dt) values ('MV-O1', 'MV-S1', 'MV1', 'MVW', @p0)", #3/9/2014#)
+                        Dim moves As DataTable = New clsShowroomReportHandler("'01'").MovementSlno("MV-S1").Tables(0)
+                        Assert.Equal({"Transfer", "Sale", "Return", "Service order"}, ShowroomReportsOneData.Column(moves, "trn_type"))
+                        Assert.Equal({"MV-T1", "MV-I1", "MV-R1", "MV-O1"}, ShowroomReportsOneData.Column(moves, "doc_no"))
                     End Sub)
     End Sub
 
