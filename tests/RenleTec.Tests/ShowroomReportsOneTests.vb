@@ -362,3 +362,135 @@ Public Class ShowroomReportsOneMovementTests
     End Sub
 
 End Class
+
+Public Class ShowroomReportsOneReceptionTests
+
+    <Fact>
+    Public Sub ListsTheCustomersOfTheLastTwoDays()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Location("RC1", "S", "R")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_customer (custm_code, custm_name, phone1) values (14101, 'RC customer', '555')")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name) values ('RCU', 'RC seller')")
+                        ShowroomReportsOneData.Invoice("RC-I1", "RC1", Now.AddHours(-5), "RCU", 10D)
+                        ShowroomReportsOneData.InvoiceLine("RC-I1", "RC-A", "RCM1", "01", 1, 5D)
+                        ShowroomReportsOneData.InvoiceLine("RC-I1", "RC-B", "RCM2", "01", 1, 5D)
+                        ShowroomReportsOneData.Invoice("RC-I2", "RC1", Now.AddDays(-3), "RCU", 10D)
+                        ShowroomReportsOneData.InvoiceLine("RC-I2", "RC-A", "RCM3", "01", 1, 10D)
+                        ShowroomReportsOneData.Exec("update tbl_sal_invoice_hdr set custm_code = 14101 where inv_no like 'RC-%'")
+                        Dim report As New clsShowroomReportHandler("'01'")
+                        Dim recent As DataTable = report.receptionReport("RC1").Tables(0)
+                        Assert.Equal({"RCM1", "RCM2"}, (From r As DataRow In recent.Rows Order By r("model_code") Select CStr(r("model_code"))).ToArray())
+                        Assert.Equal("RC customer/555/RC seller", recent.Rows(0)("custm_name") & "/" & recent.Rows(0)("phone1") & "/" & recent.Rows(0)("user_name"))
+                        Assert.Equal(2, report.receptionReport2008("RC1").Tables(0).Rows.Count)
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneSalesTests
+
+    <Fact>
+    Public Sub ReportsSalesLessReturnsPerShowroomModelStockAndDay()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Location("SR1", "S", "R")
+                        ShowroomReportsOneData.Location("SR2", "S", "V")
+                        ShowroomReportsOneData.Model("SRM", "SRB")
+                        ShowroomReportsOneData.Stock("SR-A", "SRM", "R1", 100D)
+                        ShowroomReportsOneData.Stock("SR-B", "SRM", "R2", 100D)
+                        ShowroomReportsOneData.UserTypeCategories("SRT", "R1")
+                        ShowroomReportsOneData.Invoice("SR-I1", "SR1", #3/7/2014 10:00#, "SRU", 200D)
+                        ShowroomReportsOneData.InvoiceLine("SR-I1", "SR-A", "SRM", "R1", 2, 200D)
+                        ShowroomReportsOneData.InvoiceLine("SR-I1", "SR-B", "SRM", "R2", 1, 100D)
+                        ShowroomReportsOneData.Invoice("SR-I2", "SR1", #3/9/2014 10:00#, "SRU", 100D)
+                        ShowroomReportsOneData.InvoiceLine("SR-I2", "SR-A", "SRM", "R1", 1, 100D)
+                        ShowroomReportsOneData.Invoice("SR-I3", "SR2", #3/9/2014 10:00#, "SRU", 100D)
+                        ShowroomReportsOneData.InvoiceLine("SR-I3", "SR-A", "SRM", "R1", 1, 100D)
+                        Dim line As Integer = CInt(ShowroomReportsOneData.Scalar("select line_no from tbl_sal_invoice_det where inv_no = 'SR-I1' and stk_code = 'SR-A'"))
+                        ShowroomReportsOneData.Exec("insert into tbl_sal_return_hdr (ret_no, loc_code, custm_inv_no, trn_dt) values ('SR-R1', 'SR1', 'SR-I1', @p0)", #3/8/2014 10:00#)
+                        ShowroomReportsOneData.Exec("insert into tbl_sal_return_det (ret_no, inv_line_no, stk_code, cat_code, rev_amt, inv_qty) values ('SR-R1', @p0, 'SR-A', 'R1', 200, 2)", line)
+                        Dim report As New clsShowroomReportHandler("'R1'")
+                        Dim shops As DataTable = report.listSalesRep("", "R", #3/1/2014#, #3/31/2014#, "R", "SRT").Tables(0)
+                        Assert.Equal("1/100.000", (From r As DataRow In shops.Rows Where r("loc_code") = "SR1" Select r("qty") & "/" & r("amount")).Single())
+                        Assert.Equal(0, report.listSalesRep2008("", "R", #3/10/2014#, #3/31/2014#, "R", "SRT").Tables(0).Select("loc_code = 'SR1'").Length)
+                        Dim models As DataTable = report.listSalesRep2("", "R", #3/1/2014#, #3/31/2014#, "'SR1','SR2'", "SRT").Tables(0)
+                        Assert.Equal({"SR1 shop/SRM/1/100.000", "SR2 shop/SRM/1/100.000"}, (From r As DataRow In models.Rows Select r(0) & "/" & r(1) & "/" & r(2) & "/" & r(3)).ToArray())
+                        Assert.Equal(1, report.listSalesRep22008("", "R", #3/9/2014#, #3/9/2014#, "'SR1'", "SRT").Tables(0).Rows.Count)
+                        Dim stocks As DataTable = report.listSalesRep3stock("'R1','R2'", "'SRB'", "", "R", #3/1/2014#, #3/31/2014#, "'SR1'", "SRT").Tables(0)
+                        Assert.Equal({"SR-A/1", "SR-B/1"}, (From r As DataRow In stocks.Rows Select r("stk_code") & "/" & r(3)).ToArray())
+                        Dim described As DataTable = report.listSalesRep3stock2008("'R1'", "'SRB'", "", "R", #3/1/2014#, #3/31/2014#, "'SR1','SR2'", "SR-A", "SRT").Tables(0)
+                        Assert.Equal({"SR1 shop/1/100.000", "SR2 shop/1/100.000"}, (From r As DataRow In described.Rows Select r("loc_name") & "/" & r("qty") & "/" & r("final_price")).ToArray())
+                        Dim days As DataTable = report.listDailyCumulative("", "R", "3", "2014", "SR1", True, "SRT").Tables(0)
+                        Assert.Equal({"7/2", "9/1"}, (From r As DataRow In days.Rows Select r("trn_day") & "/" & r("qty")).ToArray())
+                        Assert.Equal({"8/2"}, (From r As DataRow In report.listDailyCumulative("", "R", "3", "2014", "SR1", False, "SRT").Tables(0).Rows Select r("trn_day") & "/" & r("qty")).ToArray())
+                        Dim where As DataTable = report.GetShowroomsSalesByStock("SR-A", #2/20/2014#, #3/8/2014#).Tables(0)
+                        Assert.Equal({"SR-I1"}, ShowroomReportsOneData.Column(where, "inv_no"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneServiceActivityTests
+
+    <Fact>
+    Public Sub CountsTheOrdersAndInvoicesEachUserMade()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name) values ('SAU1', 'SA one')")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name) values ('SAU2', 'SA two')")
+                        For Each order As String In {"SA-O1", "SA-O2"}
+                            ShowroomReportsOneData.Exec("insert into tbl_ser_order (ord_no, loc_code, created_by, created_dt) values (@p0, 'SA1', 'SAU1', @p1)", order, #4/7/2015#)
+                        Next
+                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, created_by, created_dt) values ('SA-V1', 'SA1', 'SAU1', @p0)", #4/8/2015#)
+                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, created_by, created_dt) values ('SA-V2', 'SA1', 'SAU2', @p0)", #4/8/2015#)
+                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, created_by, created_dt) values ('SA-V3', 'SA2', 'SAU2', @p0)", #4/8/2015#)
+                        Dim report As New clsShowroomReportHandler("'01'")
+                        Dim users As DataTable = report.listShwUsersServiceActivityWiseRpt("SA1", #4/1/2015#, #4/30/2015#).Tables(0)
+                        Assert.Equal({"SAU1/2/1/3", "SAU2/0/1/1"}, (From r As DataRow In users.Rows Select r("user_code") & "/" & r("ord_num") & "/" & r("inv_num") & "/" & r("total")).ToArray())
+                        Dim all As DataTable = report.listShwUsersServiceActivityWiseRpt("All", #4/1/2015#, #4/30/2015#).Tables(0)
+                        Assert.Equal("2", (From r As DataRow In all.Rows Where r("user_code") = "SAU2" Select CStr(r("inv_num"))).Single())
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneServiceIncomeTests
+
+    <Fact>
+    Public Sub ReportsServiceIncomeInTotalAndByWeek()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Location("IN1", "S", "R")
+                        ShowroomReportsOneData.Location("IN2", "S", "R")
+                        ShowroomReportsOneData.Model("INN", "00")
+                        ShowroomReportsOneData.Model("INO", "IOB")
+                        ShowroomReportsOneData.Stock("IN-N", "INN", "01", 10D)
+                        ShowroomReportsOneData.Stock("IN-O", "INO", "01", 10D)
+                        ' Saturday 6 June 2015 opens week 24 under SET DATEFIRST 6; the 4th is in week 23
+                        For Each v As Object() In {New Object() {"IN-V1", "IN1", #6/4/2015#, "INN", "IN-N", "W001"}, New Object() {"IN-V2", "IN1", #6/6/2015#, "INN", "IN-N", "W002"},
+                                                   New Object() {"IN-V3", "IN2", #6/6/2015#, "INO", "IN-O", "W001"}}
+                            ShowroomReportsOneData.Exec("insert into tbl_ser_order (ord_no, stk_code, wksp_code) values (@p0, @p1, @p2)", v(0), v(4), v(5))
+                            ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, ord_no, trn_dt, model_code, shw_disc, redeem_amt, spare_charge_total, wksp_charge, labour_charge, maintenance_disc) values (@p0, @p1, @p0, @p2, @p3, 1, 2, 10, 5, 3, 2)",
+                                                        v(0), v(1), v(2), v(3))
+                        Next
+                        Dim report As New clsShowroomReportHandler("'01'")
+                        Dim shops As DataTable = report.listShwServiceTotalIncomeRpt(True, #6/1/2015#, #6/30/2015#).Tables(0)
+                        Assert.Equal({"IN1 shop/32.000/30.000", "IN2 shop/16.000/15.000"}, (From r As DataRow In shops.Rows Select r("loc_name") & "/" & r("amt") & "/" & r("total")).ToArray())
+                        Assert.Equal("45.000", report.listShwServiceTotalIncomeRpt2008(False, #6/1/2015#, #6/30/2015#).Tables(0).Rows(0)("total").ToString())
+                        Dim weeks As DataTable = report.listShwServiceTotalIncomeRptWeek2008ALL(#6/1/2015#, #6/30/2015#).Tables(0)
+                        Assert.Equal({"IN1 shop/15.000/23", "IN1 shop/15.000/24", "IN2 shop/15.000/24"}, (From r As DataRow In weeks.Rows Select r("loc_name") & "/" & r("total") & "/" & r("weekMonth")).ToArray())
+                        Assert.Equal({"23", "24"}, ShowroomReportsOneData.Column(report.listShwWeek2008(#6/1/2015#, #6/30/2015#).Tables(0), "weekMonth"))
+                        Assert.Equal({"IN1 shop", "IN2 shop"}, ShowroomReportsOneData.Column(report.listShowroomWeek2008All(#6/1/2015#, #6/30/2015#).Tables(0), "loc_name"))
+                        Assert.Equal({"IN1 shop", "IN1 shop"}, ShowroomReportsOneData.Column(report.listShwServiceTotalIncomeRptWeek2008Nokia(#6/1/2015#, #6/30/2015#).Tables(0), "loc_name"))
+                        Assert.Equal({"IN1 shop"}, ShowroomReportsOneData.Column(report.listShowroomWeek2008Nokia(#6/1/2015#, #6/30/2015#).Tables(0), "loc_name"))
+                        Assert.Equal({"IN2 shop"}, ShowroomReportsOneData.Column(report.listShwServiceTotalIncomeRptWeek2008MT(#6/1/2015#, #6/30/2015#).Tables(0), "loc_name"))
+                        Assert.Equal({"IN2 shop"}, ShowroomReportsOneData.Column(report.listShowroomWeek2008MT(#6/1/2015#, #6/30/2015#).Tables(0), "loc_name"))
+                        Assert.Equal({"Baramkeh wksp MT/24", "Baramkeh wksp Nokia/23"}, (From r As DataRow In report.listShwServiceTotalIncomeRptWeek2008wkspBar(#6/1/2015#, #6/30/2015#).Tables(0).Rows Select r("loc_name") & "/" & r("weekMonth")).ToArray())
+                        Assert.Equal({"Baramkeh wksp MT", "Baramkeh wksp Nokia"}, ShowroomReportsOneData.Column(report.listShowroomWeek2008wkspBar(#6/1/2015#, #6/30/2015#).Tables(0), "loc_name"))
+                        Assert.Equal({"00IN2 shop", "IN1 shop Nokia"}, ShowroomReportsOneData.Column(report.listShowroomWeek2008(#6/1/2015#, #6/30/2015#).Tables(0), "loc_name"))
+                        Assert.Equal({"00IN2 shop/24", "IN1 shop Nokia/23", "IN1 shop Nokia/24"}, (From r As DataRow In report.listShwServiceTotalIncomeRptWeek2008(#6/1/2015#, #6/30/2015#).Tables(0).Rows Select r("loc_name") & "/" & r("weekMonth")).ToArray())
+                    End Sub)
+    End Sub
+
+End Class
