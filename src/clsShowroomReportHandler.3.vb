@@ -146,8 +146,27 @@ Partial Public Class clsShowroomReportHandler
         End Try
 
     End Function
+    ''' <summary>
+    ''' The stock transfers of a location in one category: dir "I" lists what the location received,
+    ''' any other value what it issued.
+    ''' </summary>
     Public Function ListStockTransfer(ByVal loc As String, ByVal dir As String, ByVal cat As String) As DataSet
-
+        Try
+            Dim strSQL As String
+            strSQL = "SELECT hdr.trf_no, hdr.trn_dt, hdr.issue_loc_code, hdr.receive_loc_code, det.stk_code, stock.stk_desc, det.mobile_slno, det.qty"
+            strSQL &= " FROM tbl_str_transfer_hdr hdr INNER JOIN tbl_str_transfer_det det ON hdr.trf_no = det.trf_no"
+            strSQL &= " INNER JOIN tbl_mst_stock stock ON stock.stk_code = det.stk_code"
+            strSQL &= " WHERE stock.cat_code = @cat"
+            If dir = "I" Then
+                strSQL &= " AND hdr.receive_loc_code = @loc"
+            Else
+                strSQL &= " AND hdr.issue_loc_code = @loc"
+            End If
+            strSQL &= " ORDER BY hdr.trn_dt, hdr.trf_no"
+            Return SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, New SqlParameter("@loc", If(loc, "")), New SqlParameter("@cat", If(cat, "")))
+        Catch ex As Exception
+            Throw ex
+        End Try
     End Function
     Public Function listShwUsersServiceActivityWiseRpt(ByVal strShwCode As String, ByVal fromDate As DateTime, ByVal toDate As DateTime) As DataSet
         Dim fromD, toD As String

@@ -494,3 +494,129 @@ Public Class ShowroomReportsOneServiceIncomeTests
     End Sub
 
 End Class
+
+Public Class ShowroomReportsOneCommissionTests
+
+    <Fact>
+    Public Sub WorksOutThisMonthsCommissionOnce()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name, sahli_code, user_type, active) values ('CMU1', 'CM seller', 'CM0001', 'U005', 'Y')")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name, sahli_code, user_type, active) values ('CMZ1', 'CM no code', '000000', 'U006', 'Y')")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name, sahli_code, user_type, active) values ('CMZ2', 'CM office', '000000', 'U001', 'Y')")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_args_user (sahli_code, bounce, args) values ('CM0001', 50, 0.5)")
+                        ShowroomReportsOneData.Invoice("CM-I1", "CM1", Now, "CMU1", 100D)
+                        ShowroomReportsOneData.Exec("update tbl_sal_invoice_hdr set total_price = 120 where inv_no = 'CM-I1'")
+                        Dim report As New clsShowroomReportHandler("'01'")
+                        report.GetCommission()
+                        Dim rows() As DataRow = report.GetCommission().Tables(0).Select("sahli_code = 'CM0001'")
+                        Assert.Equal(1, rows.Length)
+                        Assert.Equal("100.000/20.000/Y/N/Y/120.000", rows(0)("net_comm") & "/" & rows(0)("less") & "/" & rows(0)("bounce") & "/" & rows(0)("cs") & "/" & rows(0)("noOfDays") & "/" & rows(0)("current"))
+                        Dim zero As String() = ShowroomReportsOneData.Column(report.GetUserWithZeroSahliCode().Tables(0), "user_code")
+                        Assert.Contains("CMZ1", zero)
+                        Assert.DoesNotContain("CMZ2", zero)
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneDistributionStudyTests
+
+    <Fact>
+    Public Sub ListsTheStudysMovesSendersAndBuys()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Location("DS1", "G", "R")
+                        ShowroomReportsOneData.Location("DS2", "S", "R")
+                        ShowroomReportsOneData.Model("DSM", "DSB")
+                        ShowroomReportsOneData.Stock("DS-A", "DSM", "01", 10D)
+                        ShowroomReportsOneData.Stock("DS-B", "DSM", "01", 20D)
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_stk_level (stk_code, level) values ('DS-A', 5)")
+                        ShowroomReportsOneData.OnHand("DS1", "DS-A", "SL", 2)
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_Distribution_stk_between_loc_by_Child (stk_code, disLoc_code, srcLoc_code, qty) values ('DS-A', 'DS2', 'DS1', 3)")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_Distribution_stk_between_loc_by_Child_daily (stk_code, disLoc_code, srcLoc_code, qty) values ('DS-A', 'DS2', 'DS1', 2)")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_Distribution_stk_between_loc_by_Child_daily (stk_code, disLoc_code, srcLoc_code, qty) values ('DS-B', 'DS2', 'DS1', 0)")
+                        Dim report As New clsShowroomReportHandler("'01'")
+                        Assert.Equal("DS2/3", (From r As DataRow In report.GetInterimStudyResult().Tables(0).Rows Where r("stk_code") = "DS-A" Select r("loc_code") & "/" & r("qty")).Single())
+                        Assert.Equal(1, report.GetDailyStudyResult().Tables(0).Select("stk_code = 'DS-A'").Length)
+                        Dim interim As DataRow = report.GetInterimDistributionStudyResult().Tables(0).Select("stk_code = 'DS-A'").Single()
+                        Assert.Equal("DS2 shop/DS1 shop/3/5", interim("loc_name") & "/" & interim("loc_name1") & "/" & interim("qty") & "/" & interim("level"))
+                        Dim daily() As DataRow = report.GetDailyDistributionStudyResult().Tables(0).Select("stk_code like 'DS-%'")
+                        Assert.Equal({"DS-A/2/5", "DS-B/0/1"}, (From r In daily Select r("stk_code") & "/" & r("qty") & "/" & r("level")).ToArray())
+                        Assert.Equal("DS1 shop/3", (From r As DataRow In report.GetSaftDistributionStudyResult().Tables(0).Rows Where r("stk_code") = "DS-A" Select r("loc_name") & "/" & r("qty")).Single())
+                        Assert.Equal("3", (From r As DataRow In report.GetSaftBuyStudyResult().Tables(0).Rows Where r("stk_code") = "DS-A" Select CStr(r("qty"))).Single())
+                        Assert.Equal({"DS-B"}, ShowroomReportsOneData.Column(report.GetDailyNotDistributionStudyResult().Tables(0), "stk_code"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneSalesRepEvaluationTests
+
+    <Fact>
+    Public Sub EvaluatesTheRepsCustomersAndClearsTheScratchRows()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_customer_class (clsId, class) values (14201, 'SE gold')")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_customer (custm_code, custm_name, custm_class, salesrep_code) values (14202, 'SE shop one', 14201, 'SE1')")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_customer (custm_code, custm_name, custm_class, salesrep_code) values (14203, 'SE shop two', 14201, 'SE1')")
+                        ShowroomReportsOneData.Exec("insert into tbl_sal_visit (visit_dt, user_code, custm_code) values (@p0, 'SE1', 14202)", #3/3/2014#)
+                        ShowroomReportsOneData.Exec("insert into tbl_sal_visit (visit_dt, user_code, custm_code) values (@p0, 'SE1', 14202)", #3/10/2014#)
+                        ShowroomReportsOneData.Invoice("SE-I1", "SE1", #3/5/2014#, "SE1", 30D)
+                        ShowroomReportsOneData.InvoiceLine("SE-I1", "SE-A", "SEM", "01", 3, 30D)
+                        ShowroomReportsOneData.Exec("update tbl_sal_invoice_hdr set custm_code = 14202 where inv_no = 'SE-I1'")
+                        Dim rows As DataTable = New clsShowroomReportHandler("'01'").listSalesRepEvaluation("SEV", "SE1", "3/1/2014", "3/14/2014").Tables(0)
+                        Assert.Equal({"SE shop one/2/1.00/Y/3/Y", "SE shop two/0/0.00/N/0/N"}, (From r As DataRow In rows.Rows Select r("customerName") & "/" & r("numVisitsDone") & "/" & r("factorVisitsDone") & "/" & r("isVisitFactorAchevied") & "/" & r("soldQuantity") & "/" & r("isSaleFactorAchieved")).ToArray())
+                        Assert.Equal(0, CInt(ShowroomReportsOneData.Scalar("select count(*) from Srep_Temp_finalReport where viewer_user_code = 'SEV'")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneRequisitionTests
+
+    <Fact>
+    Public Sub ProposesWhatEachKindOfLocationShouldAskFor()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Location("RQG", "G", "R")
+                        ShowroomReportsOneData.Location("RQS1", "S", "R", "RQG")
+                        ShowroomReportsOneData.Location("RQM", "V", "M", "RQG")
+                        ShowroomReportsOneData.Location("RQG2", "G", "R", "RQG")
+                        ShowroomReportsOneData.Stock("RQ-A", "RQM", "Q1", 10D)
+                        ShowroomReportsOneData.Stock("RQ-B", "RQM", "Q2", 10D)
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_stk_level (stk_code, level) values ('RQ-A', 5)")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_stk_level (stk_code, level) values ('RQ-B', 4)")
+                        ShowroomReportsOneData.OnHand("RQG", "RQ-A", "SL", 1)
+                        ShowroomReportsOneData.OnHand("RQS1", "RQ-A", "SL", 2)
+                        ShowroomReportsOneData.UserTypeCategories("RQT", "Q1")
+                        Dim report As New clsShowroomReportHandler("'Q1'")
+                        Assert.Equal({"RQG/RQ-A/4"}, (From r As DataRow In CType(report.autoRequisition("RQG", "", "R", "RQT"), DataSet).Tables(0).Rows Select r("loc_code") & "/" & r("stk_code") & "/" & r("req_qty")).ToArray())
+                        Assert.Equal({"RQS1/RQ-A/3"}, (From r As DataRow In CType(report.autoRequisitionShowrooms("RQG", "", "R", "RQT"), DataSet).Tables(0).Rows Select r("loc_code") & "/" & r("stk_code") & "/" & r("req_qty")).ToArray())
+                        Assert.Equal({"RQM/RQ-A/5"}, (From r As DataRow In CType(report.autoRequisitionSalesmen("RQG", "", "R", "RQT"), DataSet).Tables(0).Rows Select r("loc_code") & "/" & r("stk_code") & "/" & r("req_qty")).ToArray())
+                        Assert.Equal({"RQG2/RQ-A/5"}, (From r As DataRow In CType(report.autoRequisitionSubStores("RQG", "", "R", "RQT"), DataSet).Tables(0).Rows Select r("loc_code") & "/" & r("stk_code") & "/" & r("req_qty")).ToArray())
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class ShowroomReportsOneStockTransferTests
+
+    <Fact>
+    Public Sub ListsTheTransfersALocationReceivedOrIssued()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        ShowroomReportsOneData.Stock("TR-A", "TRM", "T1", 10D)
+                        ShowroomReportsOneData.Stock("TR-B", "TRM", "T2", 10D)
+                        ShowroomReportsOneData.Exec("insert into tbl_str_transfer_hdr (trf_no, trn_dt, issue_loc_code, receive_loc_code) values ('TR-T1', @p0, 'TRG', 'TR1')", #3/1/2014#)
+                        ShowroomReportsOneData.Exec("insert into tbl_str_transfer_hdr (trf_no, trn_dt, issue_loc_code, receive_loc_code) values ('TR-T2', @p0, 'TR1', 'TRG')", #3/2/2014#)
+                        ShowroomReportsOneData.Exec("insert into tbl_str_transfer_det (trf_no, stk_code, qty) values ('TR-T1', 'TR-A', 2)")
+                        ShowroomReportsOneData.Exec("insert into tbl_str_transfer_det (trf_no, stk_code, qty) values ('TR-T1', 'TR-B', 1)")
+                        ShowroomReportsOneData.Exec("insert into tbl_str_transfer_det (trf_no, stk_code, qty) values ('TR-T2', 'TR-A', 1)")
+                        Dim report As New clsShowroomReportHandler("'T1'")
+                        Assert.Equal({"TR-T1/TR-A/2"}, (From r As DataRow In report.ListStockTransfer("TR1", "I", "T1").Tables(0).Rows Select r("trf_no") & "/" & r("stk_code") & "/" & r("qty")).ToArray())
+                        Assert.Equal({"TR-T2/TR-A/1"}, (From r As DataRow In report.ListStockTransfer("TR1", "O", "T1").Tables(0).Rows Select r("trf_no") & "/" & r("stk_code") & "/" & r("qty")).ToArray())
+                    End Sub)
+    End Sub
+
+End Class
