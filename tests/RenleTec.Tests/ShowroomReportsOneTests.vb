@@ -85,13 +85,13 @@ Public Class ShowroomReportsOneCashBookTests
                         ShowroomReportsOneData.Invoice("CB1-I2", "CB1", #3/8/2014 11:00#, "CBU", 40D)
                         ShowroomReportsOneData.Exec("insert into tbl_sal_return_hdr (ret_no, loc_code, trn_dt, total_rev_amt) values ('CB1-R1', 'CB1', @p0, 30)", #3/8/2014 12:00#)
                         ShowroomReportsOneData.Exec("insert into tbl_sal_gsm_hdr (gsm_no, trn_dt, total_paid_amt, pmt_amt, cash, loc_code) values ('CB1-G1', @p0, 20, 5, 15, 'CB1')", #3/7/2014 9:00#)
-                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, trn_dt, pmt_amt, cash) values ('CB1-S1', 'CB1', @p0, 7, 3)", #3/9/2014 9:00#)
+                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, trn_dt, pmt_amt, cash) values ('1414001', 'CB1', @p0, 7, 3)", #3/9/2014 9:00#)
                         Dim report As New clsShowroomReportHandler("'01'")
                         Dim days As DataTable = report.listDailyMTC("2014-03-07", "2014-03-08", "CB1").Tables(0)
                         Assert.Equal({"2014-03-07", "2014-03-08"}, ShowroomReportsOneData.Column(days, "trn_date"))
                         Assert.Equal({"120.000", "10.000"}, ShowroomReportsOneData.Column(days, "net"))
                         Dim journal As DataTable = report.listDailyJournalReport("2014-03-07", "2014-03-09", "CB1").Tables(0)
-                        Assert.Equal({"CB1-G1", "CB1-I1", "CB1-I2", "CB1-R1", "CB1-S1"}, ShowroomReportsOneData.Column(journal, "doc_no"))
+                        Assert.Equal({"CB1-G1", "CB1-I1", "CB1-I2", "CB1-R1", "1414001"}, ShowroomReportsOneData.Column(journal, "doc_no"))
                         Assert.Equal({"G", "I", "I", "R", "SER"}, ShowroomReportsOneData.Column(journal, "RowType"))
                         ShowroomReportsOneData.InvoiceLine("CB1-I1", "CB1-A", "CBM", "01", 1, 60D)
                         ShowroomReportsOneData.InvoiceLine("CB1-I1", "CB1-B", "CBM", "02", 1, 40D)
@@ -442,9 +442,9 @@ Public Class ShowroomReportsOneServiceActivityTests
                         For Each order As String In {"SA-O1", "SA-O2"}
                             ShowroomReportsOneData.Exec("insert into tbl_ser_order (ord_no, loc_code, created_by, created_dt) values (@p0, 'SA1', 'SAU1', @p1)", order, #4/7/2015#)
                         Next
-                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, created_by, created_dt) values ('SA-V1', 'SA1', 'SAU1', @p0)", #4/8/2015#)
-                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, created_by, created_dt) values ('SA-V2', 'SA1', 'SAU2', @p0)", #4/8/2015#)
-                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, created_by, created_dt) values ('SA-V3', 'SA2', 'SAU2', @p0)", #4/8/2015#)
+                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, created_by, created_dt) values ('1414011', 'SA1', 'SAU1', @p0)", #4/8/2015#)
+                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, created_by, created_dt) values ('1414012', 'SA1', 'SAU2', @p0)", #4/8/2015#)
+                        ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, created_by, created_dt) values ('1414013', 'SA2', 'SAU2', @p0)", #4/8/2015#)
                         Dim report As New clsShowroomReportHandler("'01'")
                         Dim users As DataTable = report.listShwUsersServiceActivityWiseRpt("SA1", #4/1/2015#, #4/30/2015#).Tables(0)
                         Assert.Equal({"SAU1/2/1/3", "SAU2/0/1/1"}, (From r As DataRow In users.Rows Select r("user_code") & "/" & r("ord_num") & "/" & r("inv_num") & "/" & r("total")).ToArray())
@@ -468,8 +468,8 @@ Public Class ShowroomReportsOneServiceIncomeTests
                         ShowroomReportsOneData.Stock("IN-N", "INN", "01", 10D)
                         ShowroomReportsOneData.Stock("IN-O", "INO", "01", 10D)
                         ' Saturday 6 June 2015 opens week 24 under SET DATEFIRST 6; the 4th is in week 23
-                        For Each v As Object() In {New Object() {"IN-V1", "IN1", #6/4/2015#, "INN", "IN-N", "W001"}, New Object() {"IN-V2", "IN1", #6/6/2015#, "INN", "IN-N", "W002"},
-                                                   New Object() {"IN-V3", "IN2", #6/6/2015#, "INO", "IN-O", "W001"}}
+                        For Each v As Object() In {New Object() {"1414021", "IN1", #6/4/2015#, "INN", "IN-N", "W001"}, New Object() {"1414022", "IN1", #6/6/2015#, "INN", "IN-N", "W002"},
+                                                   New Object() {"1414023", "IN2", #6/6/2015#, "INO", "IN-O", "W001"}}
                             ShowroomReportsOneData.Exec("insert into tbl_ser_order (ord_no, stk_code, wksp_code) values (@p0, @p1, @p2)", v(0), v(4), v(5))
                             ShowroomReportsOneData.Exec("insert into tbl_ser_invoice_hdr (inv_no, loc_code, ord_no, trn_dt, model_code, shw_disc, redeem_amt, spare_charge_total, wksp_charge, labour_charge, maintenance_disc) values (@p0, @p1, @p0, @p2, @p3, 1, 2, 10, 5, 3, 2)",
                                                         v(0), v(1), v(2), v(3))
