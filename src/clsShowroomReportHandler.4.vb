@@ -249,9 +249,9 @@ Partial Public Class clsShowroomReportHandler
 
             strSQLQuery = strSQLQuery & "select hdr.inv_no,det.stk_code,det.mobile_slno,det.final_price,hdr.trn_dt,loc_name"
             strSQLQuery = strSQLQuery & " from tbl_sal_invoice_det det inner join tbl_sal_invoice_hdr hdr on hdr.inv_no=det.inv_no inner join tbl_mst_location loc on loc.loc_code=hdr.loc_code"
-            strSQLQuery = strSQLQuery & " where stk_code=@stk_code and trn_dt >= @from and trn_dt < dateadd(day,1,@todt)"
+            strSQLQuery = strSQLQuery & " where stk_code=@stk_code and convert(varchar(10),trn_dt,103) >= convert(varchar(10),'" & from & "',103) and convert(varchar(10),trn_dt,103) <= convert(varchar(10),'" & todt & "',103)"
             strSQLQuery = strSQLQuery & " order by loc_name"
-            ds = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, strSQLQuery, New SqlParameter("@stk_code", If(stk_code, "")), New SqlParameter("@from", from.Date), New SqlParameter("@todt", todt.Date))
+            ds = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, strSQLQuery, New SqlParameter("@stk_code", If(stk_code, "")))
             Return ds
         Catch ex As Exception
             Throw ex
