@@ -505,7 +505,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -545,7 +545,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                       " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                       " cl.cluster_code=@zone_code"
             End If
 
@@ -618,7 +618,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -651,7 +651,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                       " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                       " cl.cluster_code=@zone_code"
             End If
 
@@ -714,7 +714,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -787,7 +787,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -1072,7 +1072,7 @@ Public Class clsWHSHandler
                         "(select region_code from tbl_mst_region where province_code in " & _
                         "(select province_code from tbl_mst_province where branch_code in " & _
                         " (select branch_code from tbl_mst_branch where cluster_code =@zone_code ))))"
-        ElseIf zone_type.Equals("AllCulsters&Branches") Then
+        ElseIf zone_type.Equals("AllClusters&Branches") Then
             ' Every customer whose region chains to some branch; no cluster check is made.
             custmSQL = "SELECT COUNT(distinct custm_code)as count FROM tbl_sal_invoice_hdr as sh WHERE " & _
                          " (convert(varchar(20),sh.created_dt,111) between @dt1 and @dt2)" & _
@@ -1147,7 +1147,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -1183,7 +1183,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
             ' The closing parenthesis ends the NOT IN subquery.
@@ -1260,7 +1260,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -1291,7 +1291,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
             custmSQL = custmSQL & "  and   convert(varchar(15) ,v.visit_dt,111) between  @datefrom and @dateTo)"
@@ -1369,7 +1369,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
             custmSQL = custmSQL & " and convert(varchar(15) ,v.visit_dt,111)  between @datefrom and @dateTo"
@@ -1404,7 +1404,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -1487,7 +1487,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
             custmSQL = custmSQL & " and convert(varchar(15) ,v.visit_dt,111)  between @datefrom and @dateTo"
@@ -1520,7 +1520,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -1596,7 +1596,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -1616,7 +1616,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -1686,7 +1686,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 
@@ -1703,7 +1703,7 @@ Public Class clsWHSHandler
             ElseIf zone_type.Equals(Cluster) Then
                 custmSQL = custmSQL & " and  r.province_code=p.province_code and  " & _
                                             " p.branch_code= b.branch_code  and  " & _
-                                            " b.branch_code=cl.cluster_code and  " & _
+                                            " b.cluster_code=cl.cluster_code and  " & _
                                             " cl.cluster_code=@zone_code"
             End If
 

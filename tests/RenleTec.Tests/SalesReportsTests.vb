@@ -1,0 +1,257 @@
+Imports System.Data.SqlClient
+
+''' <summary>
+''' Rows the sales and commission reports read that no job of these classes writes (zones,
+''' customers, visits, sales and service invoices, stock, targets, commission ranges):
+''' parameterised inserts.
+''' </summary>
+Friend Module SalesReportsRows
+
+    Sub Insert(ByVal table As String, ByVal columns As String, ByVal ParamArray values() As Object)
+        Dim names As New List(Of String)
+        Dim parameters As New List(Of SqlParameter)
+        For i As Integer = 0 To values.Length - 1
+            names.Add("@p" & i)
+            parameters.Add(New SqlParameter("@p" & i, If(values(i), DBNull.Value)))
+        Next
+        SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, _
+            "insert into " & table & " (" & columns & ") values (" & String.Join(",", names) & ")", parameters.ToArray())
+    End Sub
+
+    ''' <summary>Cluster p-C, branch p-B, province p-P and region p-R, whose sales rep is p-U.</summary>
+    Sub AddZone(ByVal p As String)
+        Insert("tbl_mst_cluster", "cluster_code,cluster_name", p & "-C", "Cluster " & p)
+        Insert("tbl_mst_branch", "branch_code,branch_name,cluster_code", p & "-B", "Branch " & p, p & "-C")
+        Insert("tbl_mst_province", "province_code,province_name,branch_code", p & "-P", "Province " & p, p & "-B")
+        Insert("tbl_mst_user", "user_code,user_name", p & "-U", "Rep " & p)
+        Insert("tbl_mst_region", "region_code,region_name,province_code,salesrep_code", p & "-R", "Region " & p, p & "-P", p & "-U")
+    End Sub
+
+    Sub AddCustomer(ByVal code As Integer, ByVal region As String, Optional ByVal custm_class As Object = Nothing, Optional ByVal phone As String = Nothing)
+        Insert("tbl_mst_customer", "custm_code,custm_name,region_code,custm_class,phone1,reg_dt", code, "Customer " & code, region, custm_class, phone, #1/1/2000#)
+    End Sub
+
+    Sub AddInvoice(ByVal inv_no As String, ByVal loc_code As String, ByVal custm_code As Integer, ByVal user_code As String, ByVal dt As Date)
+        Insert("tbl_sal_invoice_hdr", "inv_no,loc_code,custm_code,user_code,trn_dt,created_dt", inv_no, loc_code, custm_code, user_code, dt, dt)
+    End Sub
+
+    Sub AddLine(ByVal inv_no As String, ByVal cat_code As String, ByVal model_code As String, ByVal qty As Integer, ByVal price As Decimal, Optional ByVal disc As Decimal = 0, Optional ByVal offer_save As Decimal = 0)
+        Insert("tbl_sal_invoice_det", "inv_no,stk_code,cat_code,model_code,qty,price,disc,offer_save", inv_no, model_code & "-S", cat_code, model_code, qty, price, disc, offer_save)
+    End Sub
+
+    Sub AddLocation(ByVal code As String, ByVal loc_type As String, Optional ByVal loc_type2 As String = Nothing, Optional ByVal active As String = "Y")
+        Insert("tbl_mst_location", "loc_code,loc_name,loc_type,loc_type2,active", code, "Place " & code, loc_type, loc_type2, active)
+    End Sub
+
+    Sub AddModel(ByVal model_code As String, ByVal brand_code As String)
+        Insert("tbl_mst_model", "model_code,model_desc,brand_code", model_code, "Model " & model_code, brand_code)
+    End Sub
+
+    Function Rows(ByVal ds As DataSet, ByVal filter As String, ByVal column As String) As Object()
+        Return ds.Tables(0).Select(filter, column).Select(Function(r) r(column)).ToArray()
+    End Function
+
+End Module
+
+Public Class SalesReportsAgingTests
+
+    <Fact>
+    Public Sub AgingListsOldSerialsOfTheLocationsOldestFirst()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddLocation("AG1", "S")
+                        SalesReportsRows.AddLocation("AG2", "S")
+                        SalesReportsRows.AddModel("AG-M", "AGB")
+                        SalesReportsRows.Insert("tbl_mst_stock", "stk_code,cat_code,stk_desc,model_code,upd_by,lty_per", "AG-S", "AGC", "Aging phone", "AG-M", "t", 0)
+                        SalesReportsRows.Insert("tbl_pur_invoice_hdr", "aub_no,aub_date", "16001", Now.AddDays(-50))
+                        For Each row As Object() In New Object()() {New Object() {"AG-1", "AG1", 100, "SL"}, New Object() {"AG-2", "AG1", 60, "SL"}, _
+                                                                    New Object() {"AG-3", "AG1", 5, "SL"}, New Object() {"AG-4", "AG1", 90, "SD"}, New Object() {"AG-5", "AG2", 90, "SL"}}
+                            SalesReportsRows.Insert("tbl_gen_warranty", "mobile_slno,loc_code,stk_code,model_code,mobile_type,customs_info,created_dt", row(0), row(1), "AG-S", "AG-M", row(3), 16001, Now.AddDays(-CInt(row(2))))
+                        Next
+                        SalesReportsRows.Insert("tbl_umt_usertype_category", "user_type,cat_code", "AGTYPE", "AGC")
+                        Dim whs As New clsWHSHandler
+
+                        Dim aged As DataTable = whs.getAgingRep("u", "r", "'AG1'", "30", "AGB", "AGC").Tables(0)
+                        Assert.Equal(New Object() {"AG-1", "AG-2"}, aged.Select().Select(Function(r) r("mobile_slno")).ToArray())
+                        Assert.Equal(100, CInt(aged.Rows(0)("day_diff")))
+                        Assert.Equal(New Object() {"AG-1", "AG-2"}, SalesReportsRows.Rows(whs.getAgingRep2008("u", "r", "AG1", "30", "AGTYPE"), "", "mobile_slno"))
+                        Assert.Equal(0, whs.getAgingRep("u", "r", "AG1", "30", "OTHER").Tables(0).Rows.Count)
+
+                        Dim byAub As DataTable = whs.getAgingRepByAub("u", "r", "AG1,AG2", "40", "AGTYPE").Tables(0)
+                        Assert.Equal(New Object() {"AG-1", "AG-2", "AG-3", "AG-5"}, byAub.Select("", "mobile_slno").Select(Function(r) r("mobile_slno")).ToArray())
+                        Assert.Equal(50, CInt(byAub.Rows(0)("day_diff")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class SalesReportsLocationSalesTests
+
+    <Fact>
+    Public Sub ModelWiseSalesAreSummedPerLocationAndModel()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddLocation("SM1", "S")
+                        SalesReportsRows.AddLocation("SM2", "S")
+                        SalesReportsRows.AddModel("SM-A", "SMB")
+                        SalesReportsRows.AddModel("SM-B", "SMX")
+                        SalesReportsRows.AddInvoice("SM-I1", "SM1", 0, "u", #4/2/2025 10:00:00 AM#)
+                        SalesReportsRows.AddLine("SM-I1", "SMC", "SM-A", 2, 100, 10)
+                        SalesReportsRows.AddLine("SM-I1", "SMC", "SM-B", 1, 50)
+                        SalesReportsRows.AddLine("SM-I1", "SMO", "SM-A", 1, 7)
+                        SalesReportsRows.AddInvoice("SM-I2", "SM2", 0, "u", #4/3/2025 6:00:00 PM#)
+                        SalesReportsRows.AddLine("SM-I2", "SMC", "SM-A", 1, 100)
+                        SalesReportsRows.AddInvoice("SM-I3", "SM2", 0, "u", #4/4/2025#)
+                        SalesReportsRows.AddLine("SM-I3", "SMC", "SM-A", 5, 100)
+                        SalesReportsRows.Insert("tbl_umt_usertype_category", "user_type,cat_code", "SMTYPE", "SMC")
+                        Dim whs As New clsWHSHandler
+
+                        Dim all As DataTable = whs.LoadSalesModelWise("u", "r", "'SM1','SM2'", #4/1/2025#, #4/3/2025#, "ALL", "ALL", "SMTYPE").Tables(0)
+                        Assert.Equal(New Object() {"SM1", "SM1", "SM2"}, all.Select().Select(Function(r) r("loc_code")).ToArray())
+                        Assert.Equal(New Object() {"SM-A", "SM-B", "SM-A"}, all.Select().Select(Function(r) r("model_code")).ToArray())
+                        Assert.Equal(New Decimal() {190D, 50D, 100D}, all.Select().Select(Function(r) CDec(r("total"))).ToArray())
+                        Dim brand As DataTable = whs.LoadSalesModelWise2008("u", "r", "SM1", #4/1/2025#, #4/3/2025#, "SMB", "SMC", "SMTYPE").Tables(0)
+                        Assert.Equal(2, CInt(brand.Rows.Cast(Of DataRow).Single()("qty")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class SalesReportsDiscountTests
+
+    <Fact>
+    Public Sub DiscountReportsListTheDiscountedAndOfferLinesOfTheCategories()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddLocation("DC1", "S")
+                        SalesReportsRows.AddInvoice("DC-I1", "DC1", 0, "u", #5/2/2025#)
+                        SalesReportsRows.AddLine("DC-I1", "DCA", "DC-M1", 1, 100, 15)
+                        SalesReportsRows.AddLine("DC-I1", "DCA", "DC-M2", 1, 80, 0, 8)
+                        SalesReportsRows.AddLine("DC-I1", "DCB", "DC-M3", 1, 30, 3, 2)
+                        SalesReportsRows.AddLine("DC-I1", "DCA", "DC-M4", 1, 20)
+                        Dim whs As New clsWHSHandler("'DCA'")
+
+                        Dim sales As DataTable = whs.LoadSalesDiscRpt("u", "r", "'DC1'", #5/1/2025#, #5/2/2025#).Tables(0)
+                        Assert.Equal(New Object() {"DC-M1-S"}, sales.Select().Select(Function(r) r("stk_code")).ToArray())
+                        Assert.Equal(15D, CDec(sales.Rows(0)("disc")))
+                        Dim offers As DataTable = whs.LoadOfferDiscRpt2008("u", "r", "'DC1'", #5/1/2025#, #5/2/2025#).Tables(0)
+                        Assert.Equal(New Object() {"DC-M2-S"}, offers.Select().Select(Function(r) r("stk_code")).ToArray())
+                        ' Built without categories, the report takes every category.
+                        Assert.Equal(New Object() {"DC-M2-S", "DC-M3-S"}, SalesReportsRows.Rows(New clsWHSHandler().LoadOfferDiscRpt("u", "r", "DC1", #5/1/2025#, #5/2/2025#), "", "stk_code"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class SalesReportsVanListTests
+
+    <Fact>
+    Public Sub SalesRepListHoldsTheActiveVans()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddLocation("VN2", "S", "V")
+                        SalesReportsRows.AddLocation("VN1", "S", "V")
+                        SalesReportsRows.AddLocation("VN3", "S", "V", "N")
+                        SalesReportsRows.AddLocation("VN4", "S", "R")
+                        Assert.Equal(New Object() {"VN1", "VN2"}, New clsWHSHandler().GetSalesRepList().Tables(0).Select("loc_code like 'VN%'").Select(Function(r) r("loc_code")).ToArray())
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class SalesReportsRepPerformanceTests
+
+    <Fact>
+    Public Sub RepPerformanceCountsItemsValueAndBuyersOfTheZone()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddZone("RP")
+                        For code As Integer = 16101 To 16103
+                            SalesReportsRows.AddCustomer(code, "RP-R")
+                        Next
+                        SalesReportsRows.AddInvoice("RP-I1", "x", 16101, "u", #6/2/2025 3:00:00 PM#)
+                        SalesReportsRows.AddLine("RP-I1", "RPC", "RP-M", 2, 40)
+                        SalesReportsRows.AddInvoice("RP-I2", "x", 16102, "u", #6/3/2025#)
+                        SalesReportsRows.AddLine("RP-I2", "RPC", "RP-M", 1, 25)
+                        SalesReportsRows.AddInvoice("RP-I3", "x", 16102, "u", #6/9/2025#)
+                        SalesReportsRows.AddLine("RP-I3", "RPC", "RP-M", 1, 99)
+                        Dim whs As New clsWHSHandler
+
+                        Dim rep As DataRow = whs.getSaleRepresantativeRep("2025/06/01", "2025/06/03", "REGION", "RP-R").Tables(0).Rows(0)
+                        Assert.Equal(New Object() {"Rep RP", 3, 65D, 2, 3}, New Object() {rep("user_name"), CInt(rep("sold_items")), CDec(rep("val")), CInt(rep("buyers_custm")), CInt(rep("total_customers"))})
+                        Dim branch As DataTable = whs.getSaleRepresantativeRep2008("2025/06/01", "2025/06/09", "BRANCH", "RP-B").Tables(0)
+                        Assert.Equal(164D, CDec(branch.Rows.Cast(Of DataRow).Single()("val")))
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClusterZoneCountsTheRegionsOfItsBranches()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddZone("RQ")
+                        SalesReportsRows.AddCustomer(16111, "RQ-R")
+                        SalesReportsRows.AddInvoice("RQ-I1", "x", 16111, "u", #6/2/2025#)
+                        SalesReportsRows.AddLine("RQ-I1", "RQC", "RQ-M", 4, 10)
+                        Dim rep As DataTable = New clsWHSHandler().getSaleRepresantativeRep("2025/06/01", "2025/06/03", "CLUSTER", "RQ-C").Tables(0)
+                        Assert.Equal(4, CInt(rep.Rows.Cast(Of DataRow).Single()("sold_items")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class SalesReportsVisitTests
+
+    <Fact>
+    Public Sub CoverageReportsSplitVisitedAndSoldCustomers()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddZone("FV")
+                        SalesReportsRows.Insert("tbl_mst_customer_class", "clsId,class", 1601, "FV class")
+                        SalesReportsRows.Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", "cust", "FVG", "FV group")
+                        For code As Integer = 16201 To 16204
+                            SalesReportsRows.AddCustomer(code, "FV-R", 1601)
+                        Next
+                        SalesReportsRows.Insert("tbl_mst_customer", "custm_code,custm_name,region_code,custm_class,cat1", 16205, "Other class", "FV-R", 1602, "FVG")
+                        SalesReportsRows.Insert("tbl_sal_visit", "user_code,custm_code,visit_dt", "FV-U", 16201, #7/2/2025 9:00:00 AM#)
+                        SalesReportsRows.Insert("tbl_sal_visit", "user_code,custm_code,visit_dt", "FV-U", 16203, #7/3/2025 9:00:00 AM#)
+                        SalesReportsRows.Insert("tbl_sal_visit", "user_code,custm_code,visit_dt", "FV-U", 16202, #6/1/2025#)
+                        SalesReportsRows.AddInvoice("FV-I1", "x", 16201, "FV-U", #7/2/2025 11:00:00 AM#)
+                        SalesReportsRows.AddInvoice("FV-I2", "x", 16202, "FV-U", #7/4/2025#)
+                        SalesReportsRows.AddInvoice("FV-I3", "x", 16203, "FV-U", #5/4/2025#)
+                        Dim whs As New clsWHSHandler
+                        Dim visited As DataTable = whs.AnyVisited("2025/07/01", "2025/07/05", "REGION", "FV-R", "1601").Tables(0)
+                        Assert.Equal(New Object() {"Customer 16201", "Customer 16203"}, visited.Select().Select(Function(r) r("custm_name")).ToArray())
+                        Assert.Equal(New Object() {"FV class", "Not Specified"}, New Object() {visited.Rows(0)("class"), visited.Rows(0)("gp_desc")})
+                        Assert.Equal(New Object() {"Customer 16202", "Customer 16204"}, SalesReportsRows.Rows(whs.NotVisited("2025/07/01", "2025/07/05", "PROVINCE", "FV-P", "1601"), "", "custm_name"))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class SalesReportsBuyersTests
+
+    <Fact>
+    Public Sub BuyersAreCountedPerDayAndOncePerPeriod()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddZone("BY")
+                        SalesReportsRows.AddCustomer(16301, "BY-R")
+                        SalesReportsRows.AddCustomer(16302, "BY-R")
+                        SalesReportsRows.AddInvoice("BY-I1", "x", 16301, "u", #8/1/2019 9:00:00 AM#)
+                        SalesReportsRows.AddInvoice("BY-I2", "x", 16301, "u", #8/1/2019 5:00:00 PM#)
+                        SalesReportsRows.AddInvoice("BY-I3", "x", 16302, "u", #8/1/2019#)
+                        SalesReportsRows.AddInvoice("BY-I4", "x", 16301, "u", #8/3/2019#)
+                        Dim whs As New clsWHSHandler
+
+                        Dim days As DataTable = whs.getDailyCustSales("BY-C", "AllBranches", "2019/08/01", "2019/08/03").Tables(0)
+                        Assert.Equal(New Object() {"2019/08/01", "2019/08/03"}, days.Select().Select(Function(r) r("dt")).ToArray())
+                        Assert.Equal(New Integer() {2, 1}, days.Select().Select(Function(r) CInt(r("count"))).ToArray())
+                        Assert.Equal("Branch BY", days.Rows(0)("br_name"))
+                        Assert.Equal("2", whs.getSalesCustbetweenDayes("BY-B", "BR", "2019/08/01", "2019/08/03"))
+                        Assert.Equal("1", whs.getSalesCustbetweenDayes("BY-C", "CL", "2019/08/02", "2019/08/03"))
+                        ' The zone type getDailyCustSales takes for every branch counts here too.
+                        Assert.Equal("2", whs.getSalesCustbetweenDayes("", "AllClusters&Branches", "2019/08/01", "2019/08/03"))
+                    End Sub)
+    End Sub
+
+End Class
