@@ -255,3 +255,68 @@ Public Class SalesReportsBuyersTests
     End Sub
 
 End Class
+
+Public Class SalesReportsZoneTests
+
+    <Fact>
+    Public Sub ZoneSalesAreSummedPerModelAndRegion()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddZone("ZN")
+                        SalesReportsRows.Insert("tbl_mst_region", "region_code,region_name,province_code,salesrep_code", "ZN-R2", "Region ZN 2", "ZN-P", "ZN-U")
+                        SalesReportsRows.AddCustomer(16401, "ZN-R")
+                        SalesReportsRows.AddCustomer(16402, "ZN-R2")
+                        SalesReportsRows.AddCustomer(16403, "ZN-R2")
+                        SalesReportsRows.AddModel("ZN-A", "ZNB")
+                        SalesReportsRows.AddModel("ZN-B", "ZNX")
+                        SalesReportsRows.AddInvoice("ZN-I1", "x", 16401, "u", #9/2/2025 4:00:00 PM#)
+                        SalesReportsRows.AddLine("ZN-I1", "ZNC", "ZN-A", 2, 50)
+                        SalesReportsRows.AddLine("ZN-I1", "ZNC", "ZN-B", 1, 30)
+                        SalesReportsRows.AddInvoice("ZN-I2", "x", 16402, "u", #9/3/2025#)
+                        SalesReportsRows.AddLine("ZN-I2", "ZNC", "ZN-A", 1, 50, 5)
+                        SalesReportsRows.AddInvoice("ZN-I3", "x", 16402, "u", #9/20/2025#)
+                        SalesReportsRows.AddLine("ZN-I3", "ZNC", "ZN-A", 9, 50)
+                        Dim zone As New clsZoneReportHandler
+
+                        Dim models As DataTable = zone.LoadModelWiseSalesRpt("CLUSTER", "ZN-C", #9/1/2025#, #9/3/2025#, Nothing).Tables(0)
+                        Assert.Equal(New Object() {"ZN-A", "ZN-B"}, models.Select().Select(Function(r) r("model_code")).ToArray())
+                        Assert.Equal(New Decimal() {145D, 30D}, models.Select().Select(Function(r) CDec(r("total"))).ToArray())
+                        Assert.Equal(New Object() {"ZN-A"}, SalesReportsRows.Rows(zone.LoadModelWiseSalesRptAcer("REGION", "ZN-R", #9/1/2025#, #9/3/2025#, "", "ZNB", "ZNC"), "", "model_code"))
+                        Dim regions As DataTable = zone.LoadSalesRepZonesModelWiseSalesRpt("ZN-U", #9/1/2025#, #9/3/2025#).Tables(0)
+                        Assert.Equal(New Object() {"ZN-R", "ZN-R", "ZN-R2"}, regions.Select().Select(Function(r) r("region_code")).ToArray())
+                        Dim spread As DataTable = zone.LoadSalesRepTotSpreadRpt("ZN-U", #9/1/2025#, #9/30/2025#).Tables(0)
+                        Assert.Equal(New Integer() {1, 2}, spread.Select().Select(Function(r) CInt(r("customers"))).ToArray())
+                        Assert.Equal(New Decimal() {130D, 495D}, spread.Select().Select(Function(r) CDec(r("total"))).ToArray())
+                        Dim region As DataRow = zone.LoadRegionTotSpreadRpt("'ZN-R2'", #9/1/2025#, #9/3/2025#).Tables(0).Rows.Cast(Of DataRow).Single()
+                        Assert.Equal(New Object() {2, 1, 45D}, New Object() {CInt(region("customers")), CInt(region("buying_customers")), CDec(region("total"))})
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class SalesReportsCustomerSalesTests
+
+    <Fact>
+    Public Sub CustomerSalesAreFoundByCodeOrPhone()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddLocation("CS1", "S")
+                        SalesReportsRows.AddCustomer(16501, Nothing, Nothing, "965-16501")
+                        SalesReportsRows.AddInvoice("CS-I1", "CS1", 16501, "u", #10/2/2025 1:00:00 PM#)
+                        SalesReportsRows.AddLine("CS-I1", "CSA", "CS-M1", 1, 100, 10)
+                        SalesReportsRows.AddLine("CS-I1", "CSB", "CS-M2", 2, 5)
+                        SalesReportsRows.AddInvoice("CS-I2", "CS1", 16501, "u", #10/5/2025#)
+                        SalesReportsRows.AddLine("CS-I2", "CSA", "CS-M1", 1, 100)
+                        Dim zone As New clsZoneReportHandler
+
+                        Dim invoices As DataTable = zone.LoadCusomerSalesRep("16501", "", #10/1/2025#, #10/2/2025#).Tables(0)
+                        Assert.Equal(New Object() {"CS-I1"}, invoices.Select().Select(Function(r) r("inv_no")).ToArray())
+                        Assert.Equal(100D, CDec(invoices.Rows(0)("total")))
+                        Assert.Equal(New Object() {"CS-I1", "CS-I2"}, SalesReportsRows.Rows(zone.LoadCusomerSalesRep2008("", "965-16501", #10/1/2025#, #10/5/2025#), "", "inv_no"))
+                        Dim lines As DataTable = zone.LoadCusomerSalesDetRep("", "965-16501", #10/1/2025#, #10/5/2025#, "CSA").Tables(0)
+                        Assert.Equal(New Object() {"CS-I1", "CS-I2"}, lines.Select().Select(Function(r) r("inv_no")).ToArray())
+                        Assert.Equal(90D, CDec(lines.Rows(0)("total")))
+                    End Sub)
+    End Sub
+
+End Class
