@@ -47,8 +47,9 @@ Friend Module SalesReportsRows
         Insert("tbl_mst_model", "model_code,model_desc,brand_code", model_code, "Model " & model_code, brand_code)
     End Sub
 
-    Function Rows(ByVal ds As DataSet, ByVal filter As String, ByVal column As String) As Object()
-        Return ds.Tables(0).Select(filter, column).Select(Function(r) r(column)).ToArray()
+    ''' <summary>The values of one column of the rows the filter keeps, in the order sort gives (the column itself by default).</summary>
+    Function Rows(ByVal ds As DataSet, ByVal filter As String, ByVal column As String, Optional ByVal sort As String = Nothing) As Object()
+        Return ds.Tables(0).Select(filter, If(sort, column)).Select(Function(r) r(column)).ToArray()
     End Function
 
 End Module
@@ -316,6 +317,56 @@ Public Class SalesReportsCustomerSalesTests
                         Dim lines As DataTable = zone.LoadCusomerSalesDetRep("", "965-16501", #10/1/2025#, #10/5/2025#, "CSA").Tables(0)
                         Assert.Equal(New Object() {"CS-I1", "CS-I2"}, lines.Select().Select(Function(r) r("inv_no")).ToArray())
                         Assert.Equal(90D, CDec(lines.Rows(0)("total")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class SalesReportsFieldCommissionTests
+
+    <Fact>
+    Public Sub SalesmenEarnTheRangeOfWhatTheyAchieved()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.Insert("tbl_mst_user", "user_code,user_name", "FS-U1", "Salesman one")
+                        SalesReportsRows.Insert("tbl_mst_user", "user_code,user_name", "FS-U2", "Salesman two")
+                        For Each range As Object() In New Object()() {New Object() {"mobile_sales", "FSM", 0, 1000, 5}, New Object() {"mobile_sales", "FSM", 1000.001, 100000, 10}, _
+                                                                      New Object() {"mobile_coverage", "FSM", 0, 1, 1}, New Object() {"mobile_coverage", "FSM", 2, 10, 3}, _
+                                                                      New Object() {"mobile_visits", "", 0, 100, 7}, New Object() {"mobile_timing", "", 2, 100, 2}, New Object() {"pcacc_new_customers", "FSP", 1, 5, 4}}
+                            SalesReportsRows.Insert("tbl_mst_ranges", "type_code,description,range1,range2,given_value", range)
+                        Next
+                        SalesReportsRows.AddCustomer(16601, Nothing)
+                        SalesReportsRows.AddCustomer(16602, Nothing)
+                        SalesReportsRows.Insert("tbl_mst_customer", "custm_code,custm_name,reg_dt", 16603, "New customer", #2/10/2018#)
+                        SalesReportsRows.AddInvoice("FS-I1", "x", 16601, "FS-U1", #2/5/2018 5:00:00 PM#)
+                        SalesReportsRows.AddLine("FS-I1", "FSM", "FS-M", 2, 100)
+                        SalesReportsRows.AddLine("FS-I1", "FSO", "FS-O", 1, 99)
+                        SalesReportsRows.AddLine("FS-I1", "FSP", "FS-P", 1, 9)
+                        SalesReportsRows.AddInvoice("FS-I2", "x", 16602, "FS-U1", #2/28/2018#)
+                        SalesReportsRows.AddLine("FS-I2", "FSM", "FS-M", 1, 50)
+                        SalesReportsRows.AddInvoice("FS-I3", "x", 16603, "FS-U1", #2/11/2018#)
+                        SalesReportsRows.AddLine("FS-I3", "FSP", "FS-P", 1, 9)
+                        SalesReportsRows.AddInvoice("FS-I4", "x", 16601, "FS-U2", #2/6/2018#)
+                        SalesReportsRows.AddLine("FS-I4", "FSM", "FS-M", 3, 500)
+                        SalesReportsRows.AddInvoice("FS-I5", "x", 16601, "FS-U2", #3/1/2018#)
+                        SalesReportsRows.AddLine("FS-I5", "FSM", "FS-M", 3, 500)
+                        For Each visit As Date In New Date() {#2/5/2018 9:00:00 AM#, #2/5/2018 1:00:00 PM#, #2/7/2018#}
+                            SalesReportsRows.Insert("tbl_sal_visit", "user_code,custm_code,visit_dt", "FS-U1", 16601, visit)
+                        Next
+                        SalesReportsRows.Insert("tbl_mst_salesmen_category", "user_code,additional_com", "FS-U1", 3)
+                        SalesReportsRows.Insert("tbl_mst_salesmen_category", "user_code,additional_com", "FS-U1", 4)
+                        Dim users As New clsUserMasterHandler
+                        Const mine As String = "user_code in ('FS-U1','FS-U2')"
+
+                        Dim sales As DataSet = users.GetSalesmenMobileCommission("01/02/2018", "28/02/2018")
+                        Assert.Equal(New Decimal() {250D, 1500D}, SalesReportsRows.Rows(sales, mine, "achieved", "user_code").Select(Function(v) CDec(v)).ToArray())
+                        Assert.Equal(New Decimal() {12.5D, 150D}, SalesReportsRows.Rows(sales, mine, "commission", "user_code").Select(Function(v) CDec(v)).ToArray())
+                        Assert.Equal(New Decimal() {3D, 1D}, SalesReportsRows.Rows(users.GetSalesmenMobileCoverageCommission("01/02/2018", "28/02/2018"), mine, "commission", "user_code").Select(Function(v) CDec(v)).ToArray())
+                        Assert.Equal(New Object() {7D}, SalesReportsRows.Rows(users.GetSalesmenMobileVisitsCommission("01/02/2018", "28/02/2018"), mine, "commission").Select(Function(v) CObj(CDec(v))).ToArray())
+                        Dim timing As DataRow = CType(users.GetSalesmenMobileTimingCommission("01/02/2018", "06/02/2018"), DataSet).Tables(0).Select(mine).Single()
+                        Assert.Equal(New Object() {1, 0D}, New Object() {CInt(timing("achieved")), CDec(timing("commission"))})
+                        Assert.Equal(New Object() {4D}, SalesReportsRows.Rows(users.GetSalesmenPCAccNewCustCommission("01/02/2018", "28/02/2018"), mine, "commission").Select(Function(v) CObj(CDec(v))).ToArray())
+                        Assert.Equal(7D, CDec(users.GetSalesmenAdditionalComm().Tables(0).Select("user_code = 'FS-U1'").Single()("Com")))
                     End Sub)
     End Sub
 
