@@ -371,3 +371,142 @@ Public Class SalesReportsFieldCommissionTests
     End Sub
 
 End Class
+
+Public Class SalesReportsShowroomSalesmenTests
+
+    <Fact>
+    Public Sub SalesmenEarnTheirUserTypePercentageOfMobileAndAccessorySales()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.Insert("tbl_mst_user", "user_code,user_name,user_type", "SC-U1", "Seller one", "SCT")
+                        SalesReportsRows.Insert("tbl_mst_user", "user_code,user_name,user_type", "SC-U2", "Seller two", "SCT")
+                        SalesReportsRows.Insert("tbl_mst_user", "user_code,user_name,user_type", "SC-U3", "Seller three", "SCO")
+                        SalesReportsRows.Insert("tbl_mst_ranges", "type_code,description,given_value", "ShUserTypeComm", "SCT", 2)
+                        For Each sale As Object() In New Object()() {New Object() {"SC-I1", "SC-U1", "02", 2, 100}, New Object() {"SC-I2", "SC-U1", "SCA", 1, 50}, _
+                                                                     New Object() {"SC-I3", "SC-U2", "02", 1, 300}, New Object() {"SC-I4", "SC-U3", "02", 1, 1000}}
+                            SalesReportsRows.AddInvoice(CStr(sale(0)), "x", 0, CStr(sale(1)), #3/31/2017 8:00:00 PM#)
+                            SalesReportsRows.AddLine(CStr(sale(0)), CStr(sale(2)), "SC-M", CInt(sale(3)), CDec(sale(4)))
+                        Next
+                        SalesReportsRows.Insert("tbl_sal_return_hdr", "ret_no,loc_code,trn_dt,user_code", "SC-R1", "x", #3/5/2017#, "SC-U1")
+                        SalesReportsRows.Insert("tbl_sal_return_det", "ret_no,inv_line_no,cat_code,inv_qty,rev_amt", "SC-R1", 1, "02", 1, 80)
+                        Dim users As New clsUserMasterHandler
+
+                        Dim mobile As DataSet = users.salesmenCommission("01/03/2017", "31/03/2017", "", "SCT")
+                        Assert.Equal(New Object() {"SC-U1", "SC-U2"}, SalesReportsRows.Rows(mobile, "user_code like 'SC-%'", "user_code"))
+                        Assert.Equal(New Decimal() {4D, 6D}, SalesReportsRows.Rows(mobile, "user_code like 'SC-%'", "comm_value", "user_code").Select(Function(v) CDec(v)).ToArray())
+                        Dim one As DataRow = CType(users.salesmenCommission2008("01/03/2017", "31/03/2017", "SC-U1", "SCT"), DataSet).Tables(0).Rows.Cast(Of DataRow).Single()
+                        Assert.Equal(200D, CDec(one("sales")))
+                        Dim net As DataRow = CType(users.salesmenCommissionnNew("01/03/2017", "31/03/2017", "SC-U1", "SCT"), DataSet).Tables(0).Rows.Cast(Of DataRow).Single()
+                        Assert.Equal(New Object() {1, 120D, 2.4D}, New Object() {CInt(net("qty")), CDec(net("sales")), CDec(net("comm_value"))})
+                        Dim acc As DataRow = CType(users.salesmenCommissionAcc("01/03/2017", "31/03/2017", "", "SCT"), DataSet).Tables(0).Select("user_code like 'SC-%'").Single()
+                        Assert.Equal(New Object() {"SC-U1", 1D}, New Object() {acc("user_code"), CDec(acc("comm_value"))})
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class SalesReportsServiceCommissionTests
+
+    <Fact>
+    Public Sub FilledServiceCommissionIsReadPerCareTechnicianAndManager()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.Insert("tbl_mst_location", "loc_code,loc_name,loc_type,manager", "SV1", "Service one", "S", "SV-M")
+                        For Each user As String In New String() {"SV-C", "SV-T", "SV-M"}
+                            SalesReportsRows.Insert("tbl_mst_user", "user_code,user_name", user, "Name " & user)
+                        Next
+                        For Each range As Object() In New Object()() {New Object() {"SerCommCare", 10}, New Object() {"SerCommCareWty", 2}, New Object() {"SerCommTech", 20}, _
+                                                                      New Object() {"SerCommTechWty", 3}, New Object() {"SerCommMgr", 5}, New Object() {"SerCommMgrWty", 1}}
+                            SalesReportsRows.Insert("tbl_mst_ranges", "type_code,given_value", range)
+                        Next
+                        For Each order As Object() In New Object()() {New Object() {"SV-O1", "C", 40, #3/3/2016#}, New Object() {"SV-O2", "W", 0, #12/12/2016 6:00:00 PM#}, _
+                                                                      New Object() {"SV-O3", "C", 60, #6/7/2016#}, New Object() {"SV-O4", "C", 70, #12/13/2016#}}
+                            SalesReportsRows.Insert("tbl_ser_order", "ord_no,billing_type,tech_code,loc_code", order(0), order(1), "SV-T", "SV1")
+                            SalesReportsRows.Insert("tbl_ser_invoice_hdr", "inv_no,ord_no,loc_code,user_code,labour_charge,trn_dt", "I" & CStr(order(0)), order(0), "SV1", "SV-C", order(2), order(3))
+                        Next
+                        Dim users As New clsUserMasterHandler
+
+                        Assert.Equal(1, users.careCommissionNew("01/01/2016", "12/12/2016"))
+                        Assert.Equal(1, users.careCommissionWarrantyNew2008("01/01/2016", "12/12/2016"))
+                        Dim care As DataRow = CType(users.careCommission("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows.Cast(Of DataRow).Single()
+                        Assert.Equal(New Object() {"SV-C", 2, 100D, 10D}, New Object() {care("user_code"), CInt(care("inv_count")), CDec(care("labour")), CDec(care("comm_value"))})
+                        Assert.Equal(2D, CDec(CType(users.careCommissionWarranty("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("comm_value")))
+                        Assert.Equal(12D, CDec(CType(users.careCommissionTot("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("comm_value")))
+
+                        users.techCommissionNew("01/01/2016", "12/12/2016")
+                        users.techCommissionWarrantyNew("01/01/2016", "12/12/2016")
+                        Assert.Equal("SV-T", users.techCommission("01/01/2016", "12/12/2016").Tables(0).Rows(0)("user_code"))
+                        Assert.Equal(3D, CDec(CType(users.techCommissionWarranty("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("comm_value")))
+                        Assert.Equal(23D, CDec(CType(users.techCommissiontot("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("comm_value")))
+
+                        users.mgrCommissionNew("01/01/2016", "12/12/2016")
+                        users.mgrCommissionWarrantyNew(#1/1/2016#, #12/12/2016#)
+                        Assert.Equal("SV-M", CType(users.mgrCommission("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("user_code"))
+                        Assert.Equal(1D, CDec(CType(users.mgrCommissionWarranty(#1/1/2016#, #12/12/2016#), DataSet).Tables(0).Rows(0)("comm_value")))
+                        Assert.Equal(6D, CDec(users.mgrCommissiontot("01/01/2016", "12/12/2016").Tables(0).Rows(0)("comm_value")))
+                    End Sub)
+    End Sub
+
+End Class
+
+Public Class SalesReportsShowroomCommissionTests
+
+    <Fact>
+    Public Sub ShowroomsEarnOnTheTargetTheyReached()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddLocation("SH1", "S")
+                        SalesReportsRows.AddLocation("SH2", "S")
+                        SalesReportsRows.Insert("tbl_mst_target", "loc_code,cat_code,min,target,target2,target3,ASP", "SH1", "02", 500, 1000, 1200, 1500, 90)
+                        SalesReportsRows.Insert("tbl_mst_ranges", "type_code,range1,range2,given_value", "ShowroomComm", 0, 99.999, 1)
+                        SalesReportsRows.Insert("tbl_mst_ranges", "type_code,range1,range2,given_value", "ShowroomComm", 100, 1000, 3)
+                        SalesReportsRows.Insert("tbl_mst_ranges", "type_code,range1,range2,given_value", "ShowroomCommOthers", 0, 1000, 10)
+                        SalesReportsRows.AddInvoice("SH-I1", "SH1", 0, "u", #4/30/2015 7:00:00 PM#)
+                        SalesReportsRows.AddLine("SH-I1", "02", "SH-M", 2, 600)
+                        SalesReportsRows.AddLine("SH-I1", "SHA", "SH-A", 1, 50)
+                        SalesReportsRows.AddInvoice("SH-I2", "SH2", 0, "u", #4/2/2015#)
+                        SalesReportsRows.AddLine("SH-I2", "02", "SH-M", 1, 100)
+                        SalesReportsRows.Insert("tbl_sal_return_hdr", "ret_no,loc_code,trn_dt", "SH-R1", "SH1", #4/3/2015#)
+                        SalesReportsRows.Insert("tbl_sal_return_det", "ret_no,inv_line_no,cat_code,inv_qty,rev_amt", "SH-R1", 1, "02", 1, 300)
+                        SalesReportsRows.Insert("tbl_ser_invoice_hdr", "inv_no,loc_code,user_code,labour_charge,spare_charge_total,trn_dt", "SH-S1", "SH1", "SH-C", 10, 5, #4/10/2015#)
+                        Dim users As New clsUserMasterHandler
+                        Const mine As String = "loc_code like 'SH%'"
+
+                        Dim gross As DataSet = users.showRoomCommission("01/04/2015", "30/04/2015")
+                        Assert.Equal(New Object() {"SH1", "SH2"}, SalesReportsRows.Rows(gross, mine, "loc_code"))
+                        Assert.Equal(New Decimal() {120D, 36D, 0D}, New Decimal() {CDec(gross.Tables(0).Rows(0)("achieved")), CDec(gross.Tables(0).Select(mine, "loc_code")(0)("comm_value")), CDec(gross.Tables(0).Select(mine, "loc_code")(1)("comm_value"))})
+                        Dim net As DataRow = CType(users.ShowRoomCommissionNew2008("01/04/2015", "30/04/2015"), DataSet).Tables(0).Select("loc_code = 'SH1'").Single()
+                        Assert.Equal(New Decimal() {900D, 9D}, New Decimal() {CDec(net("sales")), CDec(net("comm_value"))})
+                        Assert.Equal(5D, CDec(users.ShowRoomCommissionOthers("01/04/2015", "30/04/2015").Tables(0).Select(mine).Single()("comm_value")))
+                        Assert.Equal(5D, CDec(users.ShowRoomCommissionOthersApp2008("04/01/2015", "04/30/2015").Tables(0).Select(mine).Single()("comm_value")))
+                        Dim service As DataRow = users.ServiceCommissionOthers2008("04/01/2015", "04/30/2015").Tables(0).Select("loc_name = 'Place SH1'").Single()
+                        Assert.Equal(New Object() {"SH-C", 1, 10D, 1000D}, New Object() {service("actor"), CInt(service("netQty")), CDec(service("commValue")), CDec(service("target"))})
+
+                        Dim before As DataRow = users.ShowRoomCommissionTotal().Tables(0).Rows(0)
+                        SalesReportsRows.AddInvoice("SH-I3", "SH1", 0, "u", Now)
+                        SalesReportsRows.AddLine("SH-I3", "02", "SH-M", 1, 100)
+                        Dim after As DataRow = users.ShowRoomCommissionTotal2008().Tables(0).Rows(0)
+                        Assert.Equal(New Decimal() {100D, 1D}, New Decimal() {CDec(after("sales")) - CDec(before("sales")), CDec(after("comm_value")) - CDec(before("comm_value"))})
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ShowroomUsersEarnTheirUserTypePercentageThisAndLastMonth()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddLocation("SU1", "S")
+                        SalesReportsRows.Insert("tbl_mst_user", "user_code,user_name,user_type", "SU-U", "Showroom user", "SUT")
+                        SalesReportsRows.Insert("tbl_mst_ranges", "type_code,description,range1,given_value", "ShUserTypeComm", "SUT", 3, 4)
+                        SalesReportsRows.Insert("tbl_sal_invoice_hdr", "inv_no,loc_code,user_code,trn_dt,total_final_price", "SU-I1", "SU1", "SU-U", Now, 200)
+                        SalesReportsRows.Insert("tbl_sal_invoice_hdr", "inv_no,loc_code,user_code,trn_dt,total_final_price", "SU-I2", "SU1", "SU-U", Now.AddMonths(-1), 50)
+                        Dim users As New clsUserMasterHandler
+
+                        Assert.Equal(8D, CDec(users.ShowRoomCommissionForEachUser2008().Tables(0).Select("user_code = 'SU-U'").Single()("comm_value")))
+                        Assert.Equal(8D, CDec(users.ShowRoomCommissionForEachUserTotal2008().Tables(0).Select("loc_code = 'SU1'").Single()("comm_value")))
+                        Assert.Equal(2D, CDec(users.ShowRoomCommissionForEachUserApp2008().Tables(0).Select("user_code = 'SU-U'").Single()("comm_value")))
+                        Assert.Equal(2D, CDec(users.ShowRoomCommissionForEachUserTotalApp2008().Tables(0).Select("loc_code = 'SU1'").Single()("comm_value")))
+                        Assert.Equal(3D, CDec(users.getShowroomUserCommPerc().Tables(0).Select("user_type = 'SUT'").Single()("user_count")))
+                    End Sub)
+    End Sub
+
+End Class
