@@ -510,3 +510,34 @@ Public Class SalesReportsShowroomCommissionTests
     End Sub
 
 End Class
+
+Public Class SalesReportsHeadingTests
+
+    <Fact>
+    Public Sub HeadingsListTheCategoriesAndBrandsSoldInThePeriod()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.Insert("tbl_gen_category", "cat_code,cat_desc", "HDA", "Heading phones")
+                        SalesReportsRows.Insert("tbl_gen_category", "cat_code,cat_desc", "HDB", "Heading covers")
+                        SalesReportsRows.Insert("tbl_mst_brand", "brand_code,brand_name", "HDX", "Brand X")
+                        SalesReportsRows.Insert("tbl_mst_brand", "brand_code,brand_name", "HDY", "Brand Y")
+                        SalesReportsRows.AddModel("HD-X", "HDX")
+                        SalesReportsRows.AddModel("HD-Y", "HDY")
+                        SalesReportsRows.AddModel("HD-0", "00")
+                        SalesReportsRows.AddInvoice("HD-I1", "x", 0, "u", #11/3/2014 5:00:00 PM#)
+                        SalesReportsRows.AddLine("HD-I1", "HDA", "HD-X", 1, 10)
+                        SalesReportsRows.AddLine("HD-I1", "HDA", "HD-Y", 1, 10)
+                        SalesReportsRows.AddLine("HD-I1", "HDB", "HD-0", 1, 10)
+                        SalesReportsRows.AddInvoice("HD-I2", "x", 0, "u", #11/9/2014#)
+                        SalesReportsRows.AddLine("HD-I2", "HDB", "HD-X", 1, 10)
+                        Dim users As New clsUserMasterHandler
+
+                        Assert.Equal(New Object() {"HDA"}, SalesReportsRows.Rows(users.ShowroomSalesCategory("01/11/2014", "05/11/2014"), "cat_code like 'HD%'", "cat_code"))
+                        Assert.Equal(New Object() {"HDA", "HDB"}, SalesReportsRows.Rows(users.ShowroomSalesCategory("01/11/2014", "09/11/2014"), "cat_code like 'HD%'", "cat_code"))
+                        Dim brands As DataSet = users.ShowroomSalesBrand("01/11/2014", "09/11/2014")
+                        Assert.Equal(New Object() {"Brand X", "Brand Y", "Brand X"}, SalesReportsRows.Rows(brands, "cat_desc like 'Heading%'", "brand_name", "cat_desc desc, brand_name"))
+                        Assert.Equal(New Object() {"Brand X"}, SalesReportsRows.Rows(users.ShowroomSalesBrand("01/11/2014", "09/11/2014", "HDB"), "cat_desc like 'Heading%'", "brand_name"))
+                    End Sub)
+    End Sub
+
+End Class
