@@ -36,9 +36,9 @@ GO
 
 -- The cash customer's name and phone on a quick invoice (spr_Insert_sales_invoice_simplified),
 -- as tbl_ser_invoice_hdr keeps them
-ALTER TABLE tbl_sal_invoice_hdr ADD custm_name varchar(100) NULL
+ALTER TABLE tbl_sal_invoice_hdr ADD cash_custm_name varchar(100) NULL
 GO
-ALTER TABLE tbl_sal_invoice_hdr ADD phone1 varchar(100) NULL
+ALTER TABLE tbl_sal_invoice_hdr ADD cash_phone varchar(100) NULL
 GO
 
 -- Daily sales --------------------------------------------------------------------------------
@@ -330,7 +330,7 @@ AS
     END
     SELECT @cat_code = cat_code, @price = ISNULL(sel_price, 0) FROM tbl_mst_stock WHERE stk_code = @stk_code
     BEGIN TRANSACTION
-    INSERT INTO tbl_sal_invoice_hdr (inv_no, trn_dt, loc_code, custm_code, custm_name, phone1, user_code,
+    INSERT INTO tbl_sal_invoice_hdr (inv_no, trn_dt, loc_code, custm_code, cash_custm_name, cash_phone, user_code,
                                      total_price, shw_disc, total_disc, total_final_price, pmt_amt, cash, created_by, created_dt)
     VALUES (@inv_no, getdate(), @shw_code, @cash_custm_code, @custm_name, @custm_phone, @user_code,
             @price, @discount, @discount, @price - @discount, @price - @discount, @price - @discount, @user_code, getdate())

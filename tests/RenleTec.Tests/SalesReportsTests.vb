@@ -224,6 +224,12 @@ Public Class SalesReportsVisitTests
                         Assert.Equal(New Object() {"Customer 16201", "Customer 16203"}, visited.Select().Select(Function(r) r("custm_name")).ToArray())
                         Assert.Equal(New Object() {"FV class", "Not Specified"}, New Object() {visited.Rows(0)("class"), visited.Rows(0)("gp_desc")})
                         Assert.Equal(New Object() {"Customer 16202", "Customer 16204"}, SalesReportsRows.Rows(whs.NotVisited("2025/07/01", "2025/07/05", "PROVINCE", "FV-P", "1601"), "", "custm_name"))
+                        Dim soldOnly As DataTable = whs.Sold_Not_Visited_Rep("2025/07/01", "2025/07/05", "REGION", "FV-R", "1601").Tables(0)
+                        Assert.Equal(New Object() {"Customer 16202"}, soldOnly.Select().Select(Function(r) r("custm_name")).ToArray())
+                        Assert.Equal(#6/1/2025#, CDate(soldOnly.Rows(0)("last_visit_dt")))
+                        Dim visitedOnly As DataTable = whs.Visited_Not_Sold_Rep2008("2025/07/01", "2025/07/05", "SALESREP", "FV-U", "1601").Tables(0)
+                        Assert.Equal(New Object() {"Customer 16203"}, visitedOnly.Select().Select(Function(r) r("custm_name")).ToArray())
+                        Assert.Equal(#5/4/2025#, CDate(visitedOnly.Rows(0)("last_sold_dt")))
                     End Sub)
     End Sub
 
@@ -301,21 +307,21 @@ Public Class SalesReportsCustomerSalesTests
     Public Sub CustomerSalesAreFoundByCodeOrPhone()
         Harness.EnsureDatabase()
         Harness.Run(Sub()
-                        SalesReportsRows.AddLocation("CS1", "S")
+                        SalesReportsRows.AddLocation("QCS1", "S")
                         SalesReportsRows.AddCustomer(16501, Nothing, Nothing, "965-16501")
-                        SalesReportsRows.AddInvoice("CS-I1", "CS1", 16501, "u", #10/2/2025 1:00:00 PM#)
-                        SalesReportsRows.AddLine("CS-I1", "CSA", "CS-M1", 1, 100, 10)
-                        SalesReportsRows.AddLine("CS-I1", "CSB", "CS-M2", 2, 5)
-                        SalesReportsRows.AddInvoice("CS-I2", "CS1", 16501, "u", #10/5/2025#)
-                        SalesReportsRows.AddLine("CS-I2", "CSA", "CS-M1", 1, 100)
+                        SalesReportsRows.AddInvoice("QCS-I1", "QCS1", 16501, "u", #10/2/2025 1:00:00 PM#)
+                        SalesReportsRows.AddLine("QCS-I1", "CSA", "QCS-M1", 1, 100, 10)
+                        SalesReportsRows.AddLine("QCS-I1", "CSB", "QCS-M2", 2, 5)
+                        SalesReportsRows.AddInvoice("QCS-I2", "QCS1", 16501, "u", #10/5/2025#)
+                        SalesReportsRows.AddLine("QCS-I2", "CSA", "QCS-M1", 1, 100)
                         Dim zone As New clsZoneReportHandler
 
                         Dim invoices As DataTable = zone.LoadCusomerSalesRep("16501", "", #10/1/2025#, #10/2/2025#).Tables(0)
-                        Assert.Equal(New Object() {"CS-I1"}, invoices.Select().Select(Function(r) r("inv_no")).ToArray())
+                        Assert.Equal(New Object() {"QCS-I1"}, invoices.Select().Select(Function(r) r("inv_no")).ToArray())
                         Assert.Equal(100D, CDec(invoices.Rows(0)("total")))
-                        Assert.Equal(New Object() {"CS-I1", "CS-I2"}, SalesReportsRows.Rows(zone.LoadCusomerSalesRep2008("", "965-16501", #10/1/2025#, #10/5/2025#), "", "inv_no"))
+                        Assert.Equal(New Object() {"QCS-I1", "QCS-I2"}, SalesReportsRows.Rows(zone.LoadCusomerSalesRep2008("", "965-16501", #10/1/2025#, #10/5/2025#), "", "inv_no"))
                         Dim lines As DataTable = zone.LoadCusomerSalesDetRep("", "965-16501", #10/1/2025#, #10/5/2025#, "CSA").Tables(0)
-                        Assert.Equal(New Object() {"CS-I1", "CS-I2"}, lines.Select().Select(Function(r) r("inv_no")).ToArray())
+                        Assert.Equal(New Object() {"QCS-I1", "QCS-I2"}, lines.Select().Select(Function(r) r("inv_no")).ToArray())
                         Assert.Equal(90D, CDec(lines.Rows(0)("total")))
                     End Sub)
     End Sub
@@ -411,37 +417,37 @@ Public Class SalesReportsServiceCommissionTests
     Public Sub FilledServiceCommissionIsReadPerCareTechnicianAndManager()
         Harness.EnsureDatabase()
         Harness.Run(Sub()
-                        SalesReportsRows.Insert("tbl_mst_location", "loc_code,loc_name,loc_type,manager", "SV1", "Service one", "S", "SV-M")
-                        For Each user As String In New String() {"SV-C", "SV-T", "SV-M"}
+                        SalesReportsRows.Insert("tbl_mst_location", "loc_code,loc_name,loc_type,manager", "QSV1", "Service one", "S", "QSV-M")
+                        For Each user As String In New String() {"QSV-C", "QSV-T", "QSV-M"}
                             SalesReportsRows.Insert("tbl_mst_user", "user_code,user_name", user, "Name " & user)
                         Next
                         For Each range As Object() In New Object()() {New Object() {"SerCommCare", 10}, New Object() {"SerCommCareWty", 2}, New Object() {"SerCommTech", 20}, _
                                                                       New Object() {"SerCommTechWty", 3}, New Object() {"SerCommMgr", 5}, New Object() {"SerCommMgrWty", 1}}
                             SalesReportsRows.Insert("tbl_mst_ranges", "type_code,given_value", range)
                         Next
-                        For Each order As Object() In New Object()() {New Object() {"SV-O1", "C", 40, #3/3/2016#}, New Object() {"SV-O2", "W", 0, #12/12/2016 6:00:00 PM#}, _
-                                                                      New Object() {"SV-O3", "C", 60, #6/7/2016#}, New Object() {"SV-O4", "C", 70, #12/13/2016#}}
-                            SalesReportsRows.Insert("tbl_ser_order", "ord_no,billing_type,tech_code,loc_code", order(0), order(1), "SV-T", "SV1")
-                            SalesReportsRows.Insert("tbl_ser_invoice_hdr", "inv_no,ord_no,loc_code,user_code,labour_charge,trn_dt", "I" & CStr(order(0)), order(0), "SV1", "SV-C", order(2), order(3))
+                        For Each order As Object() In New Object()() {New Object() {"QSV-O1", "C", 40, #3/3/2016#}, New Object() {"QSV-O2", "W", 0, #12/12/2016 6:00:00 PM#}, _
+                                                                      New Object() {"QSV-O3", "C", 60, #6/7/2016#}, New Object() {"QSV-O4", "C", 70, #12/13/2016#}}
+                            SalesReportsRows.Insert("tbl_ser_order", "ord_no,billing_type,tech_code,loc_code", order(0), order(1), "QSV-T", "QSV1")
+                            SalesReportsRows.Insert("tbl_ser_invoice_hdr", "inv_no,ord_no,loc_code,user_code,labour_charge,trn_dt", "I" & CStr(order(0)), order(0), "QSV1", "QSV-C", order(2), order(3))
                         Next
                         Dim users As New clsUserMasterHandler
 
                         Assert.Equal(1, users.careCommissionNew("01/01/2016", "12/12/2016"))
                         Assert.Equal(1, users.careCommissionWarrantyNew2008("01/01/2016", "12/12/2016"))
                         Dim care As DataRow = CType(users.careCommission("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows.Cast(Of DataRow).Single()
-                        Assert.Equal(New Object() {"SV-C", 2, 100D, 10D}, New Object() {care("user_code"), CInt(care("inv_count")), CDec(care("labour")), CDec(care("comm_value"))})
+                        Assert.Equal(New Object() {"QSV-C", 2, 100D, 10D}, New Object() {care("user_code"), CInt(care("inv_count")), CDec(care("labour")), CDec(care("comm_value"))})
                         Assert.Equal(2D, CDec(CType(users.careCommissionWarranty("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("comm_value")))
                         Assert.Equal(12D, CDec(CType(users.careCommissionTot("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("comm_value")))
 
                         users.techCommissionNew("01/01/2016", "12/12/2016")
                         users.techCommissionWarrantyNew("01/01/2016", "12/12/2016")
-                        Assert.Equal("SV-T", users.techCommission("01/01/2016", "12/12/2016").Tables(0).Rows(0)("user_code"))
+                        Assert.Equal("QSV-T", users.techCommission("01/01/2016", "12/12/2016").Tables(0).Rows(0)("user_code"))
                         Assert.Equal(3D, CDec(CType(users.techCommissionWarranty("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("comm_value")))
                         Assert.Equal(23D, CDec(CType(users.techCommissiontot("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("comm_value")))
 
                         users.mgrCommissionNew("01/01/2016", "12/12/2016")
                         users.mgrCommissionWarrantyNew(#1/1/2016#, #12/12/2016#)
-                        Assert.Equal("SV-M", CType(users.mgrCommission("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("user_code"))
+                        Assert.Equal("QSV-M", CType(users.mgrCommission("01/01/2016", "12/12/2016"), DataSet).Tables(0).Rows(0)("user_code"))
                         Assert.Equal(1D, CDec(CType(users.mgrCommissionWarranty(#1/1/2016#, #12/12/2016#), DataSet).Tables(0).Rows(0)("comm_value")))
                         Assert.Equal(6D, CDec(users.mgrCommissiontot("01/01/2016", "12/12/2016").Tables(0).Rows(0)("comm_value")))
                     End Sub)
@@ -455,36 +461,36 @@ Public Class SalesReportsShowroomCommissionTests
     Public Sub ShowroomsEarnOnTheTargetTheyReached()
         Harness.EnsureDatabase()
         Harness.Run(Sub()
-                        SalesReportsRows.AddLocation("SH1", "S")
-                        SalesReportsRows.AddLocation("SH2", "S")
-                        SalesReportsRows.Insert("tbl_mst_target", "loc_code,cat_code,min,target,target2,target3,ASP", "SH1", "02", 500, 1000, 1200, 1500, 90)
+                        SalesReportsRows.AddLocation("QSH1", "S")
+                        SalesReportsRows.AddLocation("QSH2", "S")
+                        SalesReportsRows.Insert("tbl_mst_target", "loc_code,cat_code,min,target,target2,target3,ASP", "QSH1", "02", 500, 1000, 1200, 1500, 90)
                         SalesReportsRows.Insert("tbl_mst_ranges", "type_code,range1,range2,given_value", "ShowroomComm", 0, 99.999, 1)
                         SalesReportsRows.Insert("tbl_mst_ranges", "type_code,range1,range2,given_value", "ShowroomComm", 100, 1000, 3)
                         SalesReportsRows.Insert("tbl_mst_ranges", "type_code,range1,range2,given_value", "ShowroomCommOthers", 0, 1000, 10)
-                        SalesReportsRows.AddInvoice("SH-I1", "SH1", 0, "u", #4/30/2015 7:00:00 PM#)
-                        SalesReportsRows.AddLine("SH-I1", "02", "SH-M", 2, 600)
-                        SalesReportsRows.AddLine("SH-I1", "SHA", "SH-A", 1, 50)
-                        SalesReportsRows.AddInvoice("SH-I2", "SH2", 0, "u", #4/2/2015#)
-                        SalesReportsRows.AddLine("SH-I2", "02", "SH-M", 1, 100)
-                        SalesReportsRows.Insert("tbl_sal_return_hdr", "ret_no,loc_code,trn_dt", "SH-R1", "SH1", #4/3/2015#)
-                        SalesReportsRows.Insert("tbl_sal_return_det", "ret_no,inv_line_no,cat_code,inv_qty,rev_amt", "SH-R1", 1, "02", 1, 300)
-                        SalesReportsRows.Insert("tbl_ser_invoice_hdr", "inv_no,loc_code,user_code,labour_charge,spare_charge_total,trn_dt", "SH-S1", "SH1", "SH-C", 10, 5, #4/10/2015#)
+                        SalesReportsRows.AddInvoice("QSH-I1", "QSH1", 0, "u", #4/30/2015 7:00:00 PM#)
+                        SalesReportsRows.AddLine("QSH-I1", "02", "QSH-M", 2, 600)
+                        SalesReportsRows.AddLine("QSH-I1", "SHA", "QSH-A", 1, 50)
+                        SalesReportsRows.AddInvoice("QSH-I2", "QSH2", 0, "u", #4/2/2015#)
+                        SalesReportsRows.AddLine("QSH-I2", "02", "QSH-M", 1, 100)
+                        SalesReportsRows.Insert("tbl_sal_return_hdr", "ret_no,loc_code,trn_dt", "QSH-R1", "QSH1", #4/3/2015#)
+                        SalesReportsRows.Insert("tbl_sal_return_det", "ret_no,inv_line_no,cat_code,inv_qty,rev_amt", "QSH-R1", 1, "02", 1, 300)
+                        SalesReportsRows.Insert("tbl_ser_invoice_hdr", "inv_no,loc_code,user_code,labour_charge,spare_charge_total,trn_dt", "QSH-S1", "QSH1", "QSH-C", 10, 5, #4/10/2015#)
                         Dim users As New clsUserMasterHandler
                         Const mine As String = "loc_code like 'SH%'"
 
                         Dim gross As DataSet = users.showRoomCommission("01/04/2015", "30/04/2015")
-                        Assert.Equal(New Object() {"SH1", "SH2"}, SalesReportsRows.Rows(gross, mine, "loc_code"))
+                        Assert.Equal(New Object() {"QSH1", "QSH2"}, SalesReportsRows.Rows(gross, mine, "loc_code"))
                         Assert.Equal(New Decimal() {120D, 36D, 0D}, New Decimal() {CDec(gross.Tables(0).Rows(0)("achieved")), CDec(gross.Tables(0).Select(mine, "loc_code")(0)("comm_value")), CDec(gross.Tables(0).Select(mine, "loc_code")(1)("comm_value"))})
-                        Dim net As DataRow = CType(users.ShowRoomCommissionNew2008("01/04/2015", "30/04/2015"), DataSet).Tables(0).Select("loc_code = 'SH1'").Single()
+                        Dim net As DataRow = CType(users.ShowRoomCommissionNew2008("01/04/2015", "30/04/2015"), DataSet).Tables(0).Select("loc_code = 'QSH1'").Single()
                         Assert.Equal(New Decimal() {900D, 9D}, New Decimal() {CDec(net("sales")), CDec(net("comm_value"))})
                         Assert.Equal(5D, CDec(users.ShowRoomCommissionOthers("01/04/2015", "30/04/2015").Tables(0).Select(mine).Single()("comm_value")))
                         Assert.Equal(5D, CDec(users.ShowRoomCommissionOthersApp2008("04/01/2015", "04/30/2015").Tables(0).Select(mine).Single()("comm_value")))
                         Dim service As DataRow = users.ServiceCommissionOthers2008("04/01/2015", "04/30/2015").Tables(0).Select("loc_name = 'Place SH1'").Single()
-                        Assert.Equal(New Object() {"SH-C", 1, 10D, 1000D}, New Object() {service("actor"), CInt(service("netQty")), CDec(service("commValue")), CDec(service("target"))})
+                        Assert.Equal(New Object() {"QSH-C", 1, 10D, 1000D}, New Object() {service("actor"), CInt(service("netQty")), CDec(service("commValue")), CDec(service("target"))})
 
                         Dim before As DataRow = users.ShowRoomCommissionTotal().Tables(0).Rows(0)
-                        SalesReportsRows.AddInvoice("SH-I3", "SH1", 0, "u", Now)
-                        SalesReportsRows.AddLine("SH-I3", "02", "SH-M", 1, 100)
+                        SalesReportsRows.AddInvoice("QSH-I3", "QSH1", 0, "u", Now)
+                        SalesReportsRows.AddLine("QSH-I3", "02", "QSH-M", 1, 100)
                         Dim after As DataRow = users.ShowRoomCommissionTotal2008().Tables(0).Rows(0)
                         Assert.Equal(New Decimal() {100D, 1D}, New Decimal() {CDec(after("sales")) - CDec(before("sales")), CDec(after("comm_value")) - CDec(before("comm_value"))})
                     End Sub)
