@@ -476,16 +476,16 @@ Public Class SalesReportsShowroomCommissionTests
                         SalesReportsRows.Insert("tbl_sal_return_det", "ret_no,inv_line_no,cat_code,inv_qty,rev_amt", "QSH-R1", 1, "02", 1, 300)
                         SalesReportsRows.Insert("tbl_ser_invoice_hdr", "inv_no,loc_code,user_code,labour_charge,spare_charge_total,trn_dt", "QSH-S1", "QSH1", "QSH-C", 10, 5, #4/10/2015#)
                         Dim users As New clsUserMasterHandler
-                        Const mine As String = "loc_code like 'SH%'"
+                        Const mine As String = "loc_code like 'QSH%'"
 
                         Dim gross As DataSet = users.showRoomCommission("01/04/2015", "30/04/2015")
                         Assert.Equal(New Object() {"QSH1", "QSH2"}, SalesReportsRows.Rows(gross, mine, "loc_code"))
-                        Assert.Equal(New Decimal() {120D, 36D, 0D}, New Decimal() {CDec(gross.Tables(0).Rows(0)("achieved")), CDec(gross.Tables(0).Select(mine, "loc_code")(0)("comm_value")), CDec(gross.Tables(0).Select(mine, "loc_code")(1)("comm_value"))})
+                        Assert.Equal(New Decimal() {120D, 36D, 0D}, New Decimal() {CDec(gross.Tables(0).Select(mine, "loc_code")(0)("achieved")), CDec(gross.Tables(0).Select(mine, "loc_code")(0)("comm_value")), CDec(gross.Tables(0).Select(mine, "loc_code")(1)("comm_value"))})
                         Dim net As DataRow = CType(users.ShowRoomCommissionNew2008("01/04/2015", "30/04/2015"), DataSet).Tables(0).Select("loc_code = 'QSH1'").Single()
                         Assert.Equal(New Decimal() {900D, 9D}, New Decimal() {CDec(net("sales")), CDec(net("comm_value"))})
                         Assert.Equal(5D, CDec(users.ShowRoomCommissionOthers("01/04/2015", "30/04/2015").Tables(0).Select(mine).Single()("comm_value")))
                         Assert.Equal(5D, CDec(users.ShowRoomCommissionOthersApp2008("04/01/2015", "04/30/2015").Tables(0).Select(mine).Single()("comm_value")))
-                        Dim service As DataRow = users.ServiceCommissionOthers2008("04/01/2015", "04/30/2015").Tables(0).Select("loc_name = 'Place SH1'").Single()
+                        Dim service As DataRow = users.ServiceCommissionOthers2008("04/01/2015", "04/30/2015").Tables(0).Select("loc_name = 'Place QSH1'").Single()
                         Assert.Equal(New Object() {"QSH-C", 1, 10D, 1000D}, New Object() {service("actor"), CInt(service("netQty")), CDec(service("commValue")), CDec(service("target"))})
 
                         Dim before As DataRow = users.ShowRoomCommissionTotal().Tables(0).Rows(0)

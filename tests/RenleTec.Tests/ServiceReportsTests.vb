@@ -321,7 +321,7 @@ Public Class ServiceReportsSwapTests
                         ServiceReportsData.Order("RJ2", "RJ-SN2", "RJM1", "RJ1W", 15, "", #9/1/2026#)
                         ServiceReportsData.Order("RJ3", "RJ-SN3", "RJM2", "RJ1W", 15, "", #9/1/2026#)
                         ProductsData.Exec("insert into tbl_ser_swap_isu (ord_no, ser_mobile_slno, swap_mobile_slno, swap_dt, swap_reason) values " &
-                                          "('RJ1', 'RJ-SN1', 'RJ-NEW1', @p0, 'dead'), ('RJ2', 'RJ-SN2', 'RJ-NEW2', @p0, 'water'), ('RJ3', 'RJ-SN3', 'RJ-NEW3', @p1, 'dead')", #9/2/2026#, #9/9/2026#)
+                                          "('RJ1', 'RJ-SN1', 'RJ-NEW1', @p0, 'dead'), ('RJ2', 'RJ-SN2', 'RJ-NEW2', @p2, 'water'), ('RJ3', 'RJ-SN3', 'RJ-NEW3', @p1, 'dead')", #9/2/2026#, #9/9/2026#, #9/3/2026#)
                         ProductsData.Exec("insert into tbl_ser_ord_estimate_hdr (ord_no, labour_charge, wksp_charge, total_spares_charge, maintenance_disc) values ('RJ1', 3, 1, 6, 0)")
                         ProductsData.Exec("insert into tbl_ser_swap_rec (mobile_slno, loc_code, box_no, model_code, repair_status_type) values ('RJ-SW1', 'RJ1W', 'B1', 'RJM1', 'OK')")
                         Dim handler As New clsSerReportHandler

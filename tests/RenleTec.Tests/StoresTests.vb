@@ -520,11 +520,11 @@ Public Class StoresImportPurchaseTests
                         Dim bulk As New clsStoreBulk_Trn
                         Assert.Equal("OK", bulk.insertPolicy("U1", "POL14", 120, 80))
                         Assert.Equal("Policy POL14 already exists", bulk.insertPolicy("U1", "POL14", 1, 1))
-                        Assert.Equal("OK", bulk.insertPurchase("U1", "POL14", "AWB14", 500, "03/15/2026", "I14A,I14B", "10,20", "5.5,1", "55,20"))
-                        Assert.Equal(#3/15/2026#, CDate(StoresData.Scalar("select aub_date from tbl_pur_invoice_hdr where aub_no = 'AWB14'")))
-                        Assert.Equal(20, CInt(StoresData.Scalar("select qty from tbl_pur_invoice_det where aub_no = 'AWB14' and stk_code = 'I14B'")))
-                        Assert.Equal("Unknown stock codes: I14X", bulk.insertPurchase("U1", "POL14", "AWB14X", 0, "03/15/2026", "I14A,I14X", "1,1", "1,1", "1,1"))
-                        Assert.Equal("Unknown policy POL99", bulk.insertPurchase("U1", "POL99", "AWB14Y", 0, "03/15/2026", "I14A", "1", "1", "1"))
+                        Assert.Equal("OK", bulk.insertPurchase("U1", "POL14", "14001", 500, "03/15/2026", "I14A,I14B", "10,20", "5.5,1", "55,20"))
+                        Assert.Equal(#3/15/2026#, CDate(StoresData.Scalar("select aub_date from tbl_pur_invoice_hdr where aub_no = '14001'")))
+                        Assert.Equal(20, CInt(StoresData.Scalar("select qty from tbl_pur_invoice_det where aub_no = '14001' and stk_code = 'I14B'")))
+                        Assert.Equal("Unknown stock codes: I14X", bulk.insertPurchase("U1", "POL14", "14002", 0, "03/15/2026", "I14A,I14X", "1,1", "1,1", "1,1"))
+                        Assert.Equal("Unknown policy POL99", bulk.insertPurchase("U1", "POL99", "14003", 0, "03/15/2026", "I14A", "1", "1", "1"))
                     End Sub)
     End Sub
 
