@@ -118,7 +118,7 @@ End Function
  Public Function getWorkshopsStores(Optional ByVal iWrksLevel As Integer = 0) As DataSet
   Try
    Dim strSQL As String = "select '0' as loc_code , 'Select' as loc_name UNION "
-   strSQL += "SELECT loc_code, loc_name FROM tbl_mst_location WHERE loc_type = 'W'or loc_type='G' and active = 'Y'"
+   strSQL += "SELECT loc_code, loc_name FROM tbl_mst_location WHERE (loc_type = 'W'or loc_type='G') and active = 'Y'"
    If iWrksLevel <> 0 Then
     strSQL &= " AND wksp_level=" & iWrksLevel & ""
    End If
@@ -810,7 +810,7 @@ End Function
  Public Function getWorkshopsLevel2(ByVal strloccode As String) As DataSet
   Try
    Dim strSQL As String = "select '0' as loc_code , 'Select' as loc_name UNION "
-   strSQL &= "SELECT loc_code,loc_name FROM tbl_mst_location WHERE ((loc_type = 'W') AND (wksp_level = 1)) OR ((wksp_level = 2) AND (wksp_shw = @wksp_shw)) and active='Y'"
+   strSQL &= "SELECT loc_code,loc_name FROM tbl_mst_location WHERE (((loc_type = 'W') AND (wksp_level = 1)) OR ((wksp_level = 2) AND (wksp_shw = @wksp_shw))) and active='Y'"
    Dim param(0) As SqlParameter
    param(0) = New SqlParameter("@wksp_shw", If(strloccode, ""))
    Return SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, param)
