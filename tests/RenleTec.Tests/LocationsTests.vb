@@ -1,10 +1,10 @@
 Imports System.Data.SqlClient
 
-''' <summary>Rows no job of the project makes (zones, stock, ranges, invoices): parameterised INSERTs.</summary>
-Public Module LocationsData
+''' <summary>Helpers of the location tests. Rows no job in this area makes (zones, users, stock, ranges, invoices) go in through parameterised INSERTs.</summary>
+Public MustInherit Class LocationsData
 
     ''' <summary>Runs text with its values bound as @p0, @p1, …</summary>
-    Public Sub Sql(ByVal text As String, ByVal ParamArray values() As Object)
+    Protected Shared Sub Sql(ByVal text As String, ByVal ParamArray values() As Object)
         Dim params As New List(Of SqlParameter)
         For i As Integer = 0 To values.Length - 1
             params.Add(New SqlParameter("@p" & i, values(i)))
@@ -12,7 +12,7 @@ Public Module LocationsData
         SqlHelper.ExecuteNonQuery(SqlHelper.m_CONNECTIONSTRING, CommandType.Text, text, params.ToArray())
     End Sub
 
-    Public Function Scalar(ByVal text As String, ByVal ParamArray values() As Object) As Object
+    Protected Shared Function Scalar(ByVal text As String, ByVal ParamArray values() As Object) As Object
         Dim params As New List(Of SqlParameter)
         For i As Integer = 0 To values.Length - 1
             params.Add(New SqlParameter("@p" & i, values(i)))
@@ -21,7 +21,7 @@ Public Module LocationsData
     End Function
 
     ''' <summary>Adds a location through the location master.</summary>
-    Public Sub AddLocation(ByVal code As String, ByVal name As String, ByVal type As String, Optional ByVal type2 As String = "", _
+    Protected Shared Sub AddLocation(ByVal code As String, ByVal name As String, ByVal type As String, Optional ByVal type2 As String = "", _
                            Optional ByVal level As Integer = 0, Optional ByVal workshop As String = "", Optional ByVal province As String = "", _
                            Optional ByVal active As String = "Y")
         Dim location As New clsLocationMaster
@@ -46,7 +46,7 @@ Public Module LocationsData
     End Sub
 
     ''' <summary>Cluster > branch > province > region, each coded prefix & "C" / "B" / "P" / "R".</summary>
-    Public Sub AddZones(ByVal prefix As String, Optional ByVal salesRep As String = Nothing)
+    Protected Shared Sub AddZones(ByVal prefix As String, Optional ByVal salesRep As String = Nothing)
         Sql("insert into tbl_mst_cluster (cluster_code, cluster_name) values (@p0, @p1)", prefix & "C", prefix & " cluster")
         Sql("insert into tbl_mst_branch (branch_code, branch_name, cluster_code) values (@p0, @p1, @p2)", prefix & "B", prefix & " branch", prefix & "C")
         Sql("insert into tbl_mst_province (province_code, province_name, branch_code) values (@p0, @p1, @p2)", prefix & "P", prefix & " province", prefix & "B")
@@ -55,12 +55,12 @@ Public Module LocationsData
     End Sub
 
     ''' <summary>The codes of the rows the filter keeps, in their order, comma-separated.</summary>
-    Public Function Codes(ByVal table As DataTable, ByVal filter As String, Optional ByVal column As String = "loc_code", Optional ByVal sort As String = "") As String
+    Protected Shared Function Codes(ByVal table As DataTable, ByVal filter As String, Optional ByVal column As String = "loc_code", Optional ByVal sort As String = "") As String
         Return String.Join(",", table.Select(filter, sort).Select(Function(r) CStr(r(column))).ToArray())
     End Function
 
     ''' <summary>The first column of every row a reader gives that starts with prefix, comma-separated; closes the reader.</summary>
-    Public Function ReaderCodes(ByVal reader As SqlDataReader, ByVal prefix As String) As String
+    Protected Shared Function ReaderCodes(ByVal reader As SqlDataReader, ByVal prefix As String) As String
         Dim found As New List(Of String)
         While reader.Read()
             If CStr(reader(0)).StartsWith(prefix) Then found.Add(CStr(reader(0)))
@@ -70,7 +70,7 @@ Public Module LocationsData
     End Function
 
     ''' <summary>A user (tbl_mst_user) with locations (tbl_umt_location).</summary>
-    Public Sub AddUser(ByVal code As String, ByVal name As String, ByVal ParamArray locations() As String)
+    Protected Shared Sub AddUser(ByVal code As String, ByVal name As String, ByVal ParamArray locations() As String)
         Sql("insert into tbl_mst_user (user_code, user_name) values (@p0, @p1)", code, name)
         For Each location As String In locations
             Sql("insert into tbl_umt_location (user_code, loc_code) values (@p0, @p1)", code, location)
@@ -78,7 +78,7 @@ Public Module LocationsData
     End Sub
 
     ''' <summary>Adds a wholesale customer through the customer master; gives its code.</summary>
-    Public Function AddWholesaleCustomer(ByVal name As String, ByVal phone As String, ByVal region As String, _
+    Protected Shared Function AddWholesaleCustomer(ByVal name As String, ByVal phone As String, ByVal region As String, _
                                          Optional ByVal customerClass As Integer = 0, Optional ByVal subRegion As String = "") As Integer
         Dim customer As New clsCustomerMaster
         customer.custm_name = name
@@ -96,9 +96,10 @@ Public Module LocationsData
         Return New clsCustomerMasterHandler().InsertWholesalesCustomer(customer)
     End Function
 
-End Module
+End Class
 
 Public Class LocationsMasterTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub AddsLoadsChangesListsAndDeletesLocations()
@@ -147,6 +148,7 @@ Public Class LocationsMasterTests
 End Class
 
 Public Class LocationsUserListsTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub ListsTheUsersActiveLocationsByProvinceAndZone()
@@ -175,6 +177,7 @@ Public Class LocationsUserListsTests
 End Class
 
 Public Class LocationsPickListsTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub ListsActiveShowroomsStoresAndWorkshops()
@@ -207,6 +210,7 @@ Public Class LocationsPickListsTests
 End Class
 
 Public Class LocationsAttributeTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub GivesPriceGroupAddressAndGeneralSpareLocation()
@@ -227,6 +231,7 @@ Public Class LocationsAttributeTests
 End Class
 
 Public Class LocationsChargeLevelTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub PricesRepairLevelsAndSoftwareByModelOrStock()
@@ -252,6 +257,7 @@ Public Class LocationsChargeLevelTests
 End Class
 
 Public Class LocationsTargetTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub SetsShowroomTargetsAndWorkshopThresholds()
@@ -293,6 +299,7 @@ Public Class LocationsTargetTests
 End Class
 
 Public Class LocationsSnapshotTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub CopiesStockOnHandWithoutCategoryTen()
@@ -315,6 +322,7 @@ Public Class LocationsSnapshotTests
 End Class
 
 Public Class LocationsCustomerTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub AddsLoadsChangesListsSearchesAndDeletesCustomers()
@@ -380,6 +388,7 @@ Public Class LocationsCustomerTests
 End Class
 
 Public Class LocationsCounterCustomerTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub FindsTheCustomerByPhoneOrAddsOne()
@@ -417,6 +426,7 @@ Public Class LocationsCounterCustomerTests
 End Class
 
 Public Class LocationsWholesaleCustomerTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub AddsLoadsChangesListsAndSearchesShops()
@@ -449,6 +459,7 @@ Public Class LocationsWholesaleCustomerTests
 End Class
 
 Public Class LocationsCustomerCategoryTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub ListsCustomerGroupsLeavingOutThoseGiven()
@@ -469,6 +480,7 @@ Public Class LocationsCustomerCategoryTests
 End Class
 
 Public Class LocationsDiscountClassTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub ClassesShopsByTheirPurchasesInThePeriod()
@@ -496,6 +508,7 @@ Public Class LocationsDiscountClassTests
 End Class
 
 Public Class LocationsBranchReportTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub CountsShopsAndSalesOfABranch()
@@ -520,6 +533,7 @@ Public Class LocationsBranchReportTests
 End Class
 
 Public Class LocationsDriverTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub AddsLoadsChangesListsAndDeletesDrivers()
@@ -578,6 +592,7 @@ Public Class LocationsDriverTests
 End Class
 
 Public Class LocationsZoneUserListsTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub ListsTheZonesOfTheUsersLocations()
@@ -606,6 +621,7 @@ Public Class LocationsZoneUserListsTests
 End Class
 
 Public Class LocationsZoneDrillDownTests
+    Inherits LocationsData
 
     <Fact>
     Public Sub ListsTheZonesUnderAParentZone()
