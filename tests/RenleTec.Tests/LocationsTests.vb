@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-''' <summary>Helpers of the location tests. Rows no job in this area makes (zones, users, stock, ranges, invoices) go in through parameterised INSERTs.</summary>
+''' <summary>Helpers of the location tests. Rows no job of the project makes (zones, ranges, stock on hand, invoices, orders) go in through parameterised INSERTs.</summary>
 Public MustInherit Class LocationsData
 
     ''' <summary>Runs text with its values bound as @p0, @p1, …</summary>
@@ -69,12 +69,51 @@ Public MustInherit Class LocationsData
         Return String.Join(",", found.ToArray())
     End Function
 
-    ''' <summary>A user (tbl_mst_user) with locations (tbl_umt_location).</summary>
+    ''' <summary>A user through the user master, given locations through the role master's location job.</summary>
     Protected Shared Sub AddUser(ByVal code As String, ByVal name As String, ByVal ParamArray locations() As String)
-        Sql("insert into tbl_mst_user (user_code, user_name) values (@p0, @p1)", code, name)
+        Dim user As New clsUserMaster
+        user.user_code = code
+        user.user_name = name
+        user.user_type = "U"
+        user.loc_code = ""
+        user.civil_id = ""
+        user.addr1 = ""
+        user.addr2 = ""
+        user.phone = ""
+        user.email_id = ""
+        user.pwd = ""
+        user.upd_by = "U7"
+        user.upd_dt = Now
+        user.created_by = "U7"
+        user.created_dt = Now
+        user.active = "Y"
+        user.m_level = "1"
+        Assert.True(New clsUserMasterHandler().InsertData(user))
         For Each location As String In locations
-            Sql("insert into tbl_umt_location (user_code, loc_code) values (@p0, @p1)", code, location)
+            Assert.Equal(1, New clsRoleMasterHandler().InsertLocationData(code, location))
         Next
+    End Sub
+
+    ''' <summary>A stock code through the stock master.</summary>
+    Protected Shared Sub AddStock(ByVal stk As String, ByVal model As String, ByVal cat As String, ByVal shelfPrice As String)
+        Assert.True(New clsStockMasterHandler().InsertData(New clsStockMaster With {.stk_code = stk, .stk_desc = "Item " & stk,
+            .cat_code = cat, .model_code = model, .sel_price = shelfPrice, .prmt_code = "0", .gp_price = "0", .active = "Y", .upd_by = "U7",
+            .upd_dt = Now, .created_by = "U7", .created_dt = Now, .lty_per = 0D, .sel_price2 = shelfPrice, .sel_price3 = shelfPrice, .source = "M",
+            .shelf_price = shelfPrice}))
+    End Sub
+
+    ''' <summary>A customer group through the group master.</summary>
+    Protected Shared Sub AddGroup(ByVal def As String, ByVal code As String, ByVal desc As String)
+        Dim group As New clsGroupMaster
+        group.gp_code_def = def
+        group.gp_code = code
+        group.gp_desc = desc
+        group.created_by = "U7"
+        group.created_dt = Now
+        group.upd_by = "U7"
+        group.upd_dt = Now
+        group.active = "Y"
+        Assert.True(New clsGroupMasterHandler().InsertData(group))
     End Sub
 
     ''' <summary>Adds a wholesale customer through the customer master; gives its code.</summary>
@@ -241,9 +280,8 @@ Public Class LocationsChargeLevelTests
                         Sql("insert into tbl_mst_ranges (type_code, description, range1) values ('service', 'Level 1', 100)")
                         Sql("insert into tbl_mst_ranges (type_code, description, range1) values ('service', 'Level 2', 250)")
                         Sql("insert into tbl_mst_ranges (type_code, description, range1, given_value, range2) values ('service', 'software', 50, 0.1, 300)")
-                        For Each stock As Object() In {New Object() {"C7STK1", "00", 2000}, New Object() {"C7STK2", "09", 4000}}
-                            Sql("insert into tbl_mst_stock (stk_code, model_code, cat_code, shelf_price, stk_desc, upd_by, lty_per) values (@p0, 'C7MOD', @p1, @p2, 'Phone', 'U7', 0)", stock)
-                        Next
+                        AddStock("C7STK1", "C7MOD", "00", "2000")
+                        AddStock("C7STK2", "C7MOD", "09", "4000")
                         Dim handler As New clsLocationMasterHandler
                         Dim byModel As DataTable = handler.GetAllChargeLevelsAndSoftware("", "C7MOD").Tables(0)
                         Assert.Equal("Level 1,Level 2,software", Codes(byModel, "", "description", "description"))
@@ -307,7 +345,7 @@ Public Class LocationsSnapshotTests
         Harness.Run(Sub()
                         AddLocation("N7S1", "Snap showroom", "S", "R")
                         For Each stock As Object() In {New Object() {"N7STK1", "00", 5}, New Object() {"N7STK2", "10", 3}, New Object() {"N7STK3", "09", 0}}
-                            Sql("insert into tbl_mst_stock (stk_code, model_code, cat_code, shelf_price, stk_desc, upd_by, lty_per) values (@p0, 'N7MOD', @p1, 10, 'Item', 'U7', 0)", stock(0), stock(1))
+                            AddStock(CStr(stock(0)), "N7MOD", CStr(stock(1)), "10")
                             Sql("insert into tbl_gen_stock_on_hand (loc_code, stk_code, mobile_type, qty, qtyFullStock) values ('N7S1', @p0, '1', @p1, @p1)", stock(0), stock(2))
                         Next
                         Call New clsLocationMasterHandler().Snapshot()
@@ -465,9 +503,9 @@ Public Class LocationsCustomerCategoryTests
     Public Sub ListsCustomerGroupsLeavingOutThoseGiven()
         Harness.EnsureDatabase()
         Harness.Run(Sub()
-                        For Each group As String() In {New String() {"cust", "G7A", "Gold"}, New String() {"cust", "G7B", "Silver"}, New String() {"cus2", "G7C", "Corporate"}}
-                            Sql("insert into tbl_mst_group (gp_code_def, gp_code, gp_desc) values (@p0, @p1, @p2)", group(0), group(1), group(2))
-                        Next
+                        AddGroup("cust", "G7A", "Gold")
+                        AddGroup("cust", "G7B", "Silver")
+                        AddGroup("cus2", "G7C", "Corporate")
                         Dim handler As New clsCustomerMasterHandler
                         Dim all As DataTable = handler.getCategoryData("all").Tables(0)
                         Assert.Equal("G7A,G7B", Codes(all, "gp_code like 'G7%'", "gp_code", "gp_code"))
