@@ -23,7 +23,7 @@ Public Class clsLocationMasterHandler
    strSQL = "	INSERT INTO [tbl_str_snapshot]  (LOC_CODE , STK_CODE , QTY , QTYFULLSTOCK , CREATED_BY , CREATED_DT , CAT_CODE, MOBILE_TYPE)"
    strSQL = strSQL & "	SELECT hand.loc_code , hand.stk_code , hand.qty , hand.qtyFullStock , '" & "system" & "' , getdate()-0.035 , stock.cat_code , hand.mobile_type     from   [tbl_gen_stock_on_hand] hand"
    strSQL = strSQL & "       inner Join [tbl_mst_stock] stock on (hand.stk_code = stock.stk_code)"
-   strSQL = strSQL & "	         where hand.qty > 0 and stock.cat_code <> 10 "
+   strSQL = strSQL & "	         where hand.qty > 0 and stock.cat_code <> '10' "
    count = SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL)
 
   Catch ex As Exception
