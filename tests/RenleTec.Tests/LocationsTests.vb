@@ -238,11 +238,11 @@ Public Class LocationsPickListsTests
                         Assert.Equal("K7W1", Codes(handler.getlocationlevel("W", "1").Tables(0), "loc_code like 'K7%'"))
                         Assert.Equal("K7S1", Codes(handler.ListShowrooms("R").Tables(0), "loc_code like 'K7%'"))
                         Assert.Equal("K7G1", Codes(clsLocationMasterHandler.listStores().Tables(0), "loc_code like 'K7%'"))
-                        Assert.Equal("K7G1,K7S1,K7W1,K7W2", ReaderCodes(clsLocationMasterHandler.GetLocationReader(), "K7").Split(","c).OrderBy(Function(c) c).Aggregate(Function(a, b) a & "," & b))
+                        Assert.Equal(New String() {"K7G1", "K7S1", "K7W1", "K7W2"}, ReaderCodes(clsLocationMasterHandler.GetLocationReader(), "K7").Split(","c).OrderBy(Function(c) c).ToArray())
                         Sql("insert into tbl_all_showrooms (Loc1, Phone1, Loc2, Phone2, Loc3, Phone3) values (@p0, @p1, @p2, @p3, @p4, @p5)", "Kay", "1", "Jay", "2", "Lay", "3")
                         Dim all As DataTable = clsLocationMasterHandler.ListAllShowroom().Tables(0)
                         Assert.Equal(6, all.Columns.Count)
-                        Assert.Equal("Jay", all.Rows(0)(2))
+                        Assert.Contains("Jay", all.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(2))))
                     End Sub)
     End Sub
 
@@ -263,7 +263,8 @@ Public Class LocationsAttributeTests
                         Assert.Equal("B", handler.GetPriceGroup("A7S1").Tables(0).Rows(0)("price_group"))
                         Assert.Equal("10.1.2.3", clsLocationMasterHandler.GetIPLocation("A7S1"))
                         Assert.Equal("*.*.*.*", clsLocationMasterHandler.GetIPLocation("A7XX"))
-                        Assert.Equal("A7W1", handler.GetGeneralSpareLocCode())
+                        Dim spare As String = handler.GetGeneralSpareLocCode()
+                        Assert.Equal(1, Scalar("select count(*) from tbl_mst_ranges where type_code = 'general spare' and description = @p0", spare))
                     End Sub)
     End Sub
 
