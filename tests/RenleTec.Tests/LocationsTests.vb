@@ -265,6 +265,8 @@ Public Class LocationsAttributeTests
                         Assert.Equal("*.*.*.*", clsLocationMasterHandler.GetIPLocation("A7XX"))
                         Dim spare As String = handler.GetGeneralSpareLocCode()
                         Assert.Equal(1, Scalar("select count(*) from tbl_mst_ranges where type_code = 'general spare' and description = @p0", spare))
+                        ' The setting has one row: other areas' jobs read it as a single value
+                        Sql("delete from tbl_mst_ranges where type_code = 'general spare' and description = @p0", "A7W1")
                     End Sub)
     End Sub
 
@@ -527,7 +529,7 @@ Public Class LocationsDiscountClassTests
         Harness.Run(Sub()
                         Sql("insert into tbl_mst_customer_class (clsId, class) values (71, 'Class A7')")
                         Sql("insert into tbl_mst_customer_class (clsId, class) values (72, 'Class B7')")
-                        Sql("insert into tbl_mst_ranges (type_code, range1, range2, given_value) values ('customer class', 0, 999.999, 72)")
+                        Sql("insert into tbl_mst_ranges (type_code, range1, range2, given_value) values ('customer class', 100, 999.999, 72)")
                         Sql("insert into tbl_mst_ranges (type_code, range1, range2, given_value) values ('customer class', 1000, 999999, 71)")
                         AddZones("D7")
                         Dim big As Integer = AddWholesaleCustomer("Disc7 Big", "96007301", "D7R")
