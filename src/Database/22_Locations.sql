@@ -589,7 +589,8 @@ AS
 GO
 
 -- Discount class: a wholesale customer's purchases in the period fall in one 'customer class' range
--- of tbl_mst_ranges (range1 to range2), whose given_value is the class (tbl_mst_customer_class.clsId)
+-- of tbl_mst_ranges (range1 to range2), whose given_value is the class (tbl_mst_customer_class.clsId);
+-- a customer whose purchases no range holds keeps the class it has
 CREATE PROCEDURE spr_Update_tbl_mst_customer_disc_class
     @fromDate datetime,
     @toDate datetime
