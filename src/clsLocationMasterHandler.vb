@@ -23,7 +23,7 @@ Public Class clsLocationMasterHandler
    strSQL = "	INSERT INTO [tbl_str_snapshot]  (LOC_CODE , STK_CODE , QTY , QTYFULLSTOCK , CREATED_BY , CREATED_DT , CAT_CODE, MOBILE_TYPE)"
    strSQL = strSQL & "	SELECT hand.loc_code , hand.stk_code , hand.qty , hand.qtyFullStock , '" & "system" & "' , getdate()-0.035 , stock.cat_code , hand.mobile_type     from   [tbl_gen_stock_on_hand] hand"
    strSQL = strSQL & "       inner Join [tbl_mst_stock] stock on (hand.stk_code = stock.stk_code)"
-   strSQL = strSQL & "	         where hand.qty > 0 and stock.cat_code <> 10 "
+   strSQL = strSQL & "	         where hand.qty > 0 and stock.cat_code <> '10' "
    count = SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL)
 
   Catch ex As Exception
@@ -118,7 +118,7 @@ End Function
  Public Function getWorkshopsStores(Optional ByVal iWrksLevel As Integer = 0) As DataSet
   Try
    Dim strSQL As String = "select '0' as loc_code , 'Select' as loc_name UNION "
-   strSQL += "SELECT loc_code, loc_name FROM tbl_mst_location WHERE loc_type = 'W'or loc_type='G' and active = 'Y'"
+   strSQL += "SELECT loc_code, loc_name FROM tbl_mst_location WHERE (loc_type = 'W'or loc_type='G') and active = 'Y'"
    If iWrksLevel <> 0 Then
     strSQL &= " AND wksp_level=" & iWrksLevel & ""
    End If
@@ -810,7 +810,7 @@ End Function
  Public Function getWorkshopsLevel2(ByVal strloccode As String) As DataSet
   Try
    Dim strSQL As String = "select '0' as loc_code , 'Select' as loc_name UNION "
-   strSQL &= "SELECT loc_code,loc_name FROM tbl_mst_location WHERE ((loc_type = 'W') AND (wksp_level = 1)) OR ((wksp_level = 2) AND (wksp_shw = @wksp_shw)) and active='Y'"
+   strSQL &= "SELECT loc_code,loc_name FROM tbl_mst_location WHERE (((loc_type = 'W') AND (wksp_level = 1)) OR ((wksp_level = 2) AND (wksp_shw = @wksp_shw))) and active='Y'"
    Dim param(0) As SqlParameter
    param(0) = New SqlParameter("@wksp_shw", If(strloccode, ""))
    Return SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, param)
