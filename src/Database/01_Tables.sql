@@ -490,7 +490,6 @@ CREATE TABLE dbo.tbl_mst_customer (
     address varchar(500) NULL,
     subRegion varchar(100) NULL,
     shopName varchar(100) NULL,
-    salesrep_code varchar(10) NULL,
     CONSTRAINT PK_tbl_mst_customer PRIMARY KEY (custm_code)
 )
 GO

@@ -59,12 +59,6 @@ GO
 ALTER TABLE tbl_mst_target ADD upd_by varchar(20) NULL
 GO
 
--- The sales rep of a wholesale customer is the one of its region (tbl_mst_region.salesrep_code):
--- clsCustomerMasterHandler.SearchDataWC_SalesRep names salesrep_code unqualified over
--- tbl_mst_customer and tbl_mst_region, so only one of them may hold it.
-ALTER TABLE tbl_mst_customer DROP COLUMN salesrep_code
-GO
-
 -- Location master -------------------------------------------------------------------------------
 
 CREATE PROCEDURE spr_Insert_tbl_mst_location

@@ -781,7 +781,7 @@ GO
 
 -- Fills Srep_Temp_finalReport for the viewer @viewerUserCode with the evaluation of the sales rep
 -- @userCode from @startDate to @endDate (mm/dd/yyyy, whole days): per customer of the rep
--- (tbl_mst_customer.salesrep_code) the visits made, visits per week against the one a week
+-- (the customers of the regions whose salesrep_code is the rep) the visits made, visits per week against the one a week
 -- asked for, and the quantity and amount sold (clsShowroomReportHandler.listSalesRepEvaluation
 -- runs it with its arguments in this order)
 CREATE PROCEDURE spr_srepEvaluateReport
@@ -813,8 +813,9 @@ AS
                  ISNULL((SELECT SUM(d.final_price) FROM tbl_sal_invoice_hdr h INNER JOIN tbl_sal_invoice_det d ON (d.inv_no = h.inv_no)
                          WHERE h.custm_code = c.custm_code AND h.trn_dt >= @from AND h.trn_dt < @to), 0) AS sold_amt
           FROM tbl_mst_customer c
+               INNER JOIN tbl_mst_region r ON (r.region_code = c.region_code)
                LEFT OUTER JOIN tbl_mst_customer_class cc ON (cc.clsId = c.custm_class)
-          WHERE c.salesrep_code = @userCode) v
+          WHERE r.salesrep_code = @userCode) v
 GO
 
 -- Auto requisition ---------------------------------------------------------------------------------
