@@ -476,3 +476,27 @@ Public Class ShowroomSahliArgsTests
     End Sub
 
 End Class
+
+Public Class ShowroomLocationDropDownTests
+    Inherits LocationsData
+
+    <Fact>
+    Public Sub FillsTheUsersShowroomsAndSelectsTheGivenOne()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        AddZones("DD1")
+                        AddLocation("DD1S1", "Alpha showroom", "S", "R", province:="DD1P")
+                        AddLocation("DD1S2", "Beta showroom", "S", "R", province:="DD1P")
+                        AddLocation("DD1G1", "Store", "G", province:="DD1P")
+                        AddUser("DD1USER", "Counter user", "DD1S1", "DD1S2", "DD1G1")
+                        Dim list As New Web.UI.WebControls.DropDownList
+                        Dim showroom As New clsShowroom
+                        showroom.GetLocationDropDownList("DD1USER", list, "DD1S2", "S")
+                        Assert.Equal({"All", "Alpha showroom", "Beta showroom"}, (From item As Web.UI.WebControls.ListItem In list.Items Select item.Text).ToArray())
+                        Assert.Equal("DD1S2", list.SelectedValue)
+                        showroom.GetLocationDropDownList("DD1USER", list, "XX", "S")
+                        Assert.Equal("", list.SelectedValue)
+                    End Sub)
+    End Sub
+
+End Class
