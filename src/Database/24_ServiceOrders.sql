@@ -277,35 +277,14 @@ CREATE PROCEDURE spr_rec_Insert_tbl_ser_order
     @shwLocCode varchar(20), @created_by varchar(20), @backupreq char(1), @strordno varchar(10) OUTPUT,
     @bt_no varchar(20), @deliv_date datetime, @wty_nol_start_dt datetime, @wty_nol_end_dt datetime, @pop datetime
 AS
-    IF ISNULL(@ord_no, '') = ''
-        EXEC spr_Generate_Service_Order_Number @shwLocCode, @ord_no OUTPUT
-    INSERT INTO tbl_ser_order (ord_no, trn_dt, custm_code, billing_type, stk_code, stk_desc, mobile_slno, model_code,
-        ser_sts, estimate, loaner_slno, rpt_problem, sympt_code1, sympt_desc1, sympt_code2, sympt_desc2, sympt_code3,
-        sympt_desc3, sympt_code4, sympt_desc4, loc_code_deliv, wksp_code, fwd_drv, ret_drv, atchmt, logistic_rmk,
-        remarks, qlty_approved_status, swap_status, cross_sel_req, wksp_rmk, tech_code, ime_tech_code, ord_no_prev,
-        ord_no_new, status, loc_code, user_code, backup_req, bt_no, deliv_date, mobile_type, created_by, upd_by)
-    VALUES (@ord_no, getdate(), @custm_code, @billing_type, @stk_code, @stk_desc, @mobile_slno, @model_code,
-        @ser_sts, @estimate, @loaner_slno, @rpt_problem, @sympt_code1, @sympt_desc1, @sympt_code2, @sympt_desc2, @sympt_code3,
-        @sympt_desc3, @sympt_code4, @sympt_desc4, @loc_code_deliv, @wksp_code, @fwd_drv, @ret_drv, @atchmt, @logistic_rmk,
-        @remarks, @qlty_approved_status, @swap_status, @cross_sel_req, @wksp_rmk, @tech_code, @ime_tech_code, @ord_no_prev,
-        @ord_no_new, @status, @loc_code, @user_code, @backupreq, @bt_no, @deliv_date, @mobile_type, @created_by, @created_by)
-    IF EXISTS (SELECT mobile_slno FROM tbl_gen_warranty WHERE mobile_slno = @mobile_slno)
-        UPDATE tbl_gen_warranty
-        SET fcc_set = @fcc_set, void_wty = @void_wty, wty_start_dt = @wty_start_dt, wty_end_dt = @wty_end_dt,
-            last_sal_inv_no = @last_sal_inv_no, last_ser_inv_no = @last_ser_inv_no, last_ser_ord_no = @ord_no,
-            wty_nol_start_dt = @wty_nol_start_dt, wty_nol_end_dt = @wty_nol_end_dt, pop = @pop,
-            upd_by = @upd_by, upd_dt = @upd_dt
-        WHERE mobile_slno = @mobile_slno
-    ELSE
-        INSERT INTO tbl_gen_warranty (mobile_slno, stk_code, model_code, loc_code, mobile_type, fcc_set, void_wty,
-            wty_start_dt, wty_end_dt, last_sal_inv_no, last_ser_inv_no, last_ser_ord_no, wty_nol_start_dt,
-            wty_nol_end_dt, pop, upd_by, upd_dt)
-        VALUES (@mobile_slno, @stk_code, @model_code, @loc_code, @mobile_type, @fcc_set, @void_wty,
-            @wty_start_dt, @wty_end_dt, @last_sal_inv_no, @last_ser_inv_no, @ord_no, @wty_nol_start_dt,
-            @wty_nol_end_dt, @pop, @upd_by, @upd_dt)
-    INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, logout_dt, user_code, department, loc_code)
-    VALUES (@ord_no, @event_seq_no, @status, @login_dt, @logout_dt, @user_code, @department, @loc_code)
-    SET @strordno = @ord_no
+    EXEC spr_Insert_tbl_ser_order @ord_no, @custm_code, @billing_type, @stk_code, @stk_desc, @mobile_slno, @model_code,
+        @ser_sts, @estimate, @loaner_slno, @rpt_problem, @sympt_code1, @sympt_desc1, @sympt_code2, @sympt_desc2,
+        @sympt_code3, @sympt_desc3, @sympt_code4, @sympt_desc4, @loc_code_deliv, @wksp_code, @fwd_drv, @ret_drv,
+        @atchmt, @logistic_rmk, @remarks, @qlty_approved_status, @swap_status, @cross_sel_req, @wksp_rmk, @tech_code,
+        @ime_tech_code, @ord_no_prev, @ord_no_new, @status, @loc_code, @user_code, @mobile_type, @fcc_set, @void_wty,
+        @wty_start_dt, @wty_end_dt, @last_sal_inv_no, @last_ser_inv_no, @last_ser_ord_no, @upd_by, @upd_dt,
+        @department, @event_seq_no, @login_dt, @logout_dt, @shwLocCode, @created_by, @backupreq, @strordno OUTPUT,
+        @bt_no, @deliv_date, @wty_nol_start_dt, @wty_nol_end_dt, @pop
 GO
 
 -- Books a service order for the Ayar workshop (InsertDataAyar): the order (numbered at @shwLocCode when @ord_no is empty),
@@ -326,35 +305,14 @@ CREATE PROCEDURE spr_Insert_tbl_ser_order_ayar
     @shwLocCode varchar(20), @created_by varchar(20), @backupreq char(1), @strordno varchar(10) OUTPUT,
     @bt_no varchar(20), @deliv_date datetime, @wty_nol_start_dt datetime, @wty_nol_end_dt datetime, @pop datetime
 AS
-    IF ISNULL(@ord_no, '') = ''
-        EXEC spr_Generate_Service_Order_Number @shwLocCode, @ord_no OUTPUT
-    INSERT INTO tbl_ser_order (ord_no, trn_dt, custm_code, billing_type, stk_code, stk_desc, mobile_slno, model_code,
-        ser_sts, estimate, loaner_slno, rpt_problem, sympt_code1, sympt_desc1, sympt_code2, sympt_desc2, sympt_code3,
-        sympt_desc3, sympt_code4, sympt_desc4, loc_code_deliv, wksp_code, fwd_drv, ret_drv, atchmt, logistic_rmk,
-        remarks, qlty_approved_status, swap_status, cross_sel_req, wksp_rmk, tech_code, ime_tech_code, ord_no_prev,
-        ord_no_new, status, loc_code, user_code, backup_req, bt_no, deliv_date, mobile_type, created_by, upd_by)
-    VALUES (@ord_no, getdate(), @custm_code, @billing_type, @stk_code, @stk_desc, @mobile_slno, @model_code,
-        @ser_sts, @estimate, @loaner_slno, @rpt_problem, @sympt_code1, @sympt_desc1, @sympt_code2, @sympt_desc2, @sympt_code3,
-        @sympt_desc3, @sympt_code4, @sympt_desc4, @loc_code_deliv, @wksp_code, @fwd_drv, @ret_drv, @atchmt, @logistic_rmk,
-        @remarks, @qlty_approved_status, @swap_status, @cross_sel_req, @wksp_rmk, @tech_code, @ime_tech_code, @ord_no_prev,
-        @ord_no_new, @status, @loc_code, @user_code, @backupreq, @bt_no, @deliv_date, @mobile_type, @created_by, @created_by)
-    IF EXISTS (SELECT mobile_slno FROM tbl_gen_warranty WHERE mobile_slno = @mobile_slno)
-        UPDATE tbl_gen_warranty
-        SET fcc_set = @fcc_set, void_wty = @void_wty, wty_start_dt = @wty_start_dt, wty_end_dt = @wty_end_dt,
-            last_sal_inv_no = @last_sal_inv_no, last_ser_inv_no = @last_ser_inv_no, last_ser_ord_no = @ord_no,
-            wty_nol_start_dt = @wty_nol_start_dt, wty_nol_end_dt = @wty_nol_end_dt, pop = @pop,
-            upd_by = @upd_by, upd_dt = @upd_dt
-        WHERE mobile_slno = @mobile_slno
-    ELSE
-        INSERT INTO tbl_gen_warranty (mobile_slno, stk_code, model_code, loc_code, mobile_type, fcc_set, void_wty,
-            wty_start_dt, wty_end_dt, last_sal_inv_no, last_ser_inv_no, last_ser_ord_no, wty_nol_start_dt,
-            wty_nol_end_dt, pop, upd_by, upd_dt)
-        VALUES (@mobile_slno, @stk_code, @model_code, @loc_code, @mobile_type, @fcc_set, @void_wty,
-            @wty_start_dt, @wty_end_dt, @last_sal_inv_no, @last_ser_inv_no, @ord_no, @wty_nol_start_dt,
-            @wty_nol_end_dt, @pop, @upd_by, @upd_dt)
-    INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, logout_dt, user_code, department, loc_code)
-    VALUES (@ord_no, @event_seq_no, @status, @login_dt, @logout_dt, @user_code, @department, @loc_code)
-    SET @strordno = @ord_no
+    EXEC spr_Insert_tbl_ser_order @ord_no, @custm_code, @billing_type, @stk_code, @stk_desc, @mobile_slno, @model_code,
+        @ser_sts, @estimate, @loaner_slno, @rpt_problem, @sympt_code1, @sympt_desc1, @sympt_code2, @sympt_desc2,
+        @sympt_code3, @sympt_desc3, @sympt_code4, @sympt_desc4, @loc_code_deliv, @wksp_code, @fwd_drv, @ret_drv,
+        @atchmt, @logistic_rmk, @remarks, @qlty_approved_status, @swap_status, @cross_sel_req, @wksp_rmk, @tech_code,
+        @ime_tech_code, @ord_no_prev, @ord_no_new, @status, @loc_code, @user_code, @mobile_type, @fcc_set, @void_wty,
+        @wty_start_dt, @wty_end_dt, @last_sal_inv_no, @last_ser_inv_no, @last_ser_ord_no, @upd_by, @upd_dt,
+        @department, @event_seq_no, @login_dt, @logout_dt, @shwLocCode, @created_by, @backupreq, @strordno OUTPUT,
+        @bt_no, @deliv_date, @wty_nol_start_dt, @wty_nol_end_dt, @pop
 GO
 
 -- Saves a repair estimate, workshop, level 1 (InsertSOEstimateData): only while the order stands at @Status (else nothing is
