@@ -119,9 +119,7 @@ Partial Public Class clsSerOrderHandler
             myParam(58) = New SqlParameter("@wty_nol_end_dt", DBNull.Value)
         End If
 
-        ' wty_pop is compared as text, not as a Date. Only the exact text "12:00:00 AM" becomes
-        ' NULL. Any other text, in any format, goes through InvertDateMonth.
-        If objDClassWarranty.wty_pop <> "12:00:00 AM" Then
+        If CDate(objDClassWarranty.wty_pop) <> CDate("12:00:00 AM") Then
             myParam(59) = New SqlParameter("@pop", clsCommonFunctions.InvertDateMonth(objDClassWarranty.wty_pop))
         Else
             myParam(59) = New SqlParameter("@pop", DBNull.Value)
@@ -234,7 +232,7 @@ Partial Public Class clsSerOrderHandler
                 myParam(58) = New SqlParameter("@wty_nol_end_dt", DBNull.Value)
             End If
 
-            If objDClassWarranty.wty_pop <> "12:00:00 AM" Then
+            If CDate(objDClassWarranty.wty_pop) <> CDate("12:00:00 AM") Then
                 myParam(59) = New SqlParameter("@pop", clsCommonFunctions.InvertDateMonth(objDClassWarranty.wty_pop))
             Else
                 myParam(59) = New SqlParameter("@pop", DBNull.Value)

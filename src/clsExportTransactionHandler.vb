@@ -16,12 +16,10 @@ Public Class clsExportTransactionHandler
             Dim strSQL As String
 
             Dim prmTrnHdr(1) As SqlParameter
-            ' Dates go in as text from CStr and are compared with trn_dt converted to text in
-            ' style 103.
-            prmTrnHdr(0) = New SqlParameter("@dtFrom", CStr(dtFrom))
-            prmTrnHdr(1) = New SqlParameter("@dtTo", CStr(dtTo))
+            prmTrnHdr(0) = New SqlParameter("@dtFrom", dtFrom)
+            prmTrnHdr(1) = New SqlParameter("@dtTo", dtTo)
 
-            strSQL = "select * from tbl_fcc_export_trn_Hdr where convert(char(13),trn_dt,103) >=@dtFrom and convert(char(13),trn_dt,103) <=@dtTo"
+            strSQL = "select * from tbl_fcc_export_trn_Hdr where convert(datetime,convert(char(13),trn_dt,103),103) >=@dtFrom and convert(datetime,convert(char(13),trn_dt,103),103) <=@dtTo"
 
             dsTrnHdr = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, prmTrnHdr)
             Return dsTrnHdr
@@ -42,10 +40,10 @@ Public Class clsExportTransactionHandler
             Dim strSQL As String
 
             Dim prmTrnHdr(1) As SqlParameter
-            prmTrnHdr(0) = New SqlParameter("@dtFrom", CStr(dtFrom))
-            prmTrnHdr(1) = New SqlParameter("@dtTo", CStr(dtTo))
+            prmTrnHdr(0) = New SqlParameter("@dtFrom", dtFrom)
+            prmTrnHdr(1) = New SqlParameter("@dtTo", dtTo)
 
-            strSQL = "select * from tbl_fcc_export_trn_Hdr where convert(char(13),trn_dt,103) >=@dtFrom and convert(char(13),trn_dt,103) <=@dtTo"
+            strSQL = "select * from tbl_fcc_export_trn_Hdr where convert(datetime,convert(char(13),trn_dt,103),103) >=@dtFrom and convert(datetime,convert(char(13),trn_dt,103),103) <=@dtTo"
 
             dsTrnHdr = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, prmTrnHdr)
             Return dsTrnHdr
@@ -63,16 +61,16 @@ Public Class clsExportTransactionHandler
             Dim strSQL As String
 
             Dim prmTrnDet(1) As SqlParameter
-            prmTrnDet(0) = New SqlParameter("@dtFrom", CStr(dtFrom))
-            prmTrnDet(1) = New SqlParameter("@dtTo", CStr(dtTo))
+            prmTrnDet(0) = New SqlParameter("@dtFrom", dtFrom)
+            prmTrnDet(1) = New SqlParameter("@dtTo", dtTo)
 
             ' This is an inner join on trn_no, and the date range applies to the header's trn_dt,
             ' so details are picked by their header's date. Columns of both tables come back. A
             ' repeated name such as trn_no gets a numeric suffix on its second copy, so plain
             ' names read the detail's column.
             strSQL = "select * from tbl_fcc_export_trn_det a,tbl_fcc_export_trn_hdr b "
-            strSQL = strSQL & " where convert(char(13),b.trn_dt,103) >= @dtFrom"
-            strSQL = strSQL & " and convert(char(13),b.trn_dt,103) <=@dtTo"
+            strSQL = strSQL & " where convert(datetime,convert(char(13),b.trn_dt,103),103) >= @dtFrom"
+            strSQL = strSQL & " and convert(datetime,convert(char(13),b.trn_dt,103),103) <=@dtTo"
             strSQL = strSQL & " and a.trn_no=b.trn_no"
 
             dsTrnDet = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, prmTrnDet)
@@ -94,12 +92,12 @@ Public Class clsExportTransactionHandler
             Dim strSQL As String
 
             Dim prmTrnDet(1) As SqlParameter
-            prmTrnDet(0) = New SqlParameter("@dtFrom", CStr(dtFrom))
-            prmTrnDet(1) = New SqlParameter("@dtTo", CStr(dtTo))
+            prmTrnDet(0) = New SqlParameter("@dtFrom", dtFrom)
+            prmTrnDet(1) = New SqlParameter("@dtTo", dtTo)
 
             strSQL = "select * from tbl_fcc_export_trn_det a,tbl_fcc_export_trn_hdr b "
-            strSQL = strSQL & " where convert(char(13),b.trn_dt,103) >= @dtFrom"
-            strSQL = strSQL & " and convert(char(13),b.trn_dt,103) <=@dtTo"
+            strSQL = strSQL & " where convert(datetime,convert(char(13),b.trn_dt,103),103) >= @dtFrom"
+            strSQL = strSQL & " and convert(datetime,convert(char(13),b.trn_dt,103),103) <=@dtTo"
             strSQL = strSQL & " and a.trn_no=b.trn_no"
 
             dsTrnDet = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, prmTrnDet)

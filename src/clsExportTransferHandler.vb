@@ -16,12 +16,10 @@ Public Class clsExportTransferHandler
             Dim strSQL As String
 
             Dim prmXfer(1) As SqlParameter
-            ' Both dates go in as text from CStr and are compared with trn_dt converted to text in
-            ' style 103.
-            prmXfer(0) = New SqlParameter("@dtFrom", CStr(dtFrom))
-            prmXfer(1) = New SqlParameter("@dtTo", CStr(dtTo))
+            prmXfer(0) = New SqlParameter("@dtFrom", dtFrom)
+            prmXfer(1) = New SqlParameter("@dtTo", dtTo)
 
-            strSQL = "select * from tbl_fcc_export_transfer where convert(char(13),trn_dt,103) >=@dtFrom and convert(char(13),trn_dt,103) <=@dtTo"
+            strSQL = "select * from tbl_fcc_export_transfer where convert(datetime,convert(char(13),trn_dt,103),103) >=@dtFrom and convert(datetime,convert(char(13),trn_dt,103),103) <=@dtTo"
 
             dsXfer = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, prmXfer)
             Return dsXfer

@@ -346,9 +346,7 @@ uptoerror:
         Else
             param(58) = New SqlParameter("@wty_nol_end_dt", DBNull.Value)
         End If
-        ' wty_pop is a String and is compared as text, so only this exact literal becomes NULL;
-        ' any other spelling of an empty or midnight value goes on to InvertDateMonth.
-        If objDClassWarranty.wty_pop <> "12:00:00 AM" Then
+        If CDate(objDClassWarranty.wty_pop) <> CDate("12:00:00 AM") Then
             param(59) = New SqlParameter("@pop", clsCommonFunctions.InvertDateMonth(objDClassWarranty.wty_pop))
         Else
             param(59) = New SqlParameter("@pop", DBNull.Value)

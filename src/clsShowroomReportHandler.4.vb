@@ -249,7 +249,7 @@ Partial Public Class clsShowroomReportHandler
 
             strSQLQuery = strSQLQuery & "select hdr.inv_no,det.stk_code,det.mobile_slno,det.final_price,hdr.trn_dt,loc_name"
             strSQLQuery = strSQLQuery & " from tbl_sal_invoice_det det inner join tbl_sal_invoice_hdr hdr on hdr.inv_no=det.inv_no inner join tbl_mst_location loc on loc.loc_code=hdr.loc_code"
-            strSQLQuery = strSQLQuery & " where stk_code=@stk_code and convert(varchar(10),trn_dt,103) >= convert(varchar(10),'" & from & "',103) and convert(varchar(10),trn_dt,103) <= convert(varchar(10),'" & todt & "',103)"
+            strSQLQuery = strSQLQuery & " where stk_code=@stk_code and convert(datetime,convert(varchar(10),trn_dt,103),103) >= convert(datetime,'" & from & "',103) and convert(datetime,convert(varchar(10),trn_dt,103),103) <= convert(datetime,'" & todt & "',103)"
             strSQLQuery = strSQLQuery & " order by loc_name"
             ds = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, strSQLQuery, New SqlParameter("@stk_code", If(stk_code, "")))
             Return ds

@@ -121,9 +121,8 @@ Public Class clsStockOnHandMasterHandler
         End If
 
         If Trim(FromDate) <> "" And Trim(ToDate) <> "" Then
-            ' Style 103 renders upd_dt as dd/mm/yyyy text, so the BETWEEN compares text, not
-            ' dates. FromDate and ToDate must be passed as dd/mm/yyyy strings.
-            strQuery.Append(" AND (CONVERT(VARCHAR(10),upd_dt,103) BETWEEN @from_date AND @to_date)")
+            ' FromDate and ToDate are dd/mm/yyyy strings.
+            strQuery.Append(" AND (CONVERT(DATETIME,CONVERT(VARCHAR(10),upd_dt,103),103) BETWEEN CONVERT(DATETIME,@from_date,103) AND CONVERT(DATETIME,@to_date,103))")
             l_params.Add(New SqlParameter("@from_date", FromDate))
             l_params.Add(New SqlParameter("@to_date", ToDate))
         Else

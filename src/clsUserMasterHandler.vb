@@ -1567,7 +1567,7 @@ Public Class clsUserMasterHandler
           "inner join tbl_sal_invoice_det d on (d.inv_no = h.inv_no ) " & _
           "inner join tbl_gen_category c on c.cat_code = d.cat_code " & _
           "inner join tbl_mst_model m on m.model_code = d.model_code " & _
-          "where convert(varchar(10),trn_dt,103) between '" & Replace(dateFrom, "'", "''") & "' and '" & Replace(dateTo, "'", "''") & "'  " & _
+          "where convert(datetime,convert(varchar(10),trn_dt,103),103) between convert(datetime,'" & Replace(dateFrom, "'", "''") & "',103) and convert(datetime,'" & Replace(dateTo, "'", "''") & "',103)  " & _
           "and m.brand_code <> '00' " & _
           "group by cat_desc  , c.cat_code " & _
           "order by c.cat_code "
@@ -1591,7 +1591,7 @@ Public Class clsUserMasterHandler
           "inner join tbl_mst_model m on m.model_code = d.model_code " & _
           "inner join tbl_gen_category c on c.cat_code = d.cat_code " & _
           "inner join tbl_mst_brand b on b.brand_code = m.brand_code " & _
-          "where convert(varchar(10),trn_dt,103) between '" & Replace(dateFrom, "'", "''") & "' and '" & Replace(dateTo, "'", "''") & "'  " & _
+          "where convert(datetime,convert(varchar(10),trn_dt,103),103) between convert(datetime,'" & Replace(dateFrom, "'", "''") & "',103) and convert(datetime,'" & Replace(dateTo, "'", "''") & "',103)  " & _
           "and b.brand_code <> '00'"
             If cat_code <> "" Then
                 strQuery &= "and c.cat_code ='" & Replace(cat_code, "'", "''") & "' "

@@ -304,9 +304,8 @@ Public Class clsWarrantyMasterHandler
         End If
 
         If Trim(FromDate) <> "" And Trim(ToDate) <> "" Then
-            ' Both bounds are compared as text against upd_dt rendered in style 103 (dd/mm/yyyy),
-            ' so FromDate and ToDate must be passed in that same form.
-            strBuilder.Append(" AND (CONVERT(VARCHAR(10),upd_dt,103) BETWEEN @FromDate AND @ToDate)")
+            ' FromDate and ToDate are dd/mm/yyyy strings.
+            strBuilder.Append(" AND (CONVERT(DATETIME,CONVERT(VARCHAR(10),upd_dt,103),103) BETWEEN CONVERT(DATETIME,@FromDate,103) AND CONVERT(DATETIME,@ToDate,103))")
             lstParams.Add(New SqlParameter("@FromDate", FromDate))
             lstParams.Add(New SqlParameter("@ToDate", ToDate))
         ElseIf Trim(FromDate) <> "" Then

@@ -269,8 +269,8 @@ AS
     SELECT soh.stk_code, soh.stk_desc, soh.loc_code, soh.loc_name, SUM(soh.qty) AS qty,
            ISNULL((SELECT SUM(sales.qty) FROM view_shw_sales_lines sales
                    WHERE sales.stk_code = soh.stk_code AND sales.loc_code = soh.loc_code
-                     AND sales.trn_dt >= CONVERT(datetime, @fromDate)
-                     AND sales.trn_dt < DATEADD(day, 1, CONVERT(datetime, @toDate))), 0) AS sold_qty
+                     AND sales.trn_dt >= CONVERT(datetime, @fromDate, 103)
+                     AND sales.trn_dt < DATEADD(day, 1, CONVERT(datetime, @toDate, 103))), 0) AS sold_qty
     FROM view_shw_stock_lines soh
     WHERE soh.cat_code = @cat_code AND soh.stk_code IN (SELECT stk_code FROM tbl_model_acc)
     GROUP BY soh.stk_code, soh.stk_desc, soh.loc_code, soh.loc_name

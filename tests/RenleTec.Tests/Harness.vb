@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Web.Configuration
 Imports System.Web.Hosting
 Imports System.Web.SessionState
 Imports System.Xml
@@ -72,6 +73,12 @@ Public NotInheritable Class Harness
         Inherits MarshalByRefObject
 
         Public Function Run(ByVal body As Action) As String
+            ' A request runs in the culture that web.config's globalization section names.
+            Dim globalization As GlobalizationSection = DirectCast(WebConfigurationManager.GetSection("system.web/globalization"), GlobalizationSection)
+            Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+            Dim uiCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(globalization.Culture)
+            Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo(globalization.UICulture)
             Try
                 Dim context As New HttpContext(New SimpleWorkerRequest("default.aspx", "", New StringWriter))
                 HttpContext.Current = context
@@ -89,6 +96,8 @@ Public NotInheritable Class Harness
                 Return ex.ToString()
             Finally
                 HttpContext.Current = Nothing
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+                Threading.Thread.CurrentThread.CurrentUICulture = uiCulture
             End Try
         End Function
 

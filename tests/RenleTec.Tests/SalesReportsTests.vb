@@ -547,3 +547,39 @@ Public Class SalesReportsHeadingTests
     End Sub
 
 End Class
+
+Public Class SalesReportsDateRangeTests
+
+    <Fact>
+    Public Sub RangesThatCrossAMonthCompareDates()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        SalesReportsRows.AddLocation("XRL", "S")
+                        SalesReportsRows.Insert("tbl_mst_brand", "brand_code,brand_name", "XRB", "Brand XR")
+                        SalesReportsRows.AddModel("XR-M", "XRB")
+                        Dim days As Date() = {#11/20/2026#, #12/5/2026 6:00:00 PM#, #12/13/2026#}
+                        For i As Integer = 1 To 3
+                            SalesReportsRows.Insert("tbl_fcc_export_trn_hdr", "trn_no,trn_dt", "XR" & i, days(i - 1))
+                            SalesReportsRows.Insert("tbl_fcc_export_trn_det", "trn_no,line_no", "XR" & i, 1)
+                            SalesReportsRows.Insert("tbl_fcc_export_transfer", "stk_code,trn_dt", "XR" & i, days(i - 1))
+                            SalesReportsRows.Insert("tbl_gen_stock_on_hand", "loc_code,stk_code,mobile_type,upd_dt", "XRL", "XR" & i, "SL", days(i - 1))
+                            SalesReportsRows.Insert("tbl_gen_category", "cat_code,cat_desc", "XR" & i, "Range " & i)
+                            SalesReportsRows.AddInvoice("XR-I" & i, "XRL", 0, "u", days(i - 1))
+                            SalesReportsRows.AddLine("XR-I" & i, "XR" & i, "XR-M", 1, 10)
+                        Next
+                        Dim inRange As Object() = {"XR1", "XR2"}
+                        Dim exports As New clsExportTransactionHandler
+                        Assert.Equal(inRange, SalesReportsRows.Rows(exports.listDataTrnHdr(#11/15/2026#, #12/12/2026#), "trn_no like 'XR*'", "trn_no"))
+                        Assert.Equal(inRange, SalesReportsRows.Rows(exports.listDataTrnDet2008(#11/15/2026#, #12/12/2026#), "trn_no like 'XR*'", "trn_no"))
+                        Assert.Equal(inRange, SalesReportsRows.Rows(New clsExportTransferHandler().listData(#11/15/2026#, #12/12/2026#), "stk_code like 'XR*'", "stk_code"))
+                        Dim shop As New clsStockOnHandMaster With {.loc_code = "XRL"}
+                        Assert.Equal(inRange, SalesReportsRows.Rows(New clsStockOnHandMasterHandler().ListData(shop, "15/11/2026", "12/12/2026"), "", "stk_code"))
+                        Assert.Equal(inRange, SalesReportsRows.Rows(New clsWarrantyMasterHandler().ListData(shop, "15/11/2026", "12/12/2026"), "", "stk_code"))
+                        Assert.Equal(New Object() {"XR-I1", "XR-I2"}, SalesReportsRows.Rows(New clsShowroomReportHandler("").GetShowroomsSalesByStock("XR-M-S", #11/15/2026#, #12/12/2026#), "", "inv_no"))
+                        Dim users As New clsUserMasterHandler
+                        Assert.Equal(inRange, SalesReportsRows.Rows(users.ShowroomSalesCategory("15/11/2026", "12/12/2026"), "cat_code like 'XR*'", "cat_code"))
+                        Assert.Equal(New Object() {"Range 1", "Range 2"}, SalesReportsRows.Rows(users.ShowroomSalesBrand("15/11/2026", "12/12/2026"), "brand_name = 'Brand XR'", "cat_desc"))
+                    End Sub)
+    End Sub
+
+End Class

@@ -136,10 +136,13 @@ Public Class ServiceOrdersBookingTests
                         order.mobile_slno = "SN1B2"
                         order.deliv_date = Date.Today.ToString()
                         Assert.Equal("S1B0000002", handler.RecInsertData(order, warranty, status))
+                        Assert.Equal(DBNull.Value, OrderValue("select pop from tbl_gen_warranty where mobile_slno = @p0", "SN1B2"))
                         order.mobile_slno = "SN1B3"
+                        warranty.wty_nol_start_dt = New Date(2026, 11, 20) : warranty.wty_pop = "20/11/2026"
                         Assert.Equal("S1B0000003", handler.InsertDataAyar(order, warranty, status))
                         Assert.Equal("S1B0000004", handler.GetNextServiceOrderNumber("S1B"))
                         Assert.Equal("F2", OrderValue("select fcc_set from tbl_gen_warranty where mobile_slno = @p0", "SN1B3"))
+                        Assert.Equal(New Date(2026, 11, 20), OrderValue("select pop from tbl_gen_warranty where mobile_slno = @p0 and wty_nol_start_dt = pop", "SN1B3"))
                         Assert.Equal("S1B0000003", OrderValue("select last_ser_ord_no from tbl_gen_warranty where mobile_slno = @p0", "SN1B3"))
                         Assert.Equal("Reception", OrderValue("select department from tbl_ser_order_status where ord_no = @p0 and event_seq_no = 1", "S1B0000002"))
                         Assert.Equal(1, handler.CheckForUpdate("S1B0000002", "1"))

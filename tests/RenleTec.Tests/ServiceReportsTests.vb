@@ -76,15 +76,8 @@ Public Class ServiceReportsBounceTests
                         ServiceReportsData.Order("RB3", "RB-SN2", "RBM", "RB1W", 15, "RBT2", #1/2/2026#)
                         ServiceReportsData.Order("RB4", "RB-SN2", "RBM", "RB1W", 4, "RBT1", #3/12/2026#)
                         Dim handler As New clsSerReportHandler
-                        ' The old report writes its dates in the server's day-first culture and swaps them to month-first
-                        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-                        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
-                        Dim old As DataRow
-                        Try
-                            old = Assert.Single(handler.GetBounceTechnicianReport("'RBT1','RBT2'", #3/1/2026#, #3/31/2026#).Tables(0).Rows)
-                        Finally
-                            Threading.Thread.CurrentThread.CurrentCulture = culture
-                        End Try
+                        Dim old As DataRow = Assert.Single(handler.GetBounceTechnicianReport("'RBT1','RBT2'", #3/1/2026#, #3/31/2026#).Tables(0).Rows)
+                        Assert.Single(handler.GetBounceTechnicianReport2008("'RBT1','RBT2'", #3/12/2026#, #3/12/2026#).Tables(0).Rows)
                         Assert.Equal({"RB1", "RB2", "S7", "RB1W place", "RBT1 name", "display", "10"},
                                      {CStr(old("so")), CStr(old("sts_so")), CStr(old("sympt_code1")), CStr(old("ws")), CStr(old("tech")), CStr(old("wksp_rmk")), CStr(old("days"))})
                         Dim bounces As DataTable = handler.GetBounceTechnicianReportNew("'RBT1','RBT2'", "01/03/2026", "31/03/2026", "30").Tables(0)

@@ -424,10 +424,7 @@ Public Class ShowroomReportsOneSalesTests
                         Dim days As DataTable = report.listDailyCumulative("", "R", "3", "2014", "SR1", True, "SRT").Tables(0)
                         Assert.Equal({"7/2", "9/1"}, (From r As DataRow In days.Rows Select r("trn_day") & "/" & r("qty")).ToArray())
                         Assert.Equal({"8/2"}, (From r As DataRow In report.listDailyCumulative("", "R", "3", "2014", "SR1", False, "SRT").Tables(0).Rows Select r("trn_day") & "/" & r("qty")).ToArray())
-                        ' The dates reach the SQL as text in the culture of the server, which writes days first
-                        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
                         Dim where As DataTable = report.GetShowroomsSalesByStock("SR-A", #3/1/2014#, #3/8/2014#).Tables(0)
-                        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
                         Assert.Equal({"SR-I1"}, ShowroomReportsOneData.Column(where, "inv_no"))
                     End Sub)
     End Sub

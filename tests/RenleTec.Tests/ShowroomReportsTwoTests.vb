@@ -132,7 +132,7 @@ Public Class ShowroomReportsTwoAccessoryStockTests
                         AddSale("S2INV1", "S2L5", #3/10/2031#, "S2A1", "S2C3", 2, 20D)
                         AddSale("S2INV2", "S2L5", #4/10/2031#, "S2A1", "S2C3", 5, 50D)
                         Dim report As New clsShowroomReportHandler("")
-                        Dim acc As DataTable = report.accStockOnHandDetails("S2C3", "03/01/2031", "03/31/2031").Tables(0)
+                        Dim acc As DataTable = report.accStockOnHandDetails("S2C3", "01/03/2031", "31/03/2031").Tables(0)
                         Assert.Equal(1, acc.Rows.Count)
                         Assert.Equal(New Object() {6, 2}, New Object() {CInt(acc.Rows(0)("qty")), CInt(acc.Rows(0)("sold_qty"))})
                         Insert("tbl_str_snapshot", "loc_code, stk_code, qty, created_dt", "S2L5", "S2A1", 4, #5/2/2031 10:00:00 PM#)

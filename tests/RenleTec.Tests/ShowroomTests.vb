@@ -229,9 +229,7 @@ Public Class ShowroomSctTests
                         ShowroomRows.AddLine("SCT-I1", "sct-home-1", "09", 1, 20, 0)
                         ShowroomRows.AddLine("SCT-I1", "CARD-SCT", "09", 1, 5, 0)
                         HelpDeskRows.Insert("tbl_sal_inv_sct", "loc_code,custm_code,inv_no,created_dt,sct_id,fname,last_name", "SCT1", 7201, "SCT-I1", #2/10/2026 10:00:00 AM#, "ID-1", "Sami", "Haddad")
-                        ' The dates are inlined in the culture's short form and read back day first: 1/1 and
-                        ' 12/12 read the same either way.
-                        Dim sold As DataTable = shw.GetSCTInvoices(#1/1/2026#, #12/12/2026#).Tables(0)
+                        Dim sold As DataTable = shw.GetSCTInvoices(#2/1/2026#, #2/20/2026#).Tables(0)
                         Assert.Equal(1, sold.Rows.Count)
                         Assert.Equal(New Object() {"ID-1", "Sami", "Haddad", "Showroom SCT1", "sct-home-1"}, _
                                      New Object() {sold.Rows(0)("sct_id"), sold.Rows(0)("fname"), sold.Rows(0)("last_name"), sold.Rows(0)("loc_name"), sold.Rows(0)("stk_code")})

@@ -575,7 +575,7 @@ Public Class StoresAdjustmentInquiryTests
                         StoresData.Receive("Q16A", "Q16S1", "Q16PH", "Q16AC", "5")
                         Dim no As String = New clsStoreAcc_Trn().GenerateAdjustmentNo("U1", "R", "Q16S1", "", "Q16AC", "2", "O", "count", "Q16A", "U1").strAdjNo
                         Dim inquiry As New clsStrAdjInquiryHandler
-                        Dim today As String = Date.Today.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
+                        Dim today As String = Date.Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
                         Dim found = inquiry.GetAdjInqSrhResult("U1", "R", "", "O", today, today, "Q16S1", "", "", "Q16A").Tables(0)
                         Assert.Equal(1, found.Rows.Count)
                         Assert.Equal(no, found.Rows(0)("adj_no"))
