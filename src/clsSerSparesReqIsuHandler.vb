@@ -223,7 +223,7 @@ Public Class clsSerSparesReqIsuHandler
         Dim strSQL As String
         strSQL = " SELECT ISU.line_no, ISU.req_no, ISU.ord_no, ISU.stk_code, STK.stk_desc, ISU.req_qty, ISU.req_by, ISU.req_dt, ISU.issued_qty,l.loc_name,ISU.loc_code, "
         strSQL += " ISU.issued_by, ISU.issued_dt, ISU.tech_rmk, ISU.str_rmk,SO.qty_estimate, SO.qty_received, SO.model_code, USR.user_name, SER.billing_type  "
-        strSQL += " FROM tbl_ser_spares_req_isu ISU inner join tbl_mst_stock STK on STK.stk_code=ISU.stk_code left join tbl_ser_ord_estimate_det SO on SO.ord_no=ISU.ord_no inner join tbl_ser_order SER on SER.ord_no=ISU.ord_no inner join tbl_mst_user USR on USR.user_code=ISU.req_by inner join tbl_mst_location l on isu.loc_code=l.loc_code "
+        strSQL += " FROM tbl_ser_spares_req_isu ISU inner join tbl_mst_stock STK on STK.stk_code=ISU.stk_code left join tbl_ser_ord_estimate_det SO on SO.ord_no=ISU.ord_no and SO.line_no=ISU.line_no inner join tbl_ser_order SER on SER.ord_no=ISU.ord_no inner join tbl_mst_user USR on USR.user_code=ISU.req_by inner join tbl_mst_location l on isu.loc_code=l.loc_code "
         ' Rows are kept only if their req_dt equals the latest req_dt recorded for @ord_no, and
         ' only if their order has no row in the general spare request table. The estimate join is
         ' a left join, so lines without an estimate line still appear, with null estimate columns.

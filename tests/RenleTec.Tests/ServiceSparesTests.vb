@@ -100,6 +100,7 @@ Public Class ServiceSparesRequisitionTests
                         Assert.Equal(New Object() {"LCD", "Keypad"}, asked.Select(Function(r) r("stk_desc")).ToArray())
                         Assert.Equal("Technician", asked(0)("user_name"))
                         Assert.Equal("Spares workshop", handler.listData23("SSR1").Tables(0).Rows(0)("loc_name"))
+                        Assert.Equal(2, handler.listData23("SSR1").Tables(0).Rows.Count)
 
                         Assert.Equal("", handler.ValidateStock("SSR-LCD", "2", "SSRW"))
                         line.line_no = "1" : line.req_no = reqNo : line.stk_code = "SSR-LCD" : line.issued_qty = "2" : line.issued_by = "SSR_STORE" : line.str_rmk = "given"
