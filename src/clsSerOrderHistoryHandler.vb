@@ -189,7 +189,7 @@ Public Class clsSerOrderHistoryHandler
         Try
 
             Dim strSQL As String
-            strSQL = "select @@rowcount  from tbl_mst_user US, tbl_mst_Location LOC, tbl_ser_Order OD where Loc.loc_code = OD.wksp_code And US.user_code = OD.tech_code and mobile_slno=@mobile_slno"
+            strSQL = "select count(*)  from tbl_mst_user US, tbl_mst_Location LOC, tbl_ser_Order OD where Loc.loc_code = OD.wksp_code And US.user_code = OD.tech_code and mobile_slno=@mobile_slno"
             Dim param As New SqlParameter("@mobile_slno", If(strSerialNo, ""))
             Dim returnIemp_code As Integer = SqlHelper.ExecuteScalar(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, param)
             Return returnIemp_code

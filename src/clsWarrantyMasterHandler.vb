@@ -732,9 +732,7 @@ Public Class clsWarrantyMasterHandler
         Dim strSQL As String
         Dim intCount As Integer
         Try
-            ' When no stock-on-hand row matches, the scalar comes back as Nothing and the method
-            ' returns 0.
-            strSQL = "SELECT distinct @@rowcount FROM tbl_gen_stock_on_hand where stk_code=@stk_code and loc_code= @loc_code and mobile_type=@mobile_type"
+            strSQL = "SELECT distinct count(*) FROM tbl_gen_stock_on_hand where stk_code=@stk_code and loc_code= @loc_code and mobile_type=@mobile_type"
             intCount = SqlHelper.ExecuteScalar(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, New SqlParameter("@stk_code", If(strStkCode, "")), New SqlParameter("@loc_code", If(strLocCode, "")), New SqlParameter("@mobile_type", If(strMobileType, "")))
             Return intCount
         Catch Exp As Exception

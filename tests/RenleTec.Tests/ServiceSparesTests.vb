@@ -327,6 +327,7 @@ Public Class ServiceSparesOrderHistoryTests
                         Assert.Equal(1, handler.SerialNoCheck("SSH-SL1"))
                         Assert.Equal(0, handler.SerialNoCheck2008("SSH-NONE"))
                         Assert.Equal(0, handler.RecordCheck("SSH-NONE"))
+                        Assert.Equal(1, handler.RecordCheck("SSH-SL1"))
 
                         Dim today As String = Date.Today.ToString("yyyy.MM.dd")
                         Dim times = handler.serServiceHistory("'SSHW'", today, today).Tables(0).Select("", "status")

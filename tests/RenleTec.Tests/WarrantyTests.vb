@@ -366,6 +366,7 @@ Public Class WarrantyStockListTests
                         Assert.Equal(1, handler.ListData(filter, "07/03/2014").Tables(0).Rows.Count)
 
                         Assert.Equal(0, handler.checkStkOnHandRecords("WT-A", "WT-L1", "DM"))
+                        Assert.Equal(1, handler.checkStkOnHandRecords("WT-A", "WT-L1", "SL"))
                     End Sub)
     End Sub
 
