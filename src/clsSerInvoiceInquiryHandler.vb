@@ -30,7 +30,7 @@ Public Class clsSerInvoiceInquiryHandler
     Public Function listData(ByVal strInvNo As String) As SqlDataReader
         Try
             Dim strSql As String = "SELECT IH.inv_no, IH.mobile_slno, IH.model_code, IH.ord_no, IH.custm_code, IH.custm_name, IH.phone1,(select gp_desc_def from tbl_mst_group_def where gp_code_def=IH.src_code) as src_code, "
-            strSql += "(select gp_desc from tbl_mst_group where gp_code=IH.src_gp_code) as src_gp_code, (SELECT gp_desc FROM tbl_mst_group where gp_code=IH.pmt_mode) as pmt_mode, "
+            strSql += "(select gp_desc from tbl_mst_group where gp_code=IH.src_gp_code and gp_code_def=IH.src_code) as src_gp_code, (SELECT gp_desc FROM tbl_mst_group where gp_code=IH.pmt_mode and gp_code_def='PAYC') as pmt_mode, "
             ' Each correlated subquery must return at most one row, or the whole query fails. Here
             ' loaner_slno becomes '' when there is none, but swapstatus stays NULL.
             strSql += " ISNULL((SELECT ORD.loaner_slno FROM tbl_ser_order ORD WHERE IH.ord_no=ORD.ord_no),'') as loaner_slno,(SELECT ORD1.swap_status FROM tbl_ser_order ORD1 WHERE IH.ord_no=ORD1.ord_no) as swapstatus, "

@@ -506,7 +506,11 @@ Public Class ServiceSparesInvoiceInquiryTests
                         ServiceSparesRows.AddStock("SSJ-LCD", "M1", "LCD")
                         ServiceSparesRows.AddRepairedOrder("SSJ1", "SSJW", "SSJ-SL1", "SSJ-LCD")
                         ServiceSparesRows.Insert("tbl_ser_swap_isu", "swap_mobile_slno,ord_no,ser_mobile_slno", "SSJ-SWAP", "SSJ1", "SSJ-SL1")
-                        Dim invNo As String = New clsServiceInvoiceHandler().InsertServiceInvoice(ServiceSparesRows.InvoiceOf("SSJ1", "SSJ-SL1", "SSJW"))
+                        ServiceSparesRows.Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", "PAYC", "SSJP", "Cash")
+                        ServiceSparesRows.Insert("tbl_mst_group", "gp_code_def,gp_code,gp_desc", "SRCB", "SSJP", "Branch")
+                        Dim invoice As clsSerInvoiceHdr = ServiceSparesRows.InvoiceOf("SSJ1", "SSJ-SL1", "SSJW")
+                        invoice.pmt_mode = "SSJP" : invoice.src_code = "SRCB" : invoice.src_gp_code = "SSJP"
+                        Dim invNo As String = New clsServiceInvoiceHandler().InsertServiceInvoice(invoice)
                         Dim handler As New clsSerInvoiceInquiryHandler
                         Assert.Equal("SSJ-SWAP", handler.GetSwapSlno("SSJ1"))
                         Using header As SqlDataReader = handler.listData(invNo)
@@ -515,6 +519,7 @@ Public Class ServiceSparesInvoiceInquiryTests
                             Assert.Equal(13.5D, CDec(header("total_kd")))
                             Assert.Equal("screen replaced", header("workshopremarks"))
                             Assert.Equal("N", header("swapstatus"))
+                            Assert.Equal({"Cash", "Branch"}, {header("pmt_mode"), header("src_gp_code")})
                         End Using
                         Dim quantities As New List(Of Integer)
                         Using lines As SqlDataReader = handler.listDataForTable(invNo)
