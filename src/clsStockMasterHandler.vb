@@ -44,6 +44,8 @@ Public Class clsStockMasterHandler
 
             parms(1) = New SqlParameter("@software", 1)
             parms(1).DbType = DbType.Decimal
+            parms(1).Precision = 18
+            parms(1).Scale = 3
             parms(1).Direction = ParameterDirection.Output
 
 

@@ -383,10 +383,10 @@ Public Class ProductsRepairChargeTests
     Public Sub GivesLabourAtTheLevelAndSoftwareCharge()
         Harness.EnsureDatabase()
         Harness.Run(Sub()
-                        ProductsData.Exec("insert into tbl_ser_model_charge (model_code, labour_charge, software_charge) values ('PRM', 12, 4)")
+                        ProductsData.Exec("insert into tbl_ser_model_charge (model_code, labour_charge, software_charge) values ('PRM', 12, 4.5)")
                         Dim handler As New clsStockMasterHandler
                         Assert.Equal(9, CInt(handler.GetLabourCharge("PRM", "75").Value))
-                        Assert.Equal(4D, CDec(handler.GetSoftwareCharge("PRM").Value))
+                        Assert.Equal(4.5D, CDec(handler.GetSoftwareCharge("PRM").Value))
                         Assert.Equal(0, CInt(handler.GetLabourCharge("PRX", "75").Value))
                     End Sub)
     End Sub
