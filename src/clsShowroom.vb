@@ -876,9 +876,9 @@ Public NotInheritable Class clsShowroom
             .SelectedIndex = 0
 
             Dim ds_length As Object = ctrlDropDownList.Items.Count
-            For i As Integer = 1 To ds_length - 2
-                ctrlDropDownList.Items(i).Text = ctrlDropDownList.DataSource.Tables(0).Rows(i).Item(0)
-                ctrlDropDownList.Items(i).Value = ctrlDropDownList.DataSource.Tables(0).Rows(i).Item(1)
+            For i As Integer = 1 To ds_length - 1
+                ctrlDropDownList.Items(i).Text = ctrlDropDownList.DataSource.Tables(0).Rows(i - 1).Item(1)
+                ctrlDropDownList.Items(i).Value = ctrlDropDownList.DataSource.Tables(0).Rows(i - 1).Item(0)
             Next
 
             Dim j1 As Integer = 0
