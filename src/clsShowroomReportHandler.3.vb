@@ -239,11 +239,10 @@ Partial Public Class clsShowroomReportHandler
             ' are sorted by that total, highest first.
             listUsers = " SELECT u.user_code,u.user_name,ISNULL(user_ord_num.ord_num,0) ord_num,ISNULL(user_inv_num.inv_num,0)inv_num,((ISNULL(ord_num,0)+ISNULL(inv_num,0))) total"
             listUsers = listUsers & " FROM tbl_mst_user u left join"
-            ' The invoice subquery is inner-joined, so a row appears only for a user with at least
-            ' one invoice in the range. For such a user ord_num falls back to 0 when they created
-            ' no orders. The column list (user_code, ord_num) renames created_by so it can be
-            ' joined to u.user_code.
-            listUsers = listUsers & " (" & listOrdqry & " ) user_ord_num (user_code,ord_num) on u.user_code = user_ord_num.user_code inner join"
+            ' Both subqueries are left-joined, so ord_num or inv_num falls back to 0 for a user
+            ' with no orders or no invoices in the range. The column list (user_code, ord_num)
+            ' renames created_by so it can be joined to u.user_code.
+            listUsers = listUsers & " (" & listOrdqry & " ) user_ord_num (user_code,ord_num) on u.user_code = user_ord_num.user_code left join"
             listUsers = listUsers & " (" & listInvqry & ") user_inv_num (user_code,inv_num) on u.user_code = user_inv_num.user_code"
             listUsers = listUsers & " WHERE 	"
             listUsers = listUsers & " 	(	u.user_code IN 	(" & listOrdqryUserCodes & ")"

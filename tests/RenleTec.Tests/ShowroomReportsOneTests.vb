@@ -442,6 +442,8 @@ Public Class ShowroomReportsOneServiceActivityTests
         Harness.Run(Sub()
                         ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name) values ('SAU1', 'SA one')")
                         ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name) values ('SAU2', 'SA two')")
+                        ShowroomReportsOneData.Exec("insert into tbl_mst_user (user_code, user_name) values ('SAU3', 'SA three')")
+                        ShowroomReportsOneData.Exec("insert into tbl_ser_order (ord_no, loc_code, created_by, created_dt) values ('SA-O3', 'SA3', 'SAU3', @p0)", #4/7/2015#)
                         For Each order As String In {"SA-O1", "SA-O2"}
                             ShowroomReportsOneData.Exec("insert into tbl_ser_order (ord_no, loc_code, created_by, created_dt) values (@p0, 'SA1', 'SAU1', @p1)", order, #4/7/2015#)
                         Next
@@ -453,6 +455,8 @@ Public Class ShowroomReportsOneServiceActivityTests
                         Assert.Equal({"SAU1/2/1/3", "SAU2/0/1/1"}, (From r As DataRow In users.Rows Select r("user_code") & "/" & r("ord_num") & "/" & r("inv_num") & "/" & r("total")).ToArray())
                         Dim all As DataTable = report.listShwUsersServiceActivityWiseRpt("All", #4/1/2015#, #4/30/2015#).Tables(0)
                         Assert.Equal("2", (From r As DataRow In all.Rows Where r("user_code") = "SAU2" Select CStr(r("inv_num"))).Single())
+                        users = report.listShwUsersServiceActivityWiseRpt("SA3", #4/1/2015#, #4/30/2015#).Tables(0)
+                        Assert.Equal({"SAU3/1/0/1"}, (From r As DataRow In users.Rows Select r("user_code") & "/" & r("ord_num") & "/" & r("inv_num") & "/" & r("total")).ToArray())
                     End Sub)
     End Sub
 
