@@ -511,9 +511,13 @@ Public Class clsUserMasterHandler
 
         Try
             Dim strCode As String
-            strCode = objClassData.user_code
+            strCode = Replace(objClassData.user_code, "'", "''")
             ReDim sParameters(0)
             Dim blnFound As Boolean = False
+            strSQL = "SELECT UM.user_code,UM.user_name,ISNULL((SELECT distinct GP.gp_desc from tbl_mst_group GP where GP.gp_code=UM.user_type and UM.user_code = '" & strCode & "'),'') user_typ, UM.user_type," & _
+                    "ISNULL((Select distinct LOC.loc_name from tbl_mst_location LOC where LOC.loc_code = UM.loc_code and UM.user_code = '" & strCode & "'),'')"
+            strSQL = strSQL + " loc_cd,UM.loc_code, UM.civil_id,UM.addr1,UM.addr2,UM.phone,UM.email_id,UM.pwd,UM.upd_by,UM.upd_dt,"
+            strSQL = strSQL + "UM.active,UM.level FROM tbl_mst_user UM WHERE UM.user_code = '" & strCode & "'"
             strMsg = strMsg & "Step0"
             sParameters(0) = New SqlParameter("@strSQL", strSQL)
             strMsg = strMsg & "Step1"

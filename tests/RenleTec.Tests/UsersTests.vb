@@ -117,6 +117,9 @@ Public Class UsersMasterTests
                         Assert.Equal("Users Loc One", user.loc_cd)
                         Assert.Equal("501", user.m_level)
                         Assert.Equal("10.0.0.1", user.addr2)
+                        Dim tested As New clsUserMaster With {.user_code = "UM_A"}
+                        Assert.Equal("", handler.LoadDataTest(tested))
+                        Assert.Equal("Counter clerk", tested.user_typ)
 
                         Dim changed As clsUserMaster = UsersData.NewUser("UM_A", "Alia Changed", "U501", "UM1", "501")
                         changed.active = "N"
