@@ -53,6 +53,9 @@ Partial Public Class clsSerOrderHandler
             If Not sqlRead("logistic_in_dt") Is System.DBNull.Value Then
                 objClassData.logistic_in_dt = sqlRead("logistic_in_dt")
             End If
+            If Not sqlRead("logistic_out_dt") Is System.DBNull.Value Then
+                objClassData.logistic_out_dt = sqlRead("logistic_out_dt")
+            End If
             objClassData.remarks = sqlRead("remarks")
             objClassData.qlty_approved_status = sqlRead("qlty_approved_status")
             objClassData.swap_status = sqlRead("swap_status")

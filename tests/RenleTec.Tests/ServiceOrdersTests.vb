@@ -169,8 +169,10 @@ Public Class ServiceOrdersRecordTests
                         Dim row = handler.listData().Tables(0).Select("ord_no = '" & ordNo & "'")(0)
                         Assert.Equal("Screen cracked", row("remarks"))
                         Assert.Equal("C", row("billing_type"))
-                        handler.LoadData(order)
-                        Assert.Equal(New Date(2026, 3, 7), CDate(order.deliv_date))
+                        Dim loaded As New clsSerOrder With {.ord_no = ordNo}
+                        handler.LoadData(loaded)
+                        Assert.Equal(New Date(2026, 3, 7), CDate(loaded.deliv_date))
+                        Assert.True(handler.UpdateData(loaded))
                     End Sub)
     End Sub
 
