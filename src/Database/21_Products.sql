@@ -534,6 +534,16 @@ AS
     WHERE stk_code = @stk_code OR (isnull(@stk_code, '') = '' AND model_code = @model_code AND cat_code = @cat_code)
 GO
 
+-- The three dollar values clsStockMasterHandler.UpdateDollarValue overwrites
+INSERT INTO tbl_dolar_value ([type], dolar_value) VALUES ('S', NULL)
+GO
+
+INSERT INTO tbl_dolar_value ([type], dolar_value) VALUES ('W', NULL)
+GO
+
+INSERT INTO tbl_dolar_value ([type], dolar_value) VALUES ('V', NULL)
+GO
+
 -- @IsDoll 'Y' (or '1'): the prices given are dollar prices; they are kept in tbl_mst_stock_dollar
 -- and the item's own prices become them times the dollar value of their kind (S: showroom and
 -- shelf, W: wholesale, V: agent). Otherwise as spr_Update_tbl_mst_stock_Prices_New.

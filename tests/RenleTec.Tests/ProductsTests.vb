@@ -335,9 +335,6 @@ Public Class ProductsStockPriceTests
                         Assert.Equal(1, handler.UpdatePricesDataNew(prices))
                         Assert.Equal(48D, CDec(handler.GetUpdateablePricesDataNew("PP1", True).Tables(0).Rows(0)("shw_price3")))
 
-                        ProductsData.Exec("insert into tbl_dolar_value ([type], dolar_value) select 'S', 0 where not exists (select * from tbl_dolar_value where [type] = 'S')")
-                        ProductsData.Exec("insert into tbl_dolar_value ([type], dolar_value) select 'W', 0 where not exists (select * from tbl_dolar_value where [type] = 'W')")
-                        ProductsData.Exec("insert into tbl_dolar_value ([type], dolar_value) select 'V', 0 where not exists (select * from tbl_dolar_value where [type] = 'V')")
                         Assert.Equal(0, handler.UpdateDollarValue("0.3", "0.25", "0.2"))
                         prices.sel_price = "100"
                         prices.ws_price = "80"
