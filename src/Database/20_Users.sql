@@ -9,6 +9,13 @@ GO
 INSERT INTO tbl_mst_ranges (type_code, description) VALUES ('Interval', NULL)
 GO
 
+-- and the two InsertStartDateForBounse / InsertEndDateForBounse overwrite
+INSERT INTO tbl_mst_ranges (type_code, description) VALUES ('SerCommFrom', NULL)
+GO
+
+INSERT INTO tbl_mst_ranges (type_code, description) VALUES ('SerCommTo', NULL)
+GO
+
 -- User master ---------------------------------------------------------------------------------
 
 CREATE PROCEDURE spr_Insert_tbl_mst_user

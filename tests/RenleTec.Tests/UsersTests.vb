@@ -341,6 +341,18 @@ Public Class UsersRoleMasterTests
     End Sub
 
     <Fact>
+    Public Sub SetsServiceCommissionDates()
+        Harness.EnsureDatabase()
+        Harness.Run(Sub()
+                        Dim handler As New clsRoleMasterHandler
+                        handler.InsertStartDateForBounse("1", "3", "2026")
+                        handler.InsertEndDateForBounse("31", "3", "2026")
+                        Assert.Equal(2, CInt(ProductsData.Scalar("select count(*) from tbl_mst_ranges where given_value = 2026 and range2 = 3 and " &
+                            "((type_code = 'SerCommFrom' and range1 = 1) or (type_code = 'SerCommTo' and range1 = 31))")))
+                    End Sub)
+    End Sub
+
+    <Fact>
     Public Sub GroupsSparePartsUnderParents()
         Harness.EnsureDatabase()
         Harness.Run(Sub()
