@@ -165,7 +165,7 @@ AS
                 SET @strItemCodesResult = @strItemCodesResult + @code + '*error,'
             ELSE
             BEGIN
-                SELECT @free = isnull(total_qty, 0) - isnull(alloc_qty, 0) FROM tbl_mst_esd_tools WHERE esd_tool_no = @code AND tool_type = @strToolType
+                SELECT @free = isnull(total_qty, 0) - isnull(alloc_qty, 0) - isnull(damaged_qty, 0) FROM tbl_mst_esd_tools WHERE esd_tool_no = @code AND tool_type = @strToolType
                 IF @free < @wanted
                     SET @strItemCodesResult = @strItemCodesResult + @code + '*qty,'
                 ELSE
@@ -180,7 +180,7 @@ CREATE PROCEDURE spr_Get_esdtool_validate_data
     @strItemCodes varchar(6000)
 AS
     SELECT esd_tool_no, tool_type, esd_tool_desc, isnull(model, '') AS model, isnull(info_product, '') AS info_product,
-        isnull(total_qty, 0) - isnull(alloc_qty, 0) AS avail_qty
+        isnull(total_qty, 0) - isnull(alloc_qty, 0) - isnull(damaged_qty, 0) AS avail_qty
     FROM tbl_mst_esd_tools
     WHERE ',' + @strItemCodes + ',' LIKE '%,' + esd_tool_no + ',%'
     ORDER BY esd_tool_no

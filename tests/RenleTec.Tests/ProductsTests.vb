@@ -168,6 +168,7 @@ Public Class ProductsEsdToolIssueTests
                         Dim tool As DataRow = master.SearchData(" where esd_tool_no = 'PI1'").Tables(0).Rows(0)
                         Assert.Equal(1, CInt(tool("alloc_qty")))
                         Assert.Equal(1, CInt(tool("damaged_qty")))
+                        Assert.Equal("PI1*qty,", trans.ValidateEsdToolData("PI1", "S"))
                         Assert.Single(master.ESD_Tool_RetDam(" and ESDI.esd_tool_no = 'PI2'").Tables(0).Rows)
                     End Sub)
     End Sub
