@@ -1272,7 +1272,7 @@ AS
            CASE WHEN m.brand_code = 'SE' THEN 'SE' WHEN m.model_desc LIKE '%iphone%' THEN 'IPHONE' ELSE 'MOBILES' END AS line,
            ISNULL(SUM(soh.qty), 0) AS qty,
            ISNULL(SUM(sold.qty), 0) AS sold_qty
-    FROM tbl_gen_stock_on_hand soh
+    FROM (SELECT loc_code, stk_code, SUM(qty) AS qty FROM tbl_gen_stock_on_hand GROUP BY loc_code, stk_code) soh
          INNER JOIN tbl_mst_location l ON (l.loc_code = soh.loc_code)
          INNER JOIN tbl_mst_stock s ON (s.stk_code = soh.stk_code)
          INNER JOIN tbl_mst_model m ON (m.model_code = s.model_code)
