@@ -334,8 +334,8 @@ AS
                                      total_price, shw_disc, total_disc, total_final_price, pmt_amt, cash, created_by, created_dt)
     VALUES (@inv_no, getdate(), @shw_code, @cash_custm_code, @custm_name, @custm_phone, @user_code,
             @price, @discount, @discount, @price - @discount, @price - @discount, @price - @discount, @user_code, getdate())
-    INSERT INTO tbl_sal_invoice_det (inv_no, stk_code, qty, price, disc, final_price, model_code, cat_code, mobile_slno)
-    VALUES (@inv_no, @stk_code, 1, @price, @discount, @price - @discount, @model_code, @cat_code, @mobile_slno)
+    INSERT INTO tbl_sal_invoice_det (inv_no, stk_code, qty, price, disc, final_price, offer_save, model_code, cat_code, mobile_slno)
+    VALUES (@inv_no, @stk_code, 1, @price, @discount, @price - @discount, 0, @model_code, @cat_code, @mobile_slno)
     UPDATE tbl_gen_warranty SET last_sal_inv_no = @inv_no, upd_by = @user_code, upd_dt = getdate()
     WHERE mobile_slno = @mobile_slno
     UPDATE tbl_gen_stock_on_hand SET qty = qty - 1, upd_by = @user_code, upd_dt = getdate()

@@ -365,7 +365,7 @@ Public Class ShowroomQuickInvoiceTests
                         handler.InsertDataStamped(stamped)
                         Assert.Equal("", stamped.error_msg)
 
-                        Assert.Equal(100D, CDec(ShowroomRows.Scalar("select final_price from tbl_sal_invoice_det where inv_no = @p0", first.inv_no)))
+                        Assert.Equal(100D, CDec(ShowroomRows.Scalar("select final_price - offer_save from tbl_sal_invoice_det where inv_no = @p0", first.inv_no)))
                         Assert.Equal("Rami", ShowroomRows.Scalar("select cash_custm_name from tbl_sal_invoice_hdr where inv_no = @p0", first.inv_no))
                         Assert.Equal("QIA-SN2", ShowroomRows.Scalar("select mobile_slno from tbl_sal_invoice_det where inv_no = 'QIA-77'"))
                         Assert.Equal(first.inv_no, ShowroomRows.Scalar("select last_sal_inv_no from tbl_gen_warranty where mobile_slno = 'QIA-SN1'"))
