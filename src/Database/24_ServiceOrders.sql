@@ -881,7 +881,8 @@ GO
 
 
 -- A workshop status move (UpdateStatus, updateAcceptDriverShowroom); a non-empty @IMETCode
--- names the order's IME technician.
+-- names the order's IME technician. The row of status 20 (waiting for quality) has no user
+-- until quality moves the order on, which writes its user there (listSOQuality reads this).
 CREATE PROCEDURE spr_Update_SO_Tech
     @ord_no varchar(30),
     @Status int,
@@ -898,9 +899,9 @@ AS
         RETURN
     IF @Status_New <> @Status
     BEGIN
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
+        UPDATE tbl_ser_order_status SET logout_dt = getdate(), user_code = CASE WHEN status = 20 THEN @UserCode ELSE user_code END WHERE ord_no = @ord_no AND logout_dt IS NULL
         INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @UserCode, @Department, @LocCode
+        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), CASE WHEN @Status_New = 20 THEN NULL ELSE @UserCode END, @Department, @LocCode
         FROM tbl_ser_order_status WHERE ord_no = @ord_no
     END
 GO
@@ -954,7 +955,7 @@ AS
 GO
 
 -- The quality check of a repair: remark, failures and sticker on the estimate, the order's
--- approval, with a status move (UpdateSOEstimateData_Quality)
+-- approval, with a status move (UpdateSOEstimateData_Quality); status 20 rows as in spr_Update_SO_Tech
 CREATE PROCEDURE spr_Update_SO_Estimate_Quality
     @ord_no varchar(30),
     @qlty_rmk varchar(500),
@@ -975,9 +976,9 @@ AS
     WHERE ord_no = @ord_no
     IF @Status_New <> @Status
     BEGIN
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
+        UPDATE tbl_ser_order_status SET logout_dt = getdate(), user_code = CASE WHEN status = 20 THEN @user_code ELSE user_code END WHERE ord_no = @ord_no AND logout_dt IS NULL
         INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @user_code, @Department, @loc_code
+        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), CASE WHEN @Status_New = 20 THEN NULL ELSE @user_code END, @Department, @loc_code
         FROM tbl_ser_order_status WHERE ord_no = @ord_no
     END
 GO

@@ -389,17 +389,21 @@ Public Class ServiceOrdersQualityTests
                         Dim line As clsSerOrdEstimateDet = Nothing
                         Dim hdr As clsSerOrdEstimateHdr = NewEstimate(ordNo, line, 1, "P8A")
                         handler.InsertSOEstimateData(hdr, line, 4, 4, "Technician", "", "")
-                        hdr.user_code = Nothing
+                        hdr.user_code = "T8A"
                         handler.UpdateStatus(hdr, 4, 20, "Quality")
                         Dim rows = handler.listSOQuality("Q8", "W8A").Tables(0).Rows
                         Assert.Equal(1, rows.Count)
                         Assert.Equal("Name T8A", rows(0)("user_name"))
+                        ' A failed order stays in the queue of the quality user who failed it
                         hdr.user_code = "Q8"
+                        Assert.True(handler.UpdateSOEstimateData_Quality(hdr, 20, 11, "Quality"))
+                        Assert.Equal(1, handler.listSOQuality("Q8", "W8A").Tables(0).Rows.Count)
+                        Assert.Equal(0, handler.listSOQuality("T8A", "W8A").Tables(0).Rows.Count)
                         hdr.qlty_rmk = "Passed"
                         hdr.qlty_approved_status = "Y"
                         hdr.sticker_Y_N = "Y"
-                        Assert.True(handler.UpdateSOEstimateData_Quality(hdr, 20, 12, "Quality"))
-                        Assert.False(handler.UpdateSOEstimateData_Quality(hdr, 20, 12, "Quality"))
+                        Assert.True(handler.UpdateSOEstimateData_Quality(hdr, 11, 12, "Quality"))
+                        Assert.False(handler.UpdateSOEstimateData_Quality(hdr, 11, 12, "Quality"))
                         Assert.Equal("Passed", OrderValue("select qlty_rmk from tbl_ser_ord_estimate_hdr where ord_no = @p0", ordNo))
                         Assert.Equal("Y", OrderValue("select qlty_approved_status from tbl_ser_order where ord_no = @p0", ordNo))
                         Assert.Equal(1, handler.InsertNotAvailableParts_Quality(ordNo, "P8B"))
