@@ -1,6 +1,10 @@
 -- Service orders, from booking to return (clsSerOrderHandler, clsSerOrdEstimateHdrHandler,
 -- clsSerOrdEstimateDetHandler, clsCSOHandler, clsSerCCHdrHandler, clsSwapTransationHandler).
 
+-- The product code an order is allocated under (spr_Allocate_Technician_Logistic; clsSerNokiaRepHandler prod_code)
+ALTER TABLE dbo.tbl_ser_order_alloc ADD product_code varchar(30) NULL
+GO
+
 -- Gives the next free order number of a location: its code followed by a running number, 10
 -- characters in all (GetNextServiceOrderNumber and the booking procedures).
 CREATE PROCEDURE spr_Generate_Service_Order_Number
@@ -1088,8 +1092,8 @@ AS
     END
 GO
 
--- Gives an order to a technician, as a new allocation awaiting his acceptance; a non-empty
--- @prod_code is the order's product and a @deliv_dt its new delivery date (updateAllocateTechnicianLogistic)
+-- Gives an order to a technician, as a new allocation awaiting his acceptance; @prod_code is the
+-- allocation's product code and a @deliv_dt the order's new delivery date (updateAllocateTechnicianLogistic)
 CREATE PROCEDURE spr_Allocate_Technician_Logistic
     @ord_no varchar(30),
     @Status int,
@@ -1103,12 +1107,12 @@ CREATE PROCEDURE spr_Allocate_Technician_Logistic
     @deliv_dt datetime = NULL
 AS
     UPDATE tbl_ser_order SET tech_code = @technician, deliv_date = ISNULL(@deliv_dt, deliv_date),
-        stk_code = CASE WHEN @prod_code <> '' THEN @prod_code ELSE stk_code END, status = @Status_New, upd_by = @user_code, upd_dt = getdate()
+        status = @Status_New, upd_by = @user_code, upd_dt = getdate()
     WHERE ord_no = @ord_no AND status = @Status
     IF @@ROWCOUNT = 0
         RETURN
-    INSERT INTO tbl_ser_order_alloc (ord_no, tech_code, tech_accept, alloc_count)
-    SELECT @ord_no, @technician, 'N', ISNULL(MAX(alloc_count), 0) + 1 FROM tbl_ser_order_alloc WHERE ord_no = @ord_no
+    INSERT INTO tbl_ser_order_alloc (ord_no, tech_code, tech_accept, alloc_count, product_code)
+    SELECT @ord_no, @technician, 'N', ISNULL(MAX(alloc_count), 0) + 1, @prod_code FROM tbl_ser_order_alloc WHERE ord_no = @ord_no
     IF @Status_New <> @Status
     BEGIN
         UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
@@ -1118,8 +1122,8 @@ AS
     END
 GO
 
--- Gives an order to a technician, as a new allocation awaiting his acceptance; a non-empty
--- @prod_code is the order's product and a @deliv_dt its new delivery date (RecupdateAllocateTechnicianLogistic)
+-- Gives an order to a technician, as a new allocation awaiting his acceptance; @prod_code is the
+-- allocation's product code and a @deliv_dt the order's new delivery date (RecupdateAllocateTechnicianLogistic)
 CREATE PROCEDURE spr_Rec_Allocate_Technician_Logistic
     @ord_no varchar(30),
     @Status int,
@@ -1133,12 +1137,12 @@ CREATE PROCEDURE spr_Rec_Allocate_Technician_Logistic
     @deliv_dt datetime = NULL
 AS
     UPDATE tbl_ser_order SET tech_code = @technician, deliv_date = ISNULL(@deliv_dt, deliv_date),
-        stk_code = CASE WHEN @prod_code <> '' THEN @prod_code ELSE stk_code END, status = @Status_New, upd_by = @user_code, upd_dt = getdate()
+        status = @Status_New, upd_by = @user_code, upd_dt = getdate()
     WHERE ord_no = @ord_no AND status = @Status
     IF @@ROWCOUNT = 0
         RETURN
-    INSERT INTO tbl_ser_order_alloc (ord_no, tech_code, tech_accept, alloc_count)
-    SELECT @ord_no, @technician, 'N', ISNULL(MAX(alloc_count), 0) + 1 FROM tbl_ser_order_alloc WHERE ord_no = @ord_no
+    INSERT INTO tbl_ser_order_alloc (ord_no, tech_code, tech_accept, alloc_count, product_code)
+    SELECT @ord_no, @technician, 'N', ISNULL(MAX(alloc_count), 0) + 1, @prod_code FROM tbl_ser_order_alloc WHERE ord_no = @ord_no
     IF @Status_New <> @Status
     BEGIN
         UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL

@@ -4,10 +4,6 @@
 -- whole days (from 00:00 of the first to the end of the last); dates sent as text are yyyy-MM-dd
 -- (style 120) unless noted.
 
--- The product code the workshop books an order under (clsSerNokiaRepHandler prod_code)
-ALTER TABLE dbo.tbl_ser_order_alloc ADD product_code varchar(30) NULL
-GO
-
 -- ---------------------------------------------------------------------------------------------
 -- Workshop model-wise report: orders received per workshop and model, how many are done (15)
 -- and how many are still open (clsSerReportHandler.GetWkspModelWiseRep)

@@ -502,8 +502,11 @@ Public Class ServiceOrdersTechnicianTests
                         Dim c As String = BookOrder("S11A", "W11A", "SN11A3", 1101, 2)
                         Assert.Equal(c, handler.listDatatoAllocateTechnicianLevel2("W11A").Tables(0).Rows(0)("ord_no"))
                         Assert.Equal(2, handler.listDatatoAllocateTechnicianLogistics("W11A").Tables(0).Rows.Count)
-                        Assert.True(handler.updateAllocateTechnicianLogistic(a, 3, 19, "W11A", "L11", "T11A", "", New Date(2026, 5, 4)))
-                        Assert.True(handler.RecupdateAllocateTechnicianLogistic(b, 3, 19, "W11A", "L11", "T11A", "", New Date(2026, 5, 4)))
+                        Assert.True(handler.updateAllocateTechnicianLogistic(a, 3, 19, "W11A", "L11", "T11A", "PC11", New Date(2026, 5, 4)))
+                        Assert.True(handler.RecupdateAllocateTechnicianLogistic(b, 3, 19, "W11A", "L11", "T11A", "PC11", New Date(2026, 5, 4)))
+                        Dim allocated As String = "select l.product_code + ' ' + o.stk_code from tbl_ser_order_alloc l inner join tbl_ser_order o on o.ord_no = l.ord_no where l.ord_no = @p0"
+                        Assert.Equal("PC11 STKSN11A1", OrderValue(allocated, a))
+                        Assert.Equal("PC11 STKSN11A2", OrderValue(allocated, b))
                         Assert.True(handler.updateAllocateTechnicianLogistic(c, 2, 19, "W11A", "L11", "T11B", ""))
                         Assert.Equal(New Date(2026, 5, 4), OrderValue("select deliv_date from tbl_ser_order where ord_no = @p0", a))
                         Assert.Equal(2, handler.listDatatoAcceptTechnician("W11A", "T11A").Tables(0).Rows.Count)
