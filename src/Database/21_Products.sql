@@ -165,7 +165,7 @@ AS
                 SET @strItemCodesResult = @strItemCodesResult + @code + '*error,'
             ELSE
             BEGIN
-                SELECT @free = isnull(total_qty, 0) - isnull(alloc_qty, 0) FROM tbl_mst_esd_tools WHERE esd_tool_no = @code AND tool_type = @strToolType
+                SELECT @free = isnull(total_qty, 0) - isnull(alloc_qty, 0) - isnull(damaged_qty, 0) FROM tbl_mst_esd_tools WHERE esd_tool_no = @code AND tool_type = @strToolType
                 IF @free < @wanted
                     SET @strItemCodesResult = @strItemCodesResult + @code + '*qty,'
                 ELSE
@@ -180,7 +180,7 @@ CREATE PROCEDURE spr_Get_esdtool_validate_data
     @strItemCodes varchar(6000)
 AS
     SELECT esd_tool_no, tool_type, esd_tool_desc, isnull(model, '') AS model, isnull(info_product, '') AS info_product,
-        isnull(total_qty, 0) - isnull(alloc_qty, 0) AS avail_qty
+        isnull(total_qty, 0) - isnull(alloc_qty, 0) - isnull(damaged_qty, 0) AS avail_qty
     FROM tbl_mst_esd_tools
     WHERE ',' + @strItemCodes + ',' LIKE '%,' + esd_tool_no + ',%'
     ORDER BY esd_tool_no
@@ -532,6 +532,16 @@ AS
     SET sel_price = @sel_price, ws_price = @ws_price, agent_price = @sel_price3, saving = @saving, shelf_price = @shelf_price,
         shw_price2 = @shw_price2, shw_price3 = @shw_price3, ws_price2 = @ws_price2, ws_price3 = @ws_price3, upd_dt = getdate()
     WHERE stk_code = @stk_code OR (isnull(@stk_code, '') = '' AND model_code = @model_code AND cat_code = @cat_code)
+GO
+
+-- The three dollar values clsStockMasterHandler.UpdateDollarValue overwrites
+INSERT INTO tbl_dolar_value ([type], dolar_value) VALUES ('S', NULL)
+GO
+
+INSERT INTO tbl_dolar_value ([type], dolar_value) VALUES ('W', NULL)
+GO
+
+INSERT INTO tbl_dolar_value ([type], dolar_value) VALUES ('V', NULL)
 GO
 
 -- @IsDoll 'Y' (or '1'): the prices given are dollar prices; they are kept in tbl_mst_stock_dollar

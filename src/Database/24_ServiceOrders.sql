@@ -1,6 +1,10 @@
 -- Service orders, from booking to return (clsSerOrderHandler, clsSerOrdEstimateHdrHandler,
 -- clsSerOrdEstimateDetHandler, clsCSOHandler, clsSerCCHdrHandler, clsSwapTransationHandler).
 
+-- The product code an order is allocated under (spr_Allocate_Technician_Logistic; clsSerNokiaRepHandler prod_code)
+ALTER TABLE dbo.tbl_ser_order_alloc ADD product_code varchar(30) NULL
+GO
+
 -- Gives the next free order number of a location: its code followed by a running number, 10
 -- characters in all (GetNextServiceOrderNumber and the booking procedures).
 CREATE PROCEDURE spr_Generate_Service_Order_Number
@@ -881,7 +885,8 @@ GO
 
 
 -- A workshop status move (UpdateStatus, updateAcceptDriverShowroom); a non-empty @IMETCode
--- names the order's IME technician.
+-- names the order's IME technician. The row of status 20 (waiting for quality) has no user
+-- until quality moves the order on, which writes its user there (listSOQuality reads this).
 CREATE PROCEDURE spr_Update_SO_Tech
     @ord_no varchar(30),
     @Status int,
@@ -898,9 +903,9 @@ AS
         RETURN
     IF @Status_New <> @Status
     BEGIN
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
+        UPDATE tbl_ser_order_status SET logout_dt = getdate(), user_code = CASE WHEN status = 20 THEN @UserCode ELSE user_code END WHERE ord_no = @ord_no AND logout_dt IS NULL
         INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @UserCode, @Department, @LocCode
+        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), CASE WHEN @Status_New = 20 THEN NULL ELSE @UserCode END, @Department, @LocCode
         FROM tbl_ser_order_status WHERE ord_no = @ord_no
     END
 GO
@@ -954,7 +959,7 @@ AS
 GO
 
 -- The quality check of a repair: remark, failures and sticker on the estimate, the order's
--- approval, with a status move (UpdateSOEstimateData_Quality)
+-- approval, with a status move (UpdateSOEstimateData_Quality); status 20 rows as in spr_Update_SO_Tech
 CREATE PROCEDURE spr_Update_SO_Estimate_Quality
     @ord_no varchar(30),
     @qlty_rmk varchar(500),
@@ -975,9 +980,9 @@ AS
     WHERE ord_no = @ord_no
     IF @Status_New <> @Status
     BEGIN
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
+        UPDATE tbl_ser_order_status SET logout_dt = getdate(), user_code = CASE WHEN status = 20 THEN @user_code ELSE user_code END WHERE ord_no = @ord_no AND logout_dt IS NULL
         INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @user_code, @Department, @loc_code
+        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), CASE WHEN @Status_New = 20 THEN NULL ELSE @user_code END, @Department, @loc_code
         FROM tbl_ser_order_status WHERE ord_no = @ord_no
     END
 GO
@@ -1087,8 +1092,8 @@ AS
     END
 GO
 
--- Gives an order to a technician, as a new allocation awaiting his acceptance; a non-empty
--- @prod_code is the order's product and a @deliv_dt its new delivery date (updateAllocateTechnicianLogistic)
+-- Gives an order to a technician, as a new allocation awaiting his acceptance; @prod_code is the
+-- allocation's product code and a @deliv_dt the order's new delivery date (updateAllocateTechnicianLogistic)
 CREATE PROCEDURE spr_Allocate_Technician_Logistic
     @ord_no varchar(30),
     @Status int,
@@ -1102,12 +1107,12 @@ CREATE PROCEDURE spr_Allocate_Technician_Logistic
     @deliv_dt datetime = NULL
 AS
     UPDATE tbl_ser_order SET tech_code = @technician, deliv_date = ISNULL(@deliv_dt, deliv_date),
-        stk_code = CASE WHEN @prod_code <> '' THEN @prod_code ELSE stk_code END, status = @Status_New, upd_by = @user_code, upd_dt = getdate()
+        status = @Status_New, upd_by = @user_code, upd_dt = getdate()
     WHERE ord_no = @ord_no AND status = @Status
     IF @@ROWCOUNT = 0
         RETURN
-    INSERT INTO tbl_ser_order_alloc (ord_no, tech_code, tech_accept, alloc_count)
-    SELECT @ord_no, @technician, 'N', ISNULL(MAX(alloc_count), 0) + 1 FROM tbl_ser_order_alloc WHERE ord_no = @ord_no
+    INSERT INTO tbl_ser_order_alloc (ord_no, tech_code, tech_accept, alloc_count, product_code)
+    SELECT @ord_no, @technician, 'N', ISNULL(MAX(alloc_count), 0) + 1, @prod_code FROM tbl_ser_order_alloc WHERE ord_no = @ord_no
     IF @Status_New <> @Status
     BEGIN
         UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
@@ -1117,8 +1122,8 @@ AS
     END
 GO
 
--- Gives an order to a technician, as a new allocation awaiting his acceptance; a non-empty
--- @prod_code is the order's product and a @deliv_dt its new delivery date (RecupdateAllocateTechnicianLogistic)
+-- Gives an order to a technician, as a new allocation awaiting his acceptance; @prod_code is the
+-- allocation's product code and a @deliv_dt the order's new delivery date (RecupdateAllocateTechnicianLogistic)
 CREATE PROCEDURE spr_Rec_Allocate_Technician_Logistic
     @ord_no varchar(30),
     @Status int,
@@ -1132,12 +1137,12 @@ CREATE PROCEDURE spr_Rec_Allocate_Technician_Logistic
     @deliv_dt datetime = NULL
 AS
     UPDATE tbl_ser_order SET tech_code = @technician, deliv_date = ISNULL(@deliv_dt, deliv_date),
-        stk_code = CASE WHEN @prod_code <> '' THEN @prod_code ELSE stk_code END, status = @Status_New, upd_by = @user_code, upd_dt = getdate()
+        status = @Status_New, upd_by = @user_code, upd_dt = getdate()
     WHERE ord_no = @ord_no AND status = @Status
     IF @@ROWCOUNT = 0
         RETURN
-    INSERT INTO tbl_ser_order_alloc (ord_no, tech_code, tech_accept, alloc_count)
-    SELECT @ord_no, @technician, 'N', ISNULL(MAX(alloc_count), 0) + 1 FROM tbl_ser_order_alloc WHERE ord_no = @ord_no
+    INSERT INTO tbl_ser_order_alloc (ord_no, tech_code, tech_accept, alloc_count, product_code)
+    SELECT @ord_no, @technician, 'N', ISNULL(MAX(alloc_count), 0) + 1, @prod_code FROM tbl_ser_order_alloc WHERE ord_no = @ord_no
     IF @Status_New <> @Status
     BEGIN
         UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL

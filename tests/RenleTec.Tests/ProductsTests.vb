@@ -168,6 +168,7 @@ Public Class ProductsEsdToolIssueTests
                         Dim tool As DataRow = master.SearchData(" where esd_tool_no = 'PI1'").Tables(0).Rows(0)
                         Assert.Equal(1, CInt(tool("alloc_qty")))
                         Assert.Equal(1, CInt(tool("damaged_qty")))
+                        Assert.Equal("PI1*qty,", trans.ValidateEsdToolData("PI1", "S"))
                         Assert.Single(master.ESD_Tool_RetDam(" and ESDI.esd_tool_no = 'PI2'").Tables(0).Rows)
                     End Sub)
     End Sub
@@ -335,9 +336,6 @@ Public Class ProductsStockPriceTests
                         Assert.Equal(1, handler.UpdatePricesDataNew(prices))
                         Assert.Equal(48D, CDec(handler.GetUpdateablePricesDataNew("PP1", True).Tables(0).Rows(0)("shw_price3")))
 
-                        ProductsData.Exec("insert into tbl_dolar_value ([type], dolar_value) select 'S', 0 where not exists (select * from tbl_dolar_value where [type] = 'S')")
-                        ProductsData.Exec("insert into tbl_dolar_value ([type], dolar_value) select 'W', 0 where not exists (select * from tbl_dolar_value where [type] = 'W')")
-                        ProductsData.Exec("insert into tbl_dolar_value ([type], dolar_value) select 'V', 0 where not exists (select * from tbl_dolar_value where [type] = 'V')")
                         Assert.Equal(0, handler.UpdateDollarValue("0.3", "0.25", "0.2"))
                         prices.sel_price = "100"
                         prices.ws_price = "80"
