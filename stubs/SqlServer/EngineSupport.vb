@@ -4,7 +4,7 @@
 
 Partial Public Class TSqlSession
 
-    Friend Const SupportVersion As String = "13"
+    Friend Const SupportVersion As String = "14"
 
     Friend Const SupportSql As String = "
 -- SQL Server's default collation compares text case-insensitively
@@ -27,6 +27,10 @@ DO $$ BEGIN
   CREATE OPERATOR + (LEFTARG = timestamp, RIGHTARG = numeric, FUNCTION = ts_tsplus);
   CREATE OPERATOR - (LEFTARG = timestamp, RIGHTARG = numeric, FUNCTION = ts_tsminus);
 EXCEPTION WHEN duplicate_function THEN NULL; END $$;
+
+-- a side of = / <> / IN with a string: trailing blanks don't count, as in SQL Server; other types stay as they are
+CREATE OR REPLACE FUNCTION ts_rt(a text) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT rtrim(a)';
+CREATE OR REPLACE FUNCTION ts_rt(a anyelement) RETURNS anyelement LANGUAGE sql IMMUTABLE AS 'SELECT a';
 
 -- comparisons of character data with numbers, as SQL Server converts the character side
 CREATE OR REPLACE FUNCTION ts_tnum(a text) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT trim(a)::numeric';

@@ -417,6 +417,9 @@ Partial Friend Class Translator
                     Case BooleanComparisonType.LessThanOrEqualTo, BooleanComparisonType.NotGreaterThan : op = "<="
                     Case Else : op = "="
                 End Select
+                If (op = "=" OrElse op = "<>") AndAlso (IsStringExpr(c.FirstExpression) OrElse IsStringExpr(c.SecondExpression)) Then
+                    Return "(" & NoTrail(c.FirstExpression) & " " & op & " " & NoTrail(c.SecondExpression) & ")"
+                End If
                 Return "(" & Expr(c.FirstExpression) & " " & op & " " & Expr(c.SecondExpression) & ")"
             Case TypeOf b Is BooleanIsNullExpression
                 Dim n = DirectCast(b, BooleanIsNullExpression)
@@ -430,6 +433,9 @@ Partial Friend Class Translator
                     inner = QueryExpr(i.Subquery.QueryExpression, False)
                 Else
                     If i.Values.Count = 0 Then Throw New SqlServerException(102, "Incorrect syntax near ')'.")
+                    If IsStringExpr(i.Expression) OrElse i.Values.Any(Function(v) IsStringExpr(v)) Then
+                        Return "(" & NoTrail(i.Expression) & If(i.NotDefined, " NOT IN (", " IN (") & String.Join(", ", i.Values.Select(Function(v) NoTrail(v))) & "))"
+                    End If
                     inner = Args(i.Values)
                 End If
                 Return "(" & Expr(i.Expression) & If(i.NotDefined, " NOT IN (", " IN (") & inner & "))"
@@ -458,6 +464,12 @@ Partial Friend Class Translator
                 Return "(" & Expr(s.Expression) & " " & op & " " & q & " (" & QueryExpr(s.Subquery.QueryExpression, False) & "))"
         End Select
         Throw New SqlServerException(102, "Unsupported predicate: " & b.GetType().Name)
+    End Function
+
+    ''' <summary>A side of =, &lt;&gt; or IN with a string: SQL Server ignores trailing blanks there (LIKE keeps them).</summary>
+    Private Function NoTrail(ByVal e As ScalarExpression) As String
+        If TypeOf e Is StringLiteral Then Return Lit(DirectCast(e, StringLiteral).Value.TrimEnd(" "c))
+        Return "ts_rt(" & Expr(e) & ")"
     End Function
 
     ''' <summary>T-SQL [x] one-character classes used as escapes become backslash escapes.</summary>

@@ -366,6 +366,7 @@ Public Class ServiceOrdersWorkQueueTests
                         Assert.Equal(mine, handler.listDataforUserStatusForGeneralSpare("", "", 0, "").Tables(0).Select("ord_no = '" & mine & "'")(0)("ord_no"))
                         Assert.True(handler.UpdateLogisticsStatus(hdr, 22, 21, "Logistics_Out"))
                         Assert.Equal("Logistics_Out", OrderValue("select department from tbl_ser_order_status where ord_no = @p0 and status = 21", mine))
+                        Assert.Equal(mine, handler.listSOLogistics("", "W7A").Tables(0).Rows(0)("ord_no"))
                         Assert.Equal(1, OrderValue("select count(*) from tbl_ser_order_status where ord_no = @p0 and logout_dt is null", mine))
                         Assert.Equal("", handler.ChangeWorkshop(mine, "W7B", "SUP", "W7A"))
                         Assert.Equal("W7B", handler.ValidateOrder(mine).Tables(0).Rows(0)("wksp_code"))
