@@ -11,6 +11,9 @@ dotnet build src/RenleTec.vbproj -v q -nologo >/dev/null
 dotnet build scripts/Deploy -v q -nologo >/dev/null
 mono scripts/Deploy/bin/Debug/net48/Deploy.exe \
   "Data Source=127.0.0.1,14330;Initial Catalog=RenleTec;User ID=sa;Password=RenleTec;Encrypt=false;Pooling=false" src/Database
+# the exports write to the C:\ the code names: under MONO_IOMAP=all that is the folder C: of the
+# server's working folder (this one)
+mkdir -p C:
 fastcgi-mono-server4 /applications=/:"$PWD/src" /socket=tcp:127.0.0.1:9000 >/tmp/renletec-fastcgi.log 2>&1 &
 sed -e "s#ROOT#$PWD/src#" -e "s#PORT#${PORT:-8080}#" scripts/nginx.conf >/tmp/renletec-nginx.conf
 echo "RenleTec on http://127.0.0.1:${PORT:-8080}/Example.aspx"
