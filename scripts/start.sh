@@ -6,6 +6,8 @@
 set -e
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
+# scripts/tools/vbnc compiles pages whose directive names VB
+export PATH="$PWD/scripts/tools:$PATH"
 scripts/services.sh
 dotnet build src/RenleTec.vbproj -v q -nologo >/dev/null
 dotnet build scripts/Deploy -v q -nologo >/dev/null

@@ -1,4 +1,4 @@
-<%@ Page Language="C#" Inherits="RenleTec.Example" %>
+<%@ Page Language="VB" Inherits="RenleTec.Example" %>
 <html>
 <body>
     <form id="frmExample" runat="server">
