@@ -891,7 +891,7 @@ Public NotInheritable Class clsShowroom
                 End If
             End While
 
-            If j1 = ctrlDropDownList.Items.Count - 1 Then
+            If .SelectedItem.Value <> SelectedValue Then
                 .SelectedIndex = 0
             End If
         End With

@@ -494,9 +494,9 @@ Public Class ShowroomLocationDropDownTests
                         Assert.Equal("DD1S2", list.SelectedValue)
                         showroom.GetLocationDropDownList("DD1USER", list, "XX", "S")
                         Assert.Equal("", list.SelectedValue)
-                        showroom.GetLocationDropDownList_arranged_province(list, "DD1S1", "S", "DD1USER")
+                        showroom.GetLocationDropDownList_arranged_province(list, "DD1S2", "S", "DD1USER")
                         Assert.Equal({"All", "Alpha showroom", "Beta showroom"}, (From item As Web.UI.WebControls.ListItem In list.Items Select item.Text).ToArray())
-                        Assert.Equal("DD1S1", list.SelectedValue)
+                        Assert.Equal("DD1S2", list.SelectedValue)
                     End Sub)
     End Sub
 
