@@ -391,46 +391,12 @@ CREATE PROCEDURE spr_Rec_Insert_SO_Estimate
     @Status int, @Status_New int, @Department varchar(50), @IMETCode varchar(20),
     @WorkshopRem varchar(500), @void_wty char(1) = '', @mobile_slno varchar(30) = ''
 AS
-    UPDATE tbl_ser_order SET wksp_rmk = @WorkshopRem, upd_by = @user_code, upd_dt = getdate()
-    WHERE ord_no = @ord_no AND status = @Status
-    IF @@ROWCOUNT = 0
-        RETURN
-    IF @IMETCode <> ''
-        UPDATE tbl_ser_order SET ime_tech_code = @IMETCode WHERE ord_no = @ord_no
-    IF EXISTS (SELECT ord_no FROM tbl_ser_ord_estimate_hdr WHERE ord_no = @ord_no)
-        UPDATE tbl_ser_ord_estimate_hdr
-        SET sw_ver_old = @sw_ver_old, sw_ver_new = @sw_ver_new, ser_code = @ser_code, ser_level = @ser_level,
-            maintenance_disc = @maintenance_disc, wksp_charge = @wksp_charge, labour_charge = @labour_charge,
-            total_spares_charge = @total_spares_charge, custm_approved = @custm_approved,
-            qlty_failed_count = @qlty_failed_count, ime_status = @ime_status, tech_rmk = @tech_rmk,
-            tech_ime_rmk = @tech_ime_rmk, supervisor_rmk = @supervisor_rmk, callcenter_rmk = @callcenter_rmk,
-            qlty_rmk = @qlty_rmk, sticker_Y_N = @sticker_Y_N, loc_code = @loc_code, user_code = @user_code,
-            upd_by = @user_code, upd_dt = getdate()
-        WHERE ord_no = @ord_no
-    ELSE
-        INSERT INTO tbl_ser_ord_estimate_hdr (ord_no, sw_ver_old, sw_ver_new, ser_code, ser_level, maintenance_disc,
-            wksp_charge, labour_charge, total_spares_charge, custm_approved, qlty_failed_count, ime_status, tech_rmk,
-            tech_ime_rmk, supervisor_rmk, callcenter_rmk, qlty_rmk, sticker_Y_N, loc_code, user_code, created_by, upd_by)
-        VALUES (@ord_no, @sw_ver_old, @sw_ver_new, @ser_code, @ser_level, @maintenance_disc,
-            @wksp_charge, @labour_charge, @total_spares_charge, @custm_approved, @qlty_failed_count, @ime_status, @tech_rmk,
-            @tech_ime_rmk, @supervisor_rmk, @callcenter_rmk, @qlty_rmk, @sticker_Y_N, @loc_code, @user_code, @user_code, @user_code)
-    INSERT INTO tbl_ser_ord_estimate_det (ord_no, line_no, sympt_code, fault_code, part_code, key_repair,
-        qty_estimate, qty_received, spares_charge, CCT, repair_module, chargeable, show_in_bill, billing_type,
-        model_code, loc_code, created_by, upd_by)
-    VALUES (@ord_no, @line_no, @sympt_code, @fault_code, @part_code, @key_repair,
-        @qty_estimate, @qty_received, @spares_charge, @CCT, @repair_module, @chargeable, @show_in_bill, @billing_type,
-        @model_code, @loc_code, @user_code, @user_code)
-    IF @mobile_slno <> ''
-        UPDATE tbl_gen_warranty SET void_wty = @void_wty, upd_by = @user_code, upd_dt = getdate()
-        WHERE mobile_slno = @mobile_slno
-    IF @Status_New <> @Status
-    BEGIN
-        UPDATE tbl_ser_order SET status = @Status_New WHERE ord_no = @ord_no
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
-        INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @user_code, @Department, @loc_code
-        FROM tbl_ser_order_status WHERE ord_no = @ord_no
-    END
+    EXEC spr_Insert_SO_Estimate @ord_no, @sw_ver_old, @sw_ver_new, @ser_code, @ser_level, @maintenance_disc,
+        @wksp_charge, @labour_charge, @total_spares_charge, @custm_approved, @qlty_failed_count, @ime_status,
+        @tech_rmk, @tech_ime_rmk, @supervisor_rmk, @callcenter_rmk, @qlty_rmk, @sticker_Y_N, @loc_code,
+        @user_code, @line_no, @sympt_code, @fault_code, @part_code, @key_repair, @qty_estimate,
+        @qty_received, @spares_charge, @CCT, @repair_module, @chargeable, @show_in_bill, @billing_type,
+        @model_code, @Status, @Status_New, @Department, @IMETCode, @WorkshopRem, @void_wty, @mobile_slno
 GO
 
 -- Saves a repair estimate, workshop, level 2 (InsertSOEstimateData_Level2): only while the order stands at @Status (else nothing is
@@ -506,47 +472,13 @@ CREATE PROCEDURE spr_Rec_Insert_SO_Estimate_Level2
     @Status int, @Status_New int, @Department varchar(50), @IMETCode varchar(20),
     @wksp_rmk varchar(500), @fcc_set varchar(10), @void_wty char(1), @mobile_slno varchar(30)
 AS
-    UPDATE tbl_ser_order SET wksp_rmk = @wksp_rmk, upd_by = @user_code, upd_dt = getdate(),
-        qlty_approved_status = @qlty_approved_status
-    WHERE ord_no = @ord_no AND status = @Status
-    IF @@ROWCOUNT = 0
-        RETURN
-    IF @IMETCode <> ''
-        UPDATE tbl_ser_order SET ime_tech_code = @IMETCode WHERE ord_no = @ord_no
-    IF EXISTS (SELECT ord_no FROM tbl_ser_ord_estimate_hdr WHERE ord_no = @ord_no)
-        UPDATE tbl_ser_ord_estimate_hdr
-        SET sw_ver_old = @sw_ver_old, sw_ver_new = @sw_ver_new, ser_code = @ser_code, ser_level = @ser_level,
-            maintenance_disc = @maintenance_disc, wksp_charge = @wksp_charge, labour_charge = @labour_charge,
-            total_spares_charge = @total_spares_charge, custm_approved = @custm_approved,
-            qlty_failed_count = @qlty_failed_count, ime_status = @ime_status, tech_rmk = @tech_rmk,
-            tech_ime_rmk = @tech_ime_rmk, supervisor_rmk = @supervisor_rmk, callcenter_rmk = @callcenter_rmk,
-            qlty_rmk = @qlty_rmk, sticker_Y_N = @sticker_Y_N, loc_code = @loc_code, user_code = @user_code,
-            upd_by = @user_code, upd_dt = getdate()
-        WHERE ord_no = @ord_no
-    ELSE
-        INSERT INTO tbl_ser_ord_estimate_hdr (ord_no, sw_ver_old, sw_ver_new, ser_code, ser_level, maintenance_disc,
-            wksp_charge, labour_charge, total_spares_charge, custm_approved, qlty_failed_count, ime_status, tech_rmk,
-            tech_ime_rmk, supervisor_rmk, callcenter_rmk, qlty_rmk, sticker_Y_N, loc_code, user_code, created_by, upd_by)
-        VALUES (@ord_no, @sw_ver_old, @sw_ver_new, @ser_code, @ser_level, @maintenance_disc,
-            @wksp_charge, @labour_charge, @total_spares_charge, @custm_approved, @qlty_failed_count, @ime_status, @tech_rmk,
-            @tech_ime_rmk, @supervisor_rmk, @callcenter_rmk, @qlty_rmk, @sticker_Y_N, @loc_code, @user_code, @user_code, @user_code)
-    INSERT INTO tbl_ser_ord_estimate_det (ord_no, line_no, sympt_code, fault_code, part_code, key_repair,
-        qty_estimate, qty_received, spares_charge, CCT, repair_module, chargeable, show_in_bill, billing_type,
-        model_code, loc_code, created_by, upd_by)
-    VALUES (@ord_no, @line_no, @sympt_code, @fault_code, @part_code, @key_repair,
-        @qty_estimate, @qty_received, @spares_charge, @CCT, @repair_module, @chargeable, @show_in_bill, @billing_type,
-        @model_code, @loc_code, @user_code, @user_code)
-    IF @mobile_slno <> ''
-        UPDATE tbl_gen_warranty SET void_wty = @void_wty, fcc_set = @fcc_set, upd_by = @user_code, upd_dt = getdate()
-        WHERE mobile_slno = @mobile_slno
-    IF @Status_New <> @Status
-    BEGIN
-        UPDATE tbl_ser_order SET status = @Status_New WHERE ord_no = @ord_no
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
-        INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @user_code, @Department, @loc_code
-        FROM tbl_ser_order_status WHERE ord_no = @ord_no
-    END
+    EXEC spr_Insert_SO_Estimate_Level2 @ord_no, @sw_ver_old, @sw_ver_new, @ser_code, @ser_level,
+        @maintenance_disc, @wksp_charge, @labour_charge, @total_spares_charge, @custm_approved,
+        @qlty_approved_status, @qlty_failed_count, @ime_status, @tech_rmk, @tech_ime_rmk, @supervisor_rmk,
+        @callcenter_rmk, @qlty_rmk, @sticker_Y_N, @loc_code, @user_code, @line_no, @sympt_code, @fault_code,
+        @part_code, @key_repair, @qty_estimate, @qty_received, @spares_charge, @CCT, @repair_module,
+        @chargeable, @show_in_bill, @billing_type, @model_code, @Status, @Status_New, @Department, @IMETCode,
+        @wksp_rmk, @fcc_set, @void_wty, @mobile_slno
 GO
 
 -- Saves a repair estimate, level 2 (InsertSOEstimateData_Level2_): only while the order stands at @Status (else nothing is
@@ -564,47 +496,13 @@ CREATE PROCEDURE spr_Insert_SO_Estimate_Level2_
     @Status int, @Status_New int, @Department varchar(50), @IMETCode varchar(20),
     @wksp_rmk varchar(500), @fcc_set varchar(10), @void_wty char(1), @mobile_slno varchar(30)
 AS
-    UPDATE tbl_ser_order SET wksp_rmk = @wksp_rmk, upd_by = @user_code, upd_dt = getdate(),
-        qlty_approved_status = @qlty_approved_status
-    WHERE ord_no = @ord_no AND status = @Status
-    IF @@ROWCOUNT = 0
-        RETURN
-    IF @IMETCode <> ''
-        UPDATE tbl_ser_order SET ime_tech_code = @IMETCode WHERE ord_no = @ord_no
-    IF EXISTS (SELECT ord_no FROM tbl_ser_ord_estimate_hdr WHERE ord_no = @ord_no)
-        UPDATE tbl_ser_ord_estimate_hdr
-        SET sw_ver_old = @sw_ver_old, sw_ver_new = @sw_ver_new, ser_code = @ser_code, ser_level = @ser_level,
-            maintenance_disc = @maintenance_disc, wksp_charge = @wksp_charge, labour_charge = @labour_charge,
-            total_spares_charge = @total_spares_charge, custm_approved = @custm_approved,
-            qlty_failed_count = @qlty_failed_count, ime_status = @ime_status, tech_rmk = @tech_rmk,
-            tech_ime_rmk = @tech_ime_rmk, supervisor_rmk = @supervisor_rmk, callcenter_rmk = @callcenter_rmk,
-            qlty_rmk = @qlty_rmk, sticker_Y_N = @sticker_Y_N, loc_code = @loc_code, user_code = @user_code,
-            upd_by = @user_code, upd_dt = getdate()
-        WHERE ord_no = @ord_no
-    ELSE
-        INSERT INTO tbl_ser_ord_estimate_hdr (ord_no, sw_ver_old, sw_ver_new, ser_code, ser_level, maintenance_disc,
-            wksp_charge, labour_charge, total_spares_charge, custm_approved, qlty_failed_count, ime_status, tech_rmk,
-            tech_ime_rmk, supervisor_rmk, callcenter_rmk, qlty_rmk, sticker_Y_N, loc_code, user_code, created_by, upd_by)
-        VALUES (@ord_no, @sw_ver_old, @sw_ver_new, @ser_code, @ser_level, @maintenance_disc,
-            @wksp_charge, @labour_charge, @total_spares_charge, @custm_approved, @qlty_failed_count, @ime_status, @tech_rmk,
-            @tech_ime_rmk, @supervisor_rmk, @callcenter_rmk, @qlty_rmk, @sticker_Y_N, @loc_code, @user_code, @user_code, @user_code)
-    INSERT INTO tbl_ser_ord_estimate_det (ord_no, line_no, sympt_code, fault_code, part_code, key_repair,
-        qty_estimate, qty_received, spares_charge, CCT, repair_module, chargeable, show_in_bill, billing_type,
-        model_code, loc_code, created_by, upd_by)
-    VALUES (@ord_no, @line_no, @sympt_code, @fault_code, @part_code, @key_repair,
-        @qty_estimate, @qty_received, @spares_charge, @CCT, @repair_module, @chargeable, @show_in_bill, @billing_type,
-        @model_code, @loc_code, @user_code, @user_code)
-    IF @mobile_slno <> ''
-        UPDATE tbl_gen_warranty SET void_wty = @void_wty, fcc_set = @fcc_set, upd_by = @user_code, upd_dt = getdate()
-        WHERE mobile_slno = @mobile_slno
-    IF @Status_New <> @Status
-    BEGIN
-        UPDATE tbl_ser_order SET status = @Status_New WHERE ord_no = @ord_no
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
-        INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @user_code, @Department, @loc_code
-        FROM tbl_ser_order_status WHERE ord_no = @ord_no
-    END
+    EXEC spr_Insert_SO_Estimate_Level2 @ord_no, @sw_ver_old, @sw_ver_new, @ser_code, @ser_level,
+        @maintenance_disc, @wksp_charge, @labour_charge, @total_spares_charge, @custm_approved,
+        @qlty_approved_status, @qlty_failed_count, @ime_status, @tech_rmk, @tech_ime_rmk, @supervisor_rmk,
+        @callcenter_rmk, @qlty_rmk, @sticker_Y_N, @loc_code, @user_code, @line_no, @sympt_code, @fault_code,
+        @part_code, @key_repair, @qty_estimate, @qty_received, @spares_charge, @CCT, @repair_module,
+        @chargeable, @show_in_bill, @billing_type, @model_code, @Status, @Status_New, @Department, @IMETCode,
+        @wksp_rmk, @fcc_set, @void_wty, @mobile_slno
 GO
 
 -- Changes a repair estimate, workshop, level 1 (UpdateSOEstimateData): only while the order stands at @Status (else nothing is
@@ -692,57 +590,13 @@ CREATE PROCEDURE spr_RecUpdate_SO_Estimate
     @fcc_set varchar(10) = '', @void_wty char(1) = '', @mobile_slno varchar(30) = '', @WorkshopRem varchar(500) = '',
     @delivery_From varchar(20) = ''
 AS
-    UPDATE tbl_ser_order SET wksp_rmk = @WorkshopRem, upd_by = @user_code, upd_dt = getdate()
-    WHERE ord_no = @ord_no AND status = @Status
-    IF @@ROWCOUNT = 0
-        RETURN
-    IF @IMETCode <> ''
-        UPDATE tbl_ser_order SET ime_tech_code = @IMETCode WHERE ord_no = @ord_no
-    IF @delivery_From <> ''
-        UPDATE tbl_ser_order SET loc_code_deliv = @delivery_From WHERE ord_no = @ord_no
-    IF EXISTS (SELECT ord_no FROM tbl_ser_ord_estimate_hdr WHERE ord_no = @ord_no)
-        UPDATE tbl_ser_ord_estimate_hdr
-        SET sw_ver_old = @sw_ver_old, sw_ver_new = @sw_ver_new, ser_code = @ser_code, ser_level = @ser_level,
-            maintenance_disc = @maintenance_disc, wksp_charge = @wksp_charge, labour_charge = @labour_charge,
-            total_spares_charge = @total_spares_charge, custm_approved = @custm_approved,
-            qlty_failed_count = @qlty_failed_count, ime_status = @ime_status, tech_rmk = @tech_rmk,
-            tech_ime_rmk = @tech_ime_rmk, supervisor_rmk = @supervisor_rmk, callcenter_rmk = @callcenter_rmk,
-            qlty_rmk = @qlty_rmk, sticker_Y_N = @sticker_Y_N, loc_code = @loc_code, user_code = @user_code,
-            upd_by = @user_code, upd_dt = getdate()
-        WHERE ord_no = @ord_no
-    ELSE
-        INSERT INTO tbl_ser_ord_estimate_hdr (ord_no, sw_ver_old, sw_ver_new, ser_code, ser_level, maintenance_disc,
-            wksp_charge, labour_charge, total_spares_charge, custm_approved, qlty_failed_count, ime_status, tech_rmk,
-            tech_ime_rmk, supervisor_rmk, callcenter_rmk, qlty_rmk, sticker_Y_N, loc_code, user_code, created_by, upd_by)
-        VALUES (@ord_no, @sw_ver_old, @sw_ver_new, @ser_code, @ser_level, @maintenance_disc,
-            @wksp_charge, @labour_charge, @total_spares_charge, @custm_approved, @qlty_failed_count, @ime_status, @tech_rmk,
-            @tech_ime_rmk, @supervisor_rmk, @callcenter_rmk, @qlty_rmk, @sticker_Y_N, @loc_code, @user_code, @user_code, @user_code)
-    IF EXISTS (SELECT ord_no FROM tbl_ser_ord_estimate_det WHERE ord_no = @ord_no AND line_no = @line_no)
-        UPDATE tbl_ser_ord_estimate_det
-        SET sympt_code = @sympt_code, fault_code = @fault_code, part_code = @part_code, key_repair = @key_repair,
-            qty_estimate = @qty_estimate, qty_received = @qty_received, spares_charge = @spares_charge, CCT = @CCT,
-            repair_module = @repair_module, chargeable = @chargeable, show_in_bill = @show_in_bill,
-            billing_type = @billing_type, model_code = @model_code, active = 'Y', loc_code = @loc_code,
-            upd_by = @user_code, upd_dt = getdate()
-        WHERE ord_no = @ord_no AND line_no = @line_no
-    ELSE
-        INSERT INTO tbl_ser_ord_estimate_det (ord_no, line_no, sympt_code, fault_code, part_code, key_repair,
-            qty_estimate, qty_received, spares_charge, CCT, repair_module, chargeable, show_in_bill, billing_type,
-            model_code, loc_code, created_by, upd_by)
-        VALUES (@ord_no, @line_no, @sympt_code, @fault_code, @part_code, @key_repair,
-            @qty_estimate, @qty_received, @spares_charge, @CCT, @repair_module, @chargeable, @show_in_bill, @billing_type,
-            @model_code, @loc_code, @user_code, @user_code)
-    IF @mobile_slno <> ''
-        UPDATE tbl_gen_warranty SET void_wty = @void_wty, fcc_set = @fcc_set, upd_by = @user_code, upd_dt = getdate()
-        WHERE mobile_slno = @mobile_slno
-    IF @Status_New <> @Status
-    BEGIN
-        UPDATE tbl_ser_order SET status = @Status_New WHERE ord_no = @ord_no
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
-        INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @user_code, @Department, @loc_code
-        FROM tbl_ser_order_status WHERE ord_no = @ord_no
-    END
+    EXEC spr_Update_SO_Estimate @ord_no, @sw_ver_old, @sw_ver_new, @ser_code, @ser_level, @maintenance_disc,
+        @wksp_charge, @labour_charge, @total_spares_charge, @custm_approved, @qlty_failed_count, @ime_status,
+        @tech_rmk, @tech_ime_rmk, @supervisor_rmk, @callcenter_rmk, @qlty_rmk, @sticker_Y_N, @loc_code,
+        @user_code, @line_no, @sympt_code, @fault_code, @part_code, @key_repair, @qty_estimate,
+        @qty_received, @spares_charge, @CCT, @repair_module, @chargeable, @show_in_bill, @billing_type,
+        @model_code, @Status, @Status_New, @Department, @IMETCode, @fcc_set, @void_wty, @mobile_slno,
+        @WorkshopRem, @delivery_From
 GO
 
 -- Changes a repair estimate, workshop, level 2 (UpdateSOEstimateData_Level2): only while the order stands at @Status (else nothing is
@@ -827,56 +681,13 @@ CREATE PROCEDURE spr_Rec_Update_SO_Estimate_Level2
     @Status int, @Status_New int, @Department varchar(50), @IMETCode varchar(20),
     @fcc_set varchar(10) = '', @void_wty char(1) = '', @mobile_slno varchar(30) = '', @wksp_rmk varchar(500) = ''
 AS
-    UPDATE tbl_ser_order SET wksp_rmk = @wksp_rmk, upd_by = @user_code, upd_dt = getdate(),
-        qlty_approved_status = @qlty_approved_status
-    WHERE ord_no = @ord_no AND status = @Status
-    IF @@ROWCOUNT = 0
-        RETURN
-    IF @IMETCode <> ''
-        UPDATE tbl_ser_order SET ime_tech_code = @IMETCode WHERE ord_no = @ord_no
-    IF EXISTS (SELECT ord_no FROM tbl_ser_ord_estimate_hdr WHERE ord_no = @ord_no)
-        UPDATE tbl_ser_ord_estimate_hdr
-        SET sw_ver_old = @sw_ver_old, sw_ver_new = @sw_ver_new, ser_code = @ser_code, ser_level = @ser_level,
-            maintenance_disc = @maintenance_disc, wksp_charge = @wksp_charge, labour_charge = @labour_charge,
-            total_spares_charge = @total_spares_charge, custm_approved = @custm_approved,
-            qlty_failed_count = @qlty_failed_count, ime_status = @ime_status, tech_rmk = @tech_rmk,
-            tech_ime_rmk = @tech_ime_rmk, supervisor_rmk = @supervisor_rmk, callcenter_rmk = @callcenter_rmk,
-            qlty_rmk = @qlty_rmk, sticker_Y_N = @sticker_Y_N, loc_code = @loc_code, user_code = @user_code,
-            upd_by = @user_code, upd_dt = getdate()
-        WHERE ord_no = @ord_no
-    ELSE
-        INSERT INTO tbl_ser_ord_estimate_hdr (ord_no, sw_ver_old, sw_ver_new, ser_code, ser_level, maintenance_disc,
-            wksp_charge, labour_charge, total_spares_charge, custm_approved, qlty_failed_count, ime_status, tech_rmk,
-            tech_ime_rmk, supervisor_rmk, callcenter_rmk, qlty_rmk, sticker_Y_N, loc_code, user_code, created_by, upd_by)
-        VALUES (@ord_no, @sw_ver_old, @sw_ver_new, @ser_code, @ser_level, @maintenance_disc,
-            @wksp_charge, @labour_charge, @total_spares_charge, @custm_approved, @qlty_failed_count, @ime_status, @tech_rmk,
-            @tech_ime_rmk, @supervisor_rmk, @callcenter_rmk, @qlty_rmk, @sticker_Y_N, @loc_code, @user_code, @user_code, @user_code)
-    IF EXISTS (SELECT ord_no FROM tbl_ser_ord_estimate_det WHERE ord_no = @ord_no AND line_no = @line_no)
-        UPDATE tbl_ser_ord_estimate_det
-        SET sympt_code = @sympt_code, fault_code = @fault_code, part_code = @part_code, key_repair = @key_repair,
-            qty_estimate = @qty_estimate, qty_received = @qty_received, spares_charge = @spares_charge, CCT = @CCT,
-            repair_module = @repair_module, chargeable = @chargeable, show_in_bill = @show_in_bill,
-            billing_type = @billing_type, model_code = @model_code, active = 'Y', loc_code = @loc_code,
-            upd_by = @user_code, upd_dt = getdate()
-        WHERE ord_no = @ord_no AND line_no = @line_no
-    ELSE
-        INSERT INTO tbl_ser_ord_estimate_det (ord_no, line_no, sympt_code, fault_code, part_code, key_repair,
-            qty_estimate, qty_received, spares_charge, CCT, repair_module, chargeable, show_in_bill, billing_type,
-            model_code, loc_code, created_by, upd_by)
-        VALUES (@ord_no, @line_no, @sympt_code, @fault_code, @part_code, @key_repair,
-            @qty_estimate, @qty_received, @spares_charge, @CCT, @repair_module, @chargeable, @show_in_bill, @billing_type,
-            @model_code, @loc_code, @user_code, @user_code)
-    IF @mobile_slno <> ''
-        UPDATE tbl_gen_warranty SET void_wty = @void_wty, fcc_set = @fcc_set, upd_by = @user_code, upd_dt = getdate()
-        WHERE mobile_slno = @mobile_slno
-    IF @Status_New <> @Status
-    BEGIN
-        UPDATE tbl_ser_order SET status = @Status_New WHERE ord_no = @ord_no
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
-        INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @user_code, @Department, @loc_code
-        FROM tbl_ser_order_status WHERE ord_no = @ord_no
-    END
+    EXEC spr_Update_SO_Estimate_Level2 @ord_no, @sw_ver_old, @sw_ver_new, @ser_code, @ser_level,
+        @maintenance_disc, @wksp_charge, @labour_charge, @total_spares_charge, @custm_approved,
+        @qlty_approved_status, @qlty_failed_count, @ime_status, @tech_rmk, @tech_ime_rmk, @supervisor_rmk,
+        @callcenter_rmk, @qlty_rmk, @sticker_Y_N, @loc_code, @user_code, @line_no, @sympt_code, @fault_code,
+        @part_code, @key_repair, @qty_estimate, @qty_received, @spares_charge, @CCT, @repair_module,
+        @chargeable, @show_in_bill, @billing_type, @model_code, @Status, @Status_New, @Department, @IMETCode,
+        @fcc_set, @void_wty, @mobile_slno, @wksp_rmk
 GO
 
 -- The status moves below act only on an order standing at @Status (otherwise nothing is written
@@ -1136,20 +947,8 @@ CREATE PROCEDURE spr_Rec_Allocate_Technician_Logistic
     @prod_code varchar(35) = '',
     @deliv_dt datetime = NULL
 AS
-    UPDATE tbl_ser_order SET tech_code = @technician, deliv_date = ISNULL(@deliv_dt, deliv_date),
-        status = @Status_New, upd_by = @user_code, upd_dt = getdate()
-    WHERE ord_no = @ord_no AND status = @Status
-    IF @@ROWCOUNT = 0
-        RETURN
-    INSERT INTO tbl_ser_order_alloc (ord_no, tech_code, tech_accept, alloc_count, product_code)
-    SELECT @ord_no, @technician, 'N', ISNULL(MAX(alloc_count), 0) + 1, @prod_code FROM tbl_ser_order_alloc WHERE ord_no = @ord_no
-    IF @Status_New <> @Status
-    BEGIN
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
-        INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @user_code, @Department, @loc_code
-        FROM tbl_ser_order_status WHERE ord_no = @ord_no
-    END
+    EXEC spr_Allocate_Technician_Logistic @ord_no, @Status, @Status_New, @loc_code, @user_code, @Department,
+        @IMETCode, @technician, @prod_code, @deliv_dt
 GO
 
 -- Gives an order to another technician (updateReallocateTechnicianLogistic)
@@ -1218,19 +1017,8 @@ CREATE PROCEDURE spr_Rec_Technician_Accept
     @techaccept char(1),
     @techniciancomments varchar(500)
 AS
-    UPDATE tbl_ser_order SET wksp_rmk = @techniciancomments, status = @Status_New, upd_by = @user_code, upd_dt = getdate()
-    WHERE ord_no = @ord_no AND status = @Status
-    IF @@ROWCOUNT = 0
-        RETURN
-    UPDATE tbl_ser_order_alloc SET tech_accept = 'Y'
-    WHERE ord_no = @ord_no AND alloc_count = (SELECT MAX(alloc_count) FROM tbl_ser_order_alloc WHERE ord_no = @ord_no)
-    IF @Status_New <> @Status
-    BEGIN
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
-        INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @user_code, @Department, @loc_code
-        FROM tbl_ser_order_status WHERE ord_no = @ord_no
-    END
+    EXEC spr_Technician_Accept @ord_no, @Status, @Status_New, @loc_code, @user_code, @Department, @IMETCode,
+        @techaccept, @techniciancomments
 GO
 
 -- The technician turns down his latest allocation, with his comments (updateAcceptTechnician)
@@ -1272,19 +1060,8 @@ CREATE PROCEDURE spr_Rec_Technician_Reject
     @techaccept char(1),
     @techniciancomments varchar(500)
 AS
-    UPDATE tbl_ser_order SET wksp_rmk = @techniciancomments, status = @Status_New, upd_by = @user_code, upd_dt = getdate()
-    WHERE ord_no = @ord_no AND status = @Status
-    IF @@ROWCOUNT = 0
-        RETURN
-    UPDATE tbl_ser_order_alloc SET tech_accept = 'R'
-    WHERE ord_no = @ord_no AND alloc_count = (SELECT MAX(alloc_count) FROM tbl_ser_order_alloc WHERE ord_no = @ord_no)
-    IF @Status_New <> @Status
-    BEGIN
-        UPDATE tbl_ser_order_status SET logout_dt = getdate() WHERE ord_no = @ord_no AND logout_dt IS NULL
-        INSERT INTO tbl_ser_order_status (ord_no, event_seq_no, status, login_dt, user_code, department, loc_code)
-        SELECT @ord_no, ISNULL(MAX(event_seq_no), 0) + 1, @Status_New, getdate(), @user_code, @Department, @loc_code
-        FROM tbl_ser_order_status WHERE ord_no = @ord_no
-    END
+    EXEC spr_Technician_Reject @ord_no, @Status, @Status_New, @loc_code, @user_code, @Department, @IMETCode,
+        @techaccept, @techniciancomments
 GO
 
 -- The customer's answer to an estimate taken by the call centre, without a status move

@@ -243,10 +243,10 @@ CREATE PROCEDURE spr_Generate_transferNo_with_serial_spare
     @strMobileSrNoResult varchar(4000) OUTPUT, @strStockCodesResult varchar(4000) OUTPUT, @strQtyResult varchar(4000) OUTPUT,
     @strTransferNo varchar(10) OUTPUT, @strYearlySn varchar(20)
 AS
-    SET @strTransferNo = ''
-    EXEC spr_str_transfer_core @strMobileSerialNos, @strMobileTypes, @strStockCodes, @strQtys, '', @strRemarks, @strDriverCode,
-        @strIssueLocCode, @strReceiveLocCode, @strIssueLocCode, @strReceiveLocCode, @strLocCode, @strUserCode, @catCode, @strYearlySn, '', 0,
-        @strMobileSrNoResult OUTPUT, @strStockCodesResult OUTPUT, @strQtyResult OUTPUT, @strTransferNo OUTPUT
+    EXEC spr_Generate_transferNo @strMobileSerialNos, @strMobileTypes, @strStockCodes, @strQtys, @strRemarks,
+        @strDriverCode, @strIssueLocCode, @strReceiveLocCode, @strLocCode, @strUserCode, @catCode,
+        @strMobileSrNoResult OUTPUT, @strStockCodesResult OUTPUT, @strQtyResult OUTPUT,
+        @strTransferNo OUTPUT, @strYearlySn
 GO
 
 -- The same, numbered with the yearly serial the page gives when it is free

@@ -136,16 +136,8 @@ CREATE PROCEDURE spr_Update_tbl_ser_spares_req_isu_2
     @Department varchar(50),
     @loc_code varchar(20)
 AS
-    UPDATE tbl_ser_spares_req_isu
-    SET issued_qty = @issued_qty, issued_by = @issued_by, issued_dt = getdate(), str_rmk = @str_rmk,
-        loc_code = @loc_code, upd_by = @issued_by, upd_dt = getdate()
-    WHERE line_no = @line_no AND req_no = @req_no AND ord_no = @ord_no
-    IF @@ROWCOUNT > 0
-    BEGIN
-        UPDATE tbl_gen_stock_on_hand SET qty = qty - @issued_qty, upd_by = @issued_by, upd_dt = getdate()
-        WHERE stk_code = @stk_code AND loc_code = @loc_code AND mobile_type = 'SL'
-        EXEC spr_ser_spares_order_status @ord_no, @Status, @Status_New, @Department, @issued_by, @loc_code
-    END
+    EXEC spr_Update_tbl_ser_spares_req_isu @line_no, @req_no, @ord_no, @stk_code, @issued_qty, @issued_by,
+        @str_rmk, @Status, @Status_New, @Department, @loc_code
 GO
 
 -- The technician's remark on a requisition line (clsSerSparesReqIsuHandler.UpdateRemarks)

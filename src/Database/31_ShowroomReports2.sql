@@ -216,28 +216,14 @@ CREATE PROCEDURE spr_gen_inventory_components_stk_qty
     @userLocation varchar(4000) = NULL,
     @brand_code varchar(20)
 AS
-    SET NOCOUNT ON
-    SELECT stk_code, loc_code, SUM(qty) AS qty
-    FROM view_shw_stock_lines
-    WHERE cat_code = @cat_code AND brand_code = @brand_code
-      AND dbo.fn_shw_in_list(loc_code, @userLocation) = 1
-    GROUP BY stk_code, loc_code
-    HAVING ISNULL(@discard, 'N') <> 'Y' OR SUM(qty) <> 0
-    ORDER BY stk_code, loc_code
+    EXEC spr_gen_inventory_acer_stk_qty @discard, @cat_code, @userLocation, @brand_code
 GO
 
 CREATE PROCEDURE spr_gen_inventory_component_stk
     @cat_code varchar(20),
     @brand_code varchar(20)
 AS
-    SET NOCOUNT ON
-    SELECT s.stk_code, s.stk_desc, ISNULL(SUM(soh.qty), 0) AS qty
-    FROM tbl_mst_stock s
-         INNER JOIN tbl_mst_model m ON (m.model_code = s.model_code)
-         LEFT OUTER JOIN tbl_gen_stock_on_hand soh ON (soh.stk_code = s.stk_code)
-    WHERE s.cat_code = @cat_code AND m.brand_code = @brand_code
-    GROUP BY s.stk_code, s.stk_desc
-    ORDER BY s.stk_code
+    EXEC spr_gen_inventory_acer_stk @cat_code, @brand_code
 GO
 
 CREATE PROCEDURE spr_gen_inventory_components_loc
@@ -246,14 +232,7 @@ CREATE PROCEDURE spr_gen_inventory_components_loc
     @userLocation varchar(4000) = NULL,
     @brand_code varchar(20)
 AS
-    SET NOCOUNT ON
-    SELECT loc_code, loc_name, SUM(qty) AS qty
-    FROM view_shw_stock_lines
-    WHERE cat_code = @cat_code AND brand_code = @brand_code
-      AND dbo.fn_shw_in_list(loc_code, @userLocation) = 1
-    GROUP BY loc_code, loc_name
-    HAVING ISNULL(@discard, 'N') <> 'Y' OR SUM(qty) <> 0
-    ORDER BY loc_code
+    EXEC spr_gen_inventory_acer_loc @discard, @cat_code, @userLocation, @brand_code
 GO
 
 -- J20 Accessories stock on hand ---------------------------------------------------------------
@@ -661,13 +640,7 @@ CREATE PROCEDURE spr_shw_sold_nokia_stk
     @cat_code varchar(20),
     @brand_code varchar(20)
 AS
-    SET NOCOUNT ON
-    SELECT stk_code, stk_desc, SUM(qty) AS qty, SUM(amount) AS amount
-    FROM view_shw_sales_lines
-    WHERE trn_dt >= CONVERT(datetime, @fromDate) AND trn_dt < DATEADD(day, 1, CONVERT(datetime, @toDate))
-      AND cat_code = @cat_code AND brand_code = @brand_code
-    GROUP BY stk_code, stk_desc
-    ORDER BY stk_code
+    EXEC spr_shw_sold_acer_stk @fromDate, @toDate, @cat_code, @brand_code
 GO
 
 -- Matrix columns: every active showroom (nokiaSoldLocs)
