@@ -734,7 +734,7 @@ Public Class clsHelpDesk
             str = str & " Update tbl_help_req_status set logout = getdate() where req_id = @req_no and logout is null "
             str = str & " Insert into tbl_help_req_status (req_id,status,status_name,login,user_code,status_comment) values (@req_no,2,'Accepted and Assigned',getdate(),@user_code,'Request Accepted & Assigned') "
 
-            Dim spParam() As SqlClient.SqlParameter = {SqlParam("@creator_desc", creator_desc), SqlParam("@priority", priority), SqlValueParam("@object_type", object_type), SqlParam("@object_slno", object_slno), SqlParam("@expected_start_dt", expected_start_dt), SqlParam("@expected_end_dt", expected_end_dt), SqlParam("@assigned_to", assigned_to), SqlParam("@assigner_desc", assigner_desc), SqlValueParam("@temp_id", temp_id), SqlParam("@req_no", req_no), SqlParam("@user_code", user_code)}
+            Dim spParam() As SqlClient.SqlParameter = {SqlParam("@creator_desc", creator_desc), SqlParam("@priority", priority), SqlValueParam("@object_type", object_type), SqlParam("@object_slno", object_slno), SqlParam("@expected_start_dt", clsCommonFunctions.InvertDateMonth(expected_start_dt)), SqlParam("@expected_end_dt", clsCommonFunctions.InvertDateMonth(expected_end_dt)), SqlParam("@assigned_to", assigned_to), SqlParam("@assigner_desc", assigner_desc), SqlValueParam("@temp_id", temp_id), SqlParam("@req_no", req_no), SqlParam("@user_code", user_code)}
             Return SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, str, spParam)
         Catch ex As Exception
             Dim objFccException As New fccException
@@ -755,7 +755,7 @@ Public Class clsHelpDesk
 
             str &= " Insert into tbl_help_req_status (req_id,status,status_name,login,user_code,status_comment) values (@maxId,8,'Task Agreed',getdate(),@created_by,'Request Assigned And Completed for user') "
 
-            Dim spParam() As SqlClient.SqlParameter = {SqlParam("@created_by", created_by), SqlParam("@creator_desc", creator_desc), SqlParam("@priority", priority), SqlValueParam("@object_type", object_type), SqlParam("@expected_start_dt", expected_start_dt), SqlParam("@expected_end_dt", expected_end_dt), SqlParam("@assigned_user", assigned_user), SqlParam("@assigned_desc", assigned_desc), SqlParam("@assigner_desc", assigner_desc), SqlParam("@object_slno", object_slno), SqlParam("@loc_code", loc_code), SqlValueParam("@temp_id", temp_id)}
+            Dim spParam() As SqlClient.SqlParameter = {SqlParam("@created_by", created_by), SqlParam("@creator_desc", creator_desc), SqlParam("@priority", priority), SqlValueParam("@object_type", object_type), SqlParam("@expected_start_dt", clsCommonFunctions.InvertDateMonth(expected_start_dt)), SqlParam("@expected_end_dt", clsCommonFunctions.InvertDateMonth(expected_end_dt)), SqlParam("@assigned_user", assigned_user), SqlParam("@assigned_desc", assigned_desc), SqlParam("@assigner_desc", assigner_desc), SqlParam("@object_slno", object_slno), SqlParam("@loc_code", loc_code), SqlValueParam("@temp_id", temp_id)}
             Return SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, str, spParam)
         Catch ex As Exception
             Dim objFccException As New fccException
@@ -776,7 +776,7 @@ Public Class clsHelpDesk
 
             str &= " Insert into tbl_help_req_status (req_id,status,status_name,login,user_code,status_comment) values (@maxId,8,'Task Agreed',getdate(),@created_by,'Request Assigned And Completed for user') "
 
-            Dim spParam() As SqlClient.SqlParameter = {SqlParam("@created_by", created_by), SqlParam("@creator_desc", creator_desc), SqlParam("@priority", priority), SqlValueParam("@object_type", object_type), SqlParam("@action_type", action_type), SqlParam("@expected_start_dt", expected_start_dt), SqlParam("@expected_end_dt", expected_end_dt), SqlParam("@assigned_user", assigned_user), SqlParam("@assigned_desc", assigned_desc), SqlParam("@assigner_desc", assigner_desc), SqlParam("@object_slno", object_slno), SqlParam("@loc_code", loc_code), SqlValueParam("@temp_id", temp_id)}
+            Dim spParam() As SqlClient.SqlParameter = {SqlParam("@created_by", created_by), SqlParam("@creator_desc", creator_desc), SqlParam("@priority", priority), SqlValueParam("@object_type", object_type), SqlParam("@action_type", action_type), SqlParam("@expected_start_dt", clsCommonFunctions.InvertDateMonth(expected_start_dt)), SqlParam("@expected_end_dt", clsCommonFunctions.InvertDateMonth(expected_end_dt)), SqlParam("@assigned_user", assigned_user), SqlParam("@assigned_desc", assigned_desc), SqlParam("@assigner_desc", assigner_desc), SqlParam("@object_slno", object_slno), SqlParam("@loc_code", loc_code), SqlValueParam("@temp_id", temp_id)}
             Return SqlHelper.ExecuteNonQuery(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, str, spParam)
         Catch ex As Exception
             Dim objFccException As New fccException

@@ -48,8 +48,8 @@ Public Class clsSerOrderHistoryHandler
             strSQL &= " group by orders.ord_no , status.status with rollup "
             strSQL &= " having orders.ord_no is not null"
 
-            paramList.Add(New SqlParameter("@from_dt", If(strFromDate, "")))
-            paramList.Add(New SqlParameter("@to_dt", If(strtoDate, "")))
+            paramList.Add(New SqlParameter("@from_dt", If(clsCommonFunctions.InvertDateMonth(strFromDate), "")))
+            paramList.Add(New SqlParameter("@to_dt", If(clsCommonFunctions.InvertDateMonth(strtoDate), "")))
             Dim params() As SqlParameter = paramList.ToArray()
 
             Dim ds As DataSet = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, params)
@@ -89,8 +89,8 @@ Public Class clsSerOrderHistoryHandler
             strSQL &= " group by orders.ord_no , status.status with rollup "
             strSQL &= " having orders.ord_no is not null"
 
-            paramList.Add(New SqlParameter("@from_dt", If(strFromDate, "")))
-            paramList.Add(New SqlParameter("@to_dt", If(strtoDate, "")))
+            paramList.Add(New SqlParameter("@from_dt", If(clsCommonFunctions.InvertDateMonth(strFromDate), "")))
+            paramList.Add(New SqlParameter("@to_dt", If(clsCommonFunctions.InvertDateMonth(strtoDate), "")))
             Dim params() As SqlParameter = paramList.ToArray()
 
             Dim ds As DataSet = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, params)
@@ -109,8 +109,8 @@ Public Class clsSerOrderHistoryHandler
             Dim paramList As New List(Of SqlParameter)
             strWks_code = WorkshopInList(strWks_code, paramList)
             strSQL = " select ord_no,status from tbl_ser_order orders where wksp_code in (" & strWks_code & ") and convert(datetime,orders.trn_dt,102) between convert(datetime,@from_dt,102) and convert(datetime,@to_dt,102) + 1"
-            paramList.Add(New SqlParameter("@from_dt", If(strFromDate, "")))
-            paramList.Add(New SqlParameter("@to_dt", If(strtoDate, "")))
+            paramList.Add(New SqlParameter("@from_dt", If(clsCommonFunctions.InvertDateMonth(strFromDate), "")))
+            paramList.Add(New SqlParameter("@to_dt", If(clsCommonFunctions.InvertDateMonth(strtoDate), "")))
             Dim params() As SqlParameter = paramList.ToArray()
             Dim ds As DataSet = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, params)
             Dim ord_no(0) As DataColumn
@@ -132,8 +132,8 @@ Public Class clsSerOrderHistoryHandler
             Dim paramList As New List(Of SqlParameter)
             strWks_code = WorkshopInList(strWks_code, paramList)
             strSQL = " select ord_no,status from tbl_ser_order orders where wksp_code in (" & strWks_code & ") and convert(datetime,orders.trn_dt,102) between convert(datetime,@from_dt,102) and convert(datetime,@to_dt,102) + 1"
-            paramList.Add(New SqlParameter("@from_dt", If(strFromDate, "")))
-            paramList.Add(New SqlParameter("@to_dt", If(strtoDate, "")))
+            paramList.Add(New SqlParameter("@from_dt", If(clsCommonFunctions.InvertDateMonth(strFromDate), "")))
+            paramList.Add(New SqlParameter("@to_dt", If(clsCommonFunctions.InvertDateMonth(strtoDate), "")))
             Dim params() As SqlParameter = paramList.ToArray()
             Dim ds As DataSet = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, params)
             Dim ord_no(0) As DataColumn

@@ -1297,7 +1297,7 @@ Public Class clsSerReportHandler
         consSqlBasic &= " FROM spare_consumption_view A,tbl_mst_location d"
         consSqlBasic &= " where a.cre_loc = d.loc_code"
         If Not (strDateFrom = String.Empty And strDateTo = String.Empty) Then
-            consSqlBasic &= " and DT   between '" & CDate(strDateFrom).ToString("yyyy-MM-dd") & "' and '" & CDate(strDateTo).ToString("yyyy-MM-dd") & "'"
+            consSqlBasic &= " and DT   between '" & CDate(strDateFrom).ToString("yyyy-MM-dd") & "' and DATEADD(DAY, 1, '" & CDate(strDateTo).ToString("yyyy-MM-dd") & "')"
         End If
 
         If strloc <> "All" Then
@@ -1358,7 +1358,7 @@ ByVal strDateTo As String, _
         consSqlBasic &= " FROM spare_consumption_view A,tbl_mst_location d"
         consSqlBasic &= " where a.cre_loc = d.loc_code"
         If Not (strDateFrom = String.Empty And strDateTo = String.Empty) Then
-            consSqlBasic &= " and DT   between '" & CDate(strDateFrom).ToString("yyyy-MM-dd") & "' and '" & CDate(strDateTo).ToString("yyyy-MM-dd") & "'"
+            consSqlBasic &= " and DT   between '" & CDate(strDateFrom).ToString("yyyy-MM-dd") & "' and DATEADD(DAY, 1, '" & CDate(strDateTo).ToString("yyyy-MM-dd") & "')"
         End If
 
         If strloc <> "All" Then

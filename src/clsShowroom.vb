@@ -71,7 +71,7 @@ Public NotInheritable Class clsShowroom
             strSql &= " where(c.region_code = g.region_code) "
             strSql &= " and	c.custm_code	= h.custm_code "
             strSql &= " and	h.inv_no	=d.inv_no "
-            strSql &= " and	convert(datetime,h.trn_dt) between convert(datetime,'" & CDate(strFromDate).ToString("yyyy-MM-dd") & "') and  convert(datetime,'" & CDate(strToDate).ToString("yyyy-MM-dd") & "')and 	c.region_code in (" & strReg & "'')and 	d.line_no not in (select inv_line_no from tbl_sal_return_det)"
+            strSql &= " and	convert(datetime,h.trn_dt) between convert(datetime,'" & CDate(strFromDate).ToString("yyyy-MM-dd") & "') and  convert(datetime,'" & CDate(strToDate).ToString("yyyy-MM-dd") & "') + 1 and 	c.region_code in (" & strReg & "'')and 	d.line_no not in (select inv_line_no from tbl_sal_return_det)"
             strSql &= " group	by g.region_name,c.custm_name,convert(varchar(20),h.trn_dt ,111)"
             strSql &= " order	by g.region_name,c.custm_name,convert(varchar(20),h.trn_dt ,111)"
             Return SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSql, parameters.ToArray())
@@ -90,7 +90,7 @@ Public NotInheritable Class clsShowroom
             strSql &= " where(c.region_code = g.region_code) "
             strSql &= " and	c.custm_code	= h.custm_code "
             strSql &= " and	h.inv_no	=d.inv_no "
-            strSql &= " and	convert(datetime,h.trn_dt) between convert(datetime,'" & CDate(strFromDate).ToString("yyyy-MM-dd") & "') and  convert(datetime,'" & CDate(strToDate).ToString("yyyy-MM-dd") & "')and 	c.region_code in (" & strReg & "'')and 	d.line_no not in (select inv_line_no from tbl_sal_return_det)"
+            strSql &= " and	convert(datetime,h.trn_dt) between convert(datetime,'" & CDate(strFromDate).ToString("yyyy-MM-dd") & "') and  convert(datetime,'" & CDate(strToDate).ToString("yyyy-MM-dd") & "') + 1 and 	c.region_code in (" & strReg & "'')and 	d.line_no not in (select inv_line_no from tbl_sal_return_det)"
             strSql &= " group	by g.region_name,c.custm_name,convert(varchar(20),h.trn_dt ,111)"
             strSql &= " order	by g.region_name,c.custm_name,convert(varchar(20),h.trn_dt ,111)"
             Return SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSql, parameters.ToArray())
@@ -105,7 +105,7 @@ Public NotInheritable Class clsShowroom
             Dim sql As String = ""
             sql &= " select isnull(sum(coupon_amount),0) "
             sql &= " FROM tbl_sal_coupon where status in ('sold','exchanged') and sold_loc_code = @loc_code "
-            sql &= " and convert(datetime,sold_dt,102) between convert(datetime,@today,102) and convert(datetime,@today,102) + 1		  "
+            sql &= " and convert(datetime,sold_dt,102) between convert(datetime,@today,103) and convert(datetime,@today,103) + 1		  "
             result = SqlHelper.ExecuteScalar(ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, _
                 New SqlClient.SqlParameter("@loc_code", If(loc_code, "")), New SqlClient.SqlParameter("@today", If(today, "")))
             Return result
@@ -120,7 +120,7 @@ Public NotInheritable Class clsShowroom
             Dim sql As String = ""
             sql &= " select  isnull(sum (coupon_amount),0) coupon_amount  "
             sql &= " from tbl_sal_invoice_hdr hdr inner join tbl_sal_coupon coupons on (hdr.inv_no = coupons.inv_no)"
-            sql &= " where convert(datetime,hdr.trn_dt,102) between convert(datetime,@today,102) and convert(datetime,@today,102) + 1 and loc_code = @loc_code		"
+            sql &= " where convert(datetime,hdr.trn_dt,102) between convert(datetime,@today,103) and convert(datetime,@today,103) + 1 and loc_code = @loc_code		"
             result = SqlHelper.ExecuteScalar(ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sql, _
                 New SqlClient.SqlParameter("@today", If(today, "")), New SqlClient.SqlParameter("@loc_code", If(loc_code, "")))
             Return result
@@ -1794,7 +1794,7 @@ Public NotInheritable Class clsShowroom
             strSql &= "where  k.stk_code like 'sct%' "
             strSql &= "and s.inv_no = h.inv_no "
             strSql &= "and convert(datetime , s.created_dt , 103) between "
-            strSql &= "convert(datetime , '" & dtFrom & "' , 103) and  convert(datetime , '" & dtTo & "' , 103) "
+            strSql &= "convert(datetime , '" & dtFrom & "' , 103) and  convert(datetime , '" & dtTo & "' , 103) + 1 "
             strSql &= "group by sct_id , fname , last_name ,  loc_name ,k.stk_code , k.stk_desc "
 
             Return SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSql)
@@ -1823,7 +1823,7 @@ Public NotInheritable Class clsShowroom
             strSql &= "where  k.stk_code like 'sct%' "
             strSql &= "and s.inv_no = h.inv_no "
             strSql &= "and convert(datetime , s.created_dt , 103) between "
-            strSql &= "convert(datetime , '" & dtFrom & "' , 103) and  convert(datetime , '" & dtTo & "' , 103) "
+            strSql &= "convert(datetime , '" & dtFrom & "' , 103) and  convert(datetime , '" & dtTo & "' , 103) + 1 "
             strSql &= "group by sct_id , fname , last_name ,  loc_name ,k.stk_code , k.stk_desc "
 
             Return SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSql)

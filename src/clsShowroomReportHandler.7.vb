@@ -37,8 +37,8 @@ Partial Public Class clsShowroomReportHandler
             strSQL += " inner join tbl_gen_warranty on tbl_gen_warranty.mobile_slno=tbl_ser_order.mobile_slno"
             ' Both dates are parsed with the current thread culture, so the input must be valid in
             ' that culture. An unparsable value throws FormatException before any query is sent.
-            ' BETWEEN includes both end dates.
-            strSQL += " where tbl_ser_order.trn_dt between '" & DateTime.Parse(dateFrom).ToString("MM/dd/yyyy") & "' and '" & DateTime.Parse(dateTo).ToString("MM/dd/yyyy") & "' and"
+            ' BETWEEN runs to midnight after dateTo, so the whole last day is included.
+            strSQL += " where tbl_ser_order.trn_dt between '" & DateTime.Parse(dateFrom).ToString("MM/dd/yyyy") & "' and DATEADD(DAY, 1, '" & DateTime.Parse(dateTo).ToString("MM/dd/yyyy") & "') and"
             ' The group by here only removes duplicate stk_code values, and IN returns the same
             ' result without it.
             strSQL += " tbl_ser_order.stk_code in ( select stk_code from tbl_mst_stock where cat_code in ('04','07') group by  stk_code)"
@@ -371,7 +371,7 @@ Partial Public Class clsShowroomReportHandler
             strSQL = "select CONVERT(varchar,trn_dt,103) as dt,user_name,COUNT(*) as qtys,wksp_code,tbl_mst_user.user_code"
             strSQL += " from tbl_ser_order inner join tbl_mst_user on tbl_ser_order.tech_code=tbl_mst_user.user_code"
             strSQL += " where (status=15 or status=14) and tbl_ser_order.qlty_approved_status='P'"
-            strSQL += " and trn_dt between @fromDate and @toDate and tbl_ser_order.wksp_code=@wksCode "
+            strSQL += " and trn_dt between @fromDate and DATEADD(DAY, 1, @toDate) and tbl_ser_order.wksp_code=@wksCode "
             strSQL += " group by user_name,CONVERT(varchar,trn_dt,103),wksp_code,tbl_mst_user.user_code"
             strSQL += " order by CONVERT(varchar,trn_dt,103)"
             Dim params(2) As SqlParameter
@@ -401,7 +401,7 @@ Partial Public Class clsShowroomReportHandler
             ' Uses the same status and approval filter as techScore2008, so both scores count the
             ' same kind of order.
             strSQL += " where (status=15 or status=14) and tbl_ser_order.qlty_approved_status='P'  and user_type='U005'"
-            strSQL += " and trn_dt between @fromDate and @toDate"
+            strSQL += " and trn_dt between @fromDate and DATEADD(DAY, 1, @toDate)"
             strSQL += " group by user_name,CONVERT(varchar,trn_dt,103),tbl_ser_order.loc_code,tbl_mst_user.user_code"
             strSQL += " order by CONVERT(varchar,trn_dt,103),tbl_ser_order.loc_code"
             Dim params(1) As SqlParameter
@@ -477,7 +477,7 @@ Partial Public Class clsShowroomReportHandler
             strSQL += " from tbl_ser_order inner join tbl_mst_user on tbl_ser_order.user_code=tbl_mst_user.user_code"
             strSQL += " inner join tbl_mst_location on tbl_ser_order.loc_code=tbl_mst_location.loc_code"
             strSQL += " where (status=15 or status=14) and tbl_ser_order.qlty_approved_status='P'  and user_type='U005'"
-            strSQL += " and trn_dt between @fromDate and @toDate"
+            strSQL += " and trn_dt between @fromDate and DATEADD(DAY, 1, @toDate)"
             strSQL += " group by tbl_ser_order.loc_code,loc_name "
             Dim params(1) As SqlParameter
             params(0) = New SqlParameter("@fromDate", clsCommonFunctions.InvertDateMonth(dateFrom))

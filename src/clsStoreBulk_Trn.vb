@@ -836,7 +836,7 @@ Public Class clsStoreBulk_Trn
 
             Dim strSQL As String = ""
             strSQL = "insert into tbl_str_AWB_hdr (policyNo,trn_dt,cargo,created_dt,status) values"
-            strSQL = strSQL + "(@awb,@dt,@cargo,getdate(),0)"
+            strSQL = strSQL + "(@awb,convert(datetime,@dt,103),@cargo,getdate(),0)"
             ' The header and the detail batch are two separate calls with no transaction between
             ' them. If the detail batch fails, the header row stays.
             SqlHelper.ExecuteNonQuery(ConfigurationSettings.AppSettings.Get(Current.Session("DBConnection").ToString()), CommandType.Text, strSQL, New SqlParameter("@awb", If(awb, "")), New SqlParameter("@dt", If(dt, "")), New SqlParameter("@cargo", If(cargo, "")))

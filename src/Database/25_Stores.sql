@@ -1361,7 +1361,7 @@ AS
     SET @insert_result = 'OK'
 GO
 
--- An import purchase invoice (air waybill @aub_no, date month/day/year) of a policy, with its lines;
+-- An import purchase invoice (air waybill @aub_no, date day/month/year) of a policy, with its lines;
 -- @transaction_result is OK or what fails (unknown policy, invoice already there, unknown stock codes)
 CREATE PROCEDURE spr_insert_purchase
     @policy_no varchar(30),
@@ -1403,7 +1403,7 @@ AS
         RETURN
     END
     INSERT INTO tbl_pur_invoice_hdr (aub_no, aub_date, policy_no, created_by, protection_value)
-    VALUES (@aub_no, CONVERT(datetime, @aub_date), @policy_no, @created_by, @protection_value)
+    VALUES (@aub_no, CONVERT(datetime, @aub_date, 103), @policy_no, @created_by, @protection_value)
     SET @i = 1
     WHILE @i <= @n
     BEGIN
@@ -1429,7 +1429,7 @@ AS
     SET @i = 1
     WHILE @i <= @n
     BEGIN
-        INSERT INTO tbl_str_box_det (trfNo, boxno, notes, trn_dt) VALUES (dbo.fn_str_list_item(@trf, @i), @idBox, @notes, CONVERT(datetime, @trn_dt))
+        INSERT INTO tbl_str_box_det (trfNo, boxno, notes, trn_dt) VALUES (dbo.fn_str_list_item(@trf, @i), @idBox, @notes, CONVERT(datetime, @trn_dt, 103))
         SET @i = @i + 1
     END
 GO

@@ -214,7 +214,7 @@ AS
     SELECT @offer_no = ISNULL(MAX(offer_no), 0) + 1 FROM tbl_mst_new_offer_hdr
     INSERT INTO tbl_mst_new_offer_hdr (offer_no, offer_desc, offer_type, item_count, is_gift, start_dt, end_dt, active, created_dt)
     VALUES (@offer_no, @desc, @offerType, CONVERT(int, NULLIF(@ItemCount, '')), @IsGift,
-            CONVERT(datetime, NULLIF(@fromhdr, '')), CONVERT(datetime, NULLIF(@tohdr, '')), 'Y', getdate())
+            CONVERT(datetime, NULLIF(@fromhdr, ''), 103), CONVERT(datetime, NULLIF(@tohdr, ''), 103), 'Y', getdate())
     INSERT INTO tbl_mst_new_offer_det (offer_no, line_kind, stk_code, cat_code, brand_code, model_code, value_type, value, qty)
     VALUES (@offer_no, 'H', NULLIF(@stkhdr, ''), NULLIF(@cathdr, ''), NULLIF(@brandhdr, ''), NULLIF(@modelhdr, ''),
             NULLIF(@typehdr, ''), CONVERT(decimal(18,3), NULLIF(@valuehdr, '')), CONVERT(int, NULLIF(@qtyhdr, '')))

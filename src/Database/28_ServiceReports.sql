@@ -165,7 +165,7 @@ GO
 
 -- ---------------------------------------------------------------------------------------------
 -- Void-warranty report: warranties by set and void flag, changed from @fromDate to @toDate
--- (mm/dd/yyyy as the page gives them; '' = no bound), optionally of one serial
+-- (dd/mm/yyyy as the page gives them; '' = no bound), optionally of one serial
 CREATE PROCEDURE spr_ser_void_wty
     @mobile_slno varchar(30),
     @fromDate varchar(20),
@@ -180,8 +180,8 @@ AS
     WHERE (isnull(@mobile_slno, '') = '' OR w.mobile_slno = @mobile_slno)
       AND (isnull(@fset, '') IN ('', 'All') OR w.fcc_set = @fset)
       AND (isnull(@wty, '') = '' OR w.void_wty = @wty)
-      AND (isnull(@fromDate, '') = '' OR w.upd_dt >= convert(datetime, @fromDate, 101))
-      AND (isnull(@toDate, '') = '' OR w.upd_dt < dateadd(day, 1, convert(datetime, @toDate, 101)))
+      AND (isnull(@fromDate, '') = '' OR w.upd_dt >= convert(datetime, @fromDate, 103))
+      AND (isnull(@toDate, '') = '' OR w.upd_dt < dateadd(day, 1, convert(datetime, @toDate, 103)))
     ORDER BY w.mobile_slno
 GO
 
@@ -665,7 +665,7 @@ AS
 GO
 
 -- ---------------------------------------------------------------------------------------------
--- STS service extract: the orders workshops sent out from @from_dt to @to_dt (mm/dd/yyyy, as the
+-- STS service extract: the orders workshops sent out from @from_dt to @to_dt (dd/mm/yyyy, as the
 -- page gives them), with their service code, level and software versions
 CREATE PROCEDURE spr_ser_get_sts
     @from_dt varchar(20),
@@ -680,7 +680,7 @@ AS
          INNER JOIN tbl_ser_ord_estimate_hdr h ON (h.ord_no = o.ord_no)
          INNER JOIN tbl_mst_location wksp ON (wksp.loc_code = o.wksp_code)
     WHERE wksp.loc_type = 'W'
-      AND o.logistic_out_dt >= convert(datetime, @from_dt, 101)
-      AND o.logistic_out_dt < dateadd(day, 1, convert(datetime, @to_dt, 101))
+      AND o.logistic_out_dt >= convert(datetime, @from_dt, 103)
+      AND o.logistic_out_dt < dateadd(day, 1, convert(datetime, @to_dt, 103))
     ORDER BY o.ord_no
 GO

@@ -780,7 +780,7 @@ GO
 -- Sales-rep evaluation --------------------------------------------------------------------------------
 
 -- Fills Srep_Temp_finalReport for the viewer @viewerUserCode with the evaluation of the sales rep
--- @userCode from @startDate to @endDate (mm/dd/yyyy, whole days): per customer of the rep
+-- @userCode from @startDate to @endDate (dd/mm/yyyy, whole days): per customer of the rep
 -- (the customers of the regions whose salesrep_code is the rep) the visits made, visits per week against the one a week
 -- asked for, and the quantity and amount sold (clsShowroomReportHandler.listSalesRepEvaluation
 -- runs it with its arguments in this order)
@@ -792,8 +792,8 @@ CREATE PROCEDURE spr_srepEvaluateReport
 AS
     SET NOCOUNT ON
     DECLARE @from datetime, @to datetime, @weeks decimal(12,2)
-    SET @from = CONVERT(datetime, @startDate, 101)
-    SET @to = DATEADD(day, 1, CONVERT(datetime, @endDate, 101))
+    SET @from = CONVERT(datetime, @startDate, 103)
+    SET @to = DATEADD(day, 1, CONVERT(datetime, @endDate, 103))
     SET @weeks = DATEDIFF(day, @from, @to) / 7.0
     IF @weeks < 1 SET @weeks = 1
     DELETE FROM Srep_Temp_finalReport WHERE viewer_user_code = @viewerUserCode AND user_code = @userCode

@@ -208,10 +208,10 @@ Public Class ServiceReportsVoidWarrantyTests
     Public Sub ListsWarrantiesBySetVoidFlagAndDate()
         Harness.EnsureDatabase()
         Harness.Run(Sub()
-                        ProductsData.Exec("insert into tbl_gen_warranty (mobile_slno, fcc_set, void_wty, upd_dt) values ('RF-SN1', 'RFS', 'Y', @p0), ('RF-SN2', 'RFS', 'Y', @p1), ('RF-SN3', 'RFS', 'N', @p0)", #6/10/2026 4:00:00 PM#, #6/20/2026#)
+                        ProductsData.Exec("insert into tbl_gen_warranty (mobile_slno, fcc_set, void_wty, upd_dt) values ('RF-SN1', 'RFS', 'Y', @p0), ('RF-SN2', 'RFS', 'Y', @p1), ('RF-SN3', 'RFS', 'N', @p0)", #6/15/2026 4:00:00 PM#, #6/20/2026#)
                         Dim handler As New clsSerReportHandler
                         Assert.Equal({"RF-SN1", "RF-SN2"}, ServiceReportsData.Column(handler.serviceVoidWarranty("RFS", "Y", "", "", "").Tables(0), "mobile_slno"))
-                        Assert.Equal({"RF-SN1"}, ServiceReportsData.Column(handler.serviceVoidWarranty("RFS", "Y", "06/01/2026", "06/10/2026", "").Tables(0), "mobile_slno"))
+                        Assert.Equal({"RF-SN1"}, ServiceReportsData.Column(handler.serviceVoidWarranty("RFS", "Y", "01/06/2026", "15/06/2026", "").Tables(0), "mobile_slno"))
                         Assert.Equal({"RF-SN3"}, ServiceReportsData.Column(handler.serviceVoidWarranty("RFS", "", "", "", "RF-SN3").Tables(0), "mobile_slno"))
                     End Sub)
     End Sub
@@ -374,11 +374,11 @@ Public Class ServiceReportsConsumptionTests
                         ProductsData.NewStock("RL-P1", "RLM", "02", "3")
                         ProductsData.NewStock("RL-P2", "RLM", "02", "3")
                         ServiceReportsData.Order("RL1", "RL-SN1", "RLM", "RL1W", 4, "RLT1", #11/3/2026#, "RL1S")
-                        ServiceReportsData.Order("RL2", "RL-SN2", "RLM", "RL1W", 15, "RLT1", #11/4/2026#, "RL1S", "F")
+                        ServiceReportsData.Order("RL2", "RL-SN2", "RLM", "RL1W", 15, "RLT1", #11/14/2026 9:00:00 AM#, "RL1S", "F")
                         ServiceReportsData.Part("RL1", 1, "RL-P1", 2, 0)
                         ServiceReportsData.Part("RL1", 2, "RL-P2", 1, 0)
                         ServiceReportsData.Part("RL2", 1, "RL-P1", 1, 4, "F")
-                        ServiceReportsData.SetOrder("RL2", "logistic_out_dt", #11/5/2026 5:00:00 PM#)
+                        ServiceReportsData.SetOrder("RL2", "logistic_out_dt", #11/15/2026 5:00:00 PM#)
                         ProductsData.Exec("insert into tbl_ser_ord_estimate_hdr (ord_no, labour_charge, wksp_charge, total_spares_charge, maintenance_disc) values ('RL2', 2, 1, 4, 0)")
                         ProductsData.Exec("insert into tbl_gen_warranty (mobile_slno, fcc_set) values ('RL-SN2', 'Y')")
                         Dim handler As New clsSerReportHandler
@@ -391,11 +391,11 @@ Public Class ServiceReportsConsumptionTests
                         Assert.Equal({"RL-P1", "2", "3", "4"}, {CStr(statistics("part_code")), CStr(statistics("orders")), CStr(statistics("qty")), CDec(statistics("charge")).ToString("0")})
                         Assert.Equal(2, handler.GetSpareConsumedStatisticsRep2("RL1W", "", "2026-11-01", "2026-11-30").Tables(0).Rows.Count)
                         Assert.Equal({"RL-P2 item"}, ServiceReportsData.Column(handler.GetSpareConsumedStatisticsRep2("RL1W", "RL-P2", "2026-11-01", "2026-11-30").Tables(0), "stk_desc"))
-                        Dim byPart As DataRow = handler.GetSpareConsumedRep2("RL1S", "RL1W", "2026-11-01", "2026-11-30", "S").Tables(0).Select("part_code = 'RL-P1'")(0)
+                        Dim byPart As DataRow = handler.GetSpareConsumedRep2("RL1S", "RL1W", "14/11/2026", "14/11/2026", "S").Tables(0).Select("part_code = 'RL-P1'")(0)
                         Assert.Equal({"RL1W place", "RL1S place", "1", "2", "3"}, {CStr(byPart("Workshop")), CStr(byPart("Showroom")), CStr(byPart("Full_Charge")), CStr(byPart("Warranty")), CStr(byPart("Total"))})
-                        Dim line As DataRow = Assert.Single(handler.GetTechSpareConsumedRep("RL1W", #11/5/2026#, "F", "Y", "Y", "W").Tables(0).Rows)
+                        Dim line As DataRow = Assert.Single(handler.GetTechSpareConsumedRep("RL1W", #11/15/2026#, "F", "Y", "Y", "W").Tables(0).Rows)
                         Assert.Equal({"RL2", "RL1W place", "RLT1 name", "RL-P1", "7"}, {CStr(line("ord_no")), CStr(line("wksp_code")), CStr(line("user_name")), CStr(line("part_code")), CStr(line("net_estimate"))})
-                        Assert.Single(handler.GetTechSpareConsumedRep("All", #11/5/2026#, "", "", "", "").Tables(0).Select("ord_no = 'RL2'"))
+                        Assert.Single(handler.GetTechSpareConsumedRep("All", #11/15/2026#, "", "", "", "").Tables(0).Select("ord_no = 'RL2'"))
                     End Sub)
     End Sub
 
@@ -611,7 +611,7 @@ Public Class ServiceReportsRepairOrderTests
                         Assert.Equal(1, CInt(Assert.Single(handler.ListDetailsNokiaReport("RW1").Tables(0).Rows)("part_replaced")))
                         Dim repaired As DataRow = Assert.Single(handler.ListDetailsNew("RW1").Tables(0).Rows)
                         Assert.Equal({"No power", "Board", "RW-P1 item"}, {CStr(repaired("sympt_desc")), CStr(repaired("fault_Desc")), CStr(repaired("part_desc"))})
-                        Dim sts As DataRow = Assert.Single(handler.GetSTSData("06/15/2026", "06/15/2026").Tables(0).Rows)
+                        Dim sts As DataRow = Assert.Single(handler.GetSTSData("15/06/2026", "15/06/2026").Tables(0).Rows)
                         Assert.Equal({"RW1", "PRD-1", "L2"}, {CStr(sts("ord_no")), CStr(sts("product_code")), CStr(sts("ser_level"))})
                     End Sub)
     End Sub

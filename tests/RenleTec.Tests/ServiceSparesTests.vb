@@ -329,14 +329,15 @@ Public Class ServiceSparesOrderHistoryTests
                         Assert.Equal(0, handler.RecordCheck("SSH-NONE"))
                         Assert.Equal(1, handler.RecordCheck("SSH-SL1"))
 
-                        Dim today As String = Date.Today.ToString("yyyy.MM.dd")
+                        ServiceSparesRows.Scalar("update tbl_ser_order set trn_dt = @p0 where ord_no = 'SSH1'", #3/15/2026 10:00:00 AM#)
+                        Dim today As String = "15/03/2026"
                         Dim times = handler.serServiceHistory("'SSHW'", today, today).Tables(0).Select("", "status")
                         Assert.Equal(New Object() {"Showroom", "Technician", "Total"}, times.Select(Function(r) r("status_name")).ToArray())
                         Assert.Equal(New Integer() {30, 45, 75}, times.Select(Function(r) CInt(r("minutes"))).ToArray())
                         Assert.Equal(100, CInt(times(2)("status")))
                         Dim list = handler.serServiceHistoryList2008("'SSHW'", today, today).Tables(0)
                         Assert.Equal(4, list.Rows.Find("SSH1")("status"))
-                        Assert.Equal(0, handler.serServiceHistoryList("'SSHW'", "2001.01.01", "2001.01.02").Tables(0).Rows.Count)
+                        Assert.Equal(0, handler.serServiceHistoryList("'SSHW'", "13/03/2026", "14/03/2026").Tables(0).Rows.Count)
                     End Sub)
     End Sub
 

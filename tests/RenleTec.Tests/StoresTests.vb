@@ -520,11 +520,11 @@ Public Class StoresImportPurchaseTests
                         Dim bulk As New clsStoreBulk_Trn
                         Assert.Equal("OK", bulk.insertPolicy("U1", "POL14", 120, 80))
                         Assert.Equal("Policy POL14 already exists", bulk.insertPolicy("U1", "POL14", 1, 1))
-                        Assert.Equal("OK", bulk.insertPurchase("U1", "POL14", "14001", 500, "03/15/2026", "I14A,I14B", "10,20", "5.5,1", "55,20"))
+                        Assert.Equal("OK", bulk.insertPurchase("U1", "POL14", "14001", 500, "15/03/2026", "I14A,I14B", "10,20", "5.5,1", "55,20"))
                         Assert.Equal(#3/15/2026#, CDate(StoresData.Scalar("select aub_date from tbl_pur_invoice_hdr where aub_no = '14001'")))
                         Assert.Equal(20, CInt(StoresData.Scalar("select qty from tbl_pur_invoice_det where aub_no = '14001' and stk_code = 'I14B'")))
-                        Assert.Equal("Unknown stock codes: I14X", bulk.insertPurchase("U1", "POL14", "14002", 0, "03/15/2026", "I14A,I14X", "1,1", "1,1", "1,1"))
-                        Assert.Equal("Unknown policy POL99", bulk.insertPurchase("U1", "POL99", "14003", 0, "03/15/2026", "I14A", "1", "1", "1"))
+                        Assert.Equal("Unknown stock codes: I14X", bulk.insertPurchase("U1", "POL14", "14002", 0, "15/03/2026", "I14A,I14X", "1,1", "1,1", "1,1"))
+                        Assert.Equal("Unknown policy POL99", bulk.insertPurchase("U1", "POL99", "14003", 0, "15/03/2026", "I14A", "1", "1", "1"))
                     End Sub)
     End Sub
 
@@ -547,12 +547,13 @@ Public Class StoresShippingTests
                         Dim open = bulk.GetTransferWithoutBox("S15A").Tables(0)
                         Assert.Equal(2, open.Rows.Count)
                         Assert.StartsWith(t1 & " : ", open.Rows(0)("desc").ToString())
-                        Dim today As String = Date.Today.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
+                        Dim today As String = "15/03/2026"
                         Dim box As String = bulk.InsertBox(today, t1 & "," & t2, "fragile")
                         Assert.Equal(0, bulk.GetTransferWithoutBox("S15A").Tables(0).Rows.Count)
                         Assert.Equal(box, bulk.GetBoxWithoutPolicy("S15A").Tables(0).Rows(0)(0).ToString())
                         bulk.InsertAWB("AWB15", today, "Fast Cargo", box)
                         Assert.Equal(0, bulk.GetBoxWithoutPolicy("S15A").Tables(0).Rows.Count)
+                        Assert.Equal(#3/15/2026#, CDate(StoresData.Scalar("select min(d.trn_dt) from tbl_str_box_det d inner join tbl_str_AWB_hdr h on h.trn_dt = d.trn_dt where h.policyNo = 'AWB15'")))
                         Dim serials = bulk.GetAWB("S15A").Tables(0).Select("policyNo = 'AWB15'")
                         Assert.Equal(2, serials.Length)
                         Assert.Equal("Store S15B", serials(0)("loc_name"))
