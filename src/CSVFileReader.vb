@@ -25,13 +25,42 @@ Public Class CSVFileReader
         If oRead.Peek <> -1 Then
             LineIn = oRead.ReadLine()
             ReDim Fields(0)
-            ' A limit of -1 keeps every field, including empty ones: "a,,c" gives three fields and
+            ' Every field is kept, including empty ones: "a,,c" gives three fields and
             ' fieldCount 3.
-            Fields = Split(LineIn, SplitChar, -1, CompareMethod.Binary)
+            Fields = SplitFields(LineIn, SplitChar(0))
             fieldCount = UBound(Fields) + 1
+        Else
+            Fields = Nothing
+            fieldCount = 0
         End If
         Return Fields
 
+    End Function
+
+    Private Function SplitFields(ByVal line As String, ByVal sep As Char) As String()
+        Dim result As New System.Collections.Generic.List(Of String)
+        Dim current As New System.Text.StringBuilder()
+        Dim inQuotes As Boolean = False
+        Dim i As Integer = 0
+        While i < line.Length
+            Dim c As Char = line(i)
+            If c = """"c AndAlso (inQuotes OrElse current.Length = 0) Then
+                If inQuotes AndAlso i + 1 < line.Length AndAlso line(i + 1) = """"c Then
+                    current.Append(""""c)
+                    i += 1
+                Else
+                    inQuotes = Not inQuotes
+                End If
+            ElseIf c = sep AndAlso Not inQuotes Then
+                result.Add(current.ToString())
+                current.Length = 0
+            Else
+                current.Append(c)
+            End If
+            i += 1
+        End While
+        result.Add(current.ToString())
+        Return result.ToArray()
     End Function
 
     ''' <summary>

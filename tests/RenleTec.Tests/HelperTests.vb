@@ -37,12 +37,14 @@ Public Class CSVFileReaderTests
     Public Sub ReadsRecordsAfterTheHeaderKeepingEmptyFields()
         Harness.Run(Sub()
                         Dim file As String = Path.Combine(TestLog.NewFolder(), "import.csv")
-                        IO.File.WriteAllText(file, "stk_code,descr,qty" & vbCrLf & "A100,,5" & vbCrLf & "B200,Blue case," & vbCrLf)
+                        IO.File.WriteAllText(file, "stk_code,descr,qty" & vbCrLf & "A100,,5" & vbCrLf & "B200,Blue case," & vbCrLf & "C300,""Case, blue"",5"" screen" & vbCrLf)
                         Dim reader As New CSVFileReader
                         Dim stream As StreamReader = reader.init(file)
                         Assert.Equal(New String() {"A100", "", "5"}, reader.readLine())
                         Assert.Equal(New String() {"B200", "Blue case", ""}, reader.readLine())
+                        Assert.Equal(New String() {"C300", "Case, blue", "5"" screen"}, reader.readLine())
                         Assert.Equal(-1, stream.Peek())
+                        Assert.Null(reader.readLine())
                         Assert.True(reader.closeFile())
                     End Sub)
     End Sub
