@@ -13,10 +13,13 @@ Public Class FileSystemHandler
 
         If IsFileExists(pi_strPath) = True Then
             l_fsReadFile = New IO.FileStream(pi_strPath, IO.FileMode.Open, IO.FileAccess.Read)
-            l_trStreamReader = New IO.StreamReader(l_fsReadFile)
-            l_trStreamReader.BaseStream.Seek(0, IO.SeekOrigin.Begin)
-            l_strFileValue = l_trStreamReader.ReadToEnd()
-            l_fsReadFile.Close()
+            Try
+                l_trStreamReader = New IO.StreamReader(l_fsReadFile)
+                l_trStreamReader.BaseStream.Seek(0, IO.SeekOrigin.Begin)
+                l_strFileValue = l_trStreamReader.ReadToEnd()
+            Finally
+                l_fsReadFile.Close()
+            End Try
             l_trStreamReader = Nothing
             l_fsReadFile = Nothing
         End If
@@ -117,6 +120,12 @@ Public Class FileSystemHandler
             l_fsWriteFile = Nothing
         Catch ex As Exception
             l_bolResult = False
+            If l_fsWriteFile IsNot Nothing Then
+                Try
+                    l_fsWriteFile.Close()
+                Catch
+                End Try
+            End If
 
             Dim loException As New fccException
             Dim strExtraMessage As String = " :- create file."
@@ -150,6 +159,12 @@ Public Class FileSystemHandler
             l_fsWriteFile = Nothing
         Catch ex As Exception
             l_bolResult = False
+            If l_fsWriteFile IsNot Nothing Then
+                Try
+                    l_fsWriteFile.Close()
+                Catch
+                End Try
+            End If
 
             Dim loException As New fccException
             Dim strExtraMessage As String = " :- save file."
