@@ -69,9 +69,8 @@ Public Class ReadSpecs
                 ' eight items.
                 arList.Add("NewItem")
                 For i = 0 To Elements.Count - 1
-                    ' InnerXml keeps markup and escapes such as "&amp;", whereas the monitor
-                    ' values use InnerText.
-                    arList.Add(Elements(i).InnerXml)
+                    ' InnerText gives plain text, as the monitor values do.
+                    arList.Add(Elements(i).InnerText)
                 Next i
                 Index = Index + 1
 
