@@ -8,7 +8,7 @@ Public Class clsCSO
     Public custm_phone As String = ""
     Public mobile_slno As String = ""
     ''' <summary>
-    ''' No initializer, so ValidVID throws a NullReferenceException until this is set.
+    ''' No initializer, so ValidVID returns False until this is set.
     ''' </summary>
     Public mobile_vfy As String
     Public mobile_psn As String = ""
@@ -67,6 +67,7 @@ Public Class clsCSO
     ''' True only for exactly four characters, all digits.
     ''' </summary>
     Public Function ValidVID() As Boolean
+        If Me.mobile_vfy Is Nothing Then Return False
         If Not Me.mobile_vfy.Length = 4 Then Return False
         Dim i As Integer = 0
         For i = 0 To Me.mobile_vfy.Length - 1
