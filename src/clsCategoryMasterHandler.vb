@@ -40,11 +40,12 @@ Public Class clsCategoryMasterHandler
         Try
             Dim dsCats As DataSet
             Dim strQryList As String
-            strQryList = ("select cat_code,cat_desc from tbl_gen_category cat order by cat_desc")
+            strQryList = ("select cat_code,cat_desc from tbl_gen_category cat")
             'Search if any
             If Trim(strSrchQryClause) <> "" Then
                 strQryList = strQryList + " " + strSrchQryClause
             End If
+            strQryList = strQryList + " order by cat_desc"
 
             dsCats = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strQryList)
             Return dsCats
@@ -228,7 +229,10 @@ Public Class clsEsdToolsMasterHandler
         sQry = "SELECT esd_tool_no,tool_type,esd_tool_desc,model,info_product,remarks,total_qty,alloc_qty,created_by,created_dt,upd_by,upd_dt FROM tbl_mst_esd_tools WHERE esd_tool_no = '" & Replace(esd_tool_no, "'", "''") & "' and tool_type = '" & Replace(tool_type, "'", "''") & "'"
         sqlParam(0) = New SqlParameter("@strSQL", sQry)
         MDRReturn = SqlHelper.ExecuteReader(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "sp_ResSelect", sqlParam)
+        Dim blnFound As Boolean = False
+        Try
         Do While MDRReturn.Read
+            blnFound = True
             objClassData.esd_tool_no = MDRReturn("esd_tool_no")
             objClassData.tool_type = MDRReturn("tool_type")
             objClassData.esd_tool_desc = MDRReturn("esd_tool_desc")
@@ -268,8 +272,10 @@ Public Class clsEsdToolsMasterHandler
             objClassData.upd_dt = MDRReturn("upd_dt")
 
         Loop
-        MDRReturn.Close()
-        Return True
+        Finally
+            MDRReturn.Close()
+        End Try
+        Return blnFound
     End Function
     Public Function listData(ByVal strFilter As String) As DataSet
         SecurityInfo.setMethodName("listData")
