@@ -99,7 +99,7 @@ Public Class clsCctRefHandler
             Dim repair_module As String
             Dim ser_code As String
             Dim cct_desc As String
-            Dim created_dt As DateTime
+            Dim created_dt As Object
 
             Dim strTime As Date
             ' The logged timestamp is the server clock plus ten hours, not the row's created_dt.
@@ -175,8 +175,9 @@ Public Class clsCctRefHandler
             Dim ex As New fccException
             ex.GetErrorMessage(exp, "in writeErrorFile() of clsCctRefHandler")
             Throw exp
+        Finally
+            If Not fsin Is Nothing Then fsin.Close()
         End Try
-        fsin.Close()
     End Function
 #End Region
 
