@@ -394,7 +394,7 @@ Public NotInheritable Class clsCommonFunctions
         End If
 
         If IsDBNull(A) Or IsDBNull(B) Then
-            Return True
+            Return False
         End If
 
         Return B.Equals(A)
