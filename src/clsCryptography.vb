@@ -45,11 +45,12 @@ Public Class clsCryptography
             ' Encrypt and Decrypt must resolve the same container name. A different name gives a
             ' different key, and decryption then throws CryptographicException.
             lxCryptoService.KeyContainerName = ConfigurationSettings.AppSettings("CryptKey")
-            Dim rsaSP As New RSACryptoServiceProvider(lxCryptoService)
-            ' Decrypt this array of bytes.
-            Dim lyResultBytes As Byte() = rsaSP.Decrypt(lyInputBytes, False)
-            'Return the decrypted array of bytes as a string (UTF8 encoding).
-            Return Encoding.UTF8.GetString(lyResultBytes)
+            Using rsaSP As New RSACryptoServiceProvider(lxCryptoService)
+                ' Decrypt this array of bytes.
+                Dim lyResultBytes As Byte() = rsaSP.Decrypt(lyInputBytes, False)
+                'Return the decrypted array of bytes as a string (UTF8 encoding).
+                Return Encoding.UTF8.GetString(lyResultBytes)
+            End Using
 
         Catch lxExp As Exception
             Dim sSource As String
@@ -86,9 +87,10 @@ Public Class clsCryptography
             'Create cryptoservice and initialize it with key in container
             Dim lxCryptoService As New CspParameters
             lxCryptoService.KeyContainerName = ConfigurationSettings.AppSettings("CryptKey")
-            Dim rsaSP As New RSACryptoServiceProvider(lxCryptoService)
-            ' Encrypt this array of bytes.
-            lyResultBytes = rsaSP.Encrypt(Encoding.UTF8.GetBytes(sPlainString), False)
+            Using rsaSP As New RSACryptoServiceProvider(lxCryptoService)
+                ' Encrypt this array of bytes.
+                lyResultBytes = rsaSP.Encrypt(Encoding.UTF8.GetBytes(sPlainString), False)
+            End Using
             ' The Base64 form is what Decrypt(String) expects.
             If bBase64Encode Then
                 'Convert the resulting array of bytes into a Base64 string.
