@@ -343,7 +343,7 @@ Public Class clsCustomerMasterHandler
                "spr_Update_Insert_tbl_mst_customer_region", arParams)
             If (intRecAffected > 0) Then
                 objDClass.custm_code = CInt(arParams(2).Value)
-
+                If Not IsDBNull(arParams(7).Value) Then objDClass.lty_point_acrd = CInt(arParams(7).Value)
                 Return CInt(arParams(2).Value)
             Else
                 Return 0
@@ -412,6 +412,7 @@ Public Class clsCustomerMasterHandler
             arParams(0) = New System.Data.SqlClient.SqlParameter("@phone1", If(objClassData.phone1, String.Empty))
             Dim drObj As SqlClient.SqlDataReader
             drObj = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, strSQL, arParams)
+            Try
             If drObj.Read Then
                 ' Assign values to Data Members
                 objClassData.custm_code = drObj("custm_code")
@@ -444,7 +445,9 @@ Public Class clsCustomerMasterHandler
 
                 blnFound = True
             End If
+            Finally
             drObj.Close()
+            End Try
             Return blnFound
         Catch ex As Exception
             Dim objException As New fccException
@@ -485,6 +488,7 @@ Public Class clsCustomerMasterHandler
             arParams(0) = New System.Data.SqlClient.SqlParameter("@phone1", If(objClassData.phone1, String.Empty))
             Dim drObj As SqlClient.SqlDataReader
             drObj = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, strSQL, arParams)
+            Try
             If drObj.Read Then
                 ' Assign values to Data Members
                 objClassData.custm_code = drObj("custm_code")
@@ -531,7 +535,9 @@ Public Class clsCustomerMasterHandler
 
                 blnFound = True
             End If
+            Finally
             drObj.Close()
+            End Try
             Return blnFound
         Catch ex As Exception
             Dim objException As New fccException
