@@ -156,6 +156,7 @@ Public Class clsDriverMasterHandler
             [paramArray](0) = New SqlParameter("@strSQL", sSQL)
             dr = SqlHelper.ExecuteReader(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "sp_ResSelect", [paramArray])
 
+            Try
             While dr.Read()
                 objClassData.drv_code = CType(dr("drv_code"), String)
                 objClassData.drv_name = CType(dr("drv_name"), String)
@@ -172,8 +173,9 @@ Public Class clsDriverMasterHandler
                 objClassData.created_dt = CType(dr("created_dt"), DateTime)
                 result = True
             End While
-
-            dr.Close()
+            Finally
+                dr.Close()
+            End Try
             Return result
 
         Catch ex As Exception
