@@ -81,7 +81,7 @@ Public Class clsFunctionalityMasterHandler
         Dim intId As Integer = objClassData.fn_id
         Dim strSQL As String
         Dim arParams(0) As SqlParameter
-        Dim srdReader As SqlDataReader
+        Dim srdReader As SqlDataReader = Nothing
         Try
             strSQL = "SELECT fn_id,module_id,menu_id,fn_name,fn_path,order_id,upd_dt" & _
                      " FROM tbl_umt_functionality" & _
@@ -109,6 +109,10 @@ Public Class clsFunctionalityMasterHandler
             strProc = "LoadData"
             BizExp.GetErrorMessage(Ex, strProc)
             Throw Ex
+        Finally
+            If Not srdReader Is Nothing Then
+                srdReader.Close()
+            End If
         End Try
     End Function
 
