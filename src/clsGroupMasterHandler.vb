@@ -101,6 +101,7 @@ Public Class clsGroupMasterHandler
             parms(0) = New SqlParameter("@gp_code_def", If(gp_code_def, ""))
             parms(1) = New SqlParameter("@gp_code", If(gp_code, ""))
             rsrdr = SqlHelper.ExecuteReader(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL, parms)
+            Try
             While rsrdr.Read()
                 objClassData.gp_code_def = rsrdr("gp_code_def")
                 objClassData.gp_code = rsrdr("gp_code")
@@ -115,7 +116,9 @@ Public Class clsGroupMasterHandler
                 objClassData.active = rsrdr("active")
                 bReturn = True
             End While
-            rsrdr.Close()
+            Finally
+                rsrdr.Close()
+            End Try
             Return bReturn
         Catch exp As Exception
             Dim ClsErr As fccException = New fccException
