@@ -49,7 +49,7 @@ Public Class clsIntegration
             strsql += " AND	o.wksp_code 	 *= sa.wksp_code"
             ' Style 111 turns trn_dt into a yyyy/MM/dd string with the time cut off, so the text
             ' comparison in the same format covers whole days at both ends.
-            strsql += " AND	CONVERT(varchar(10),h.trn_dt,111) Between '" & from_date.ToString("yyyy/MM/dd") & "' AND '" & to_date.ToString("yyyy/MM/dd") & "' "
+            strsql += " AND	CONVERT(varchar(10),h.trn_dt,111) Between '" & from_date.ToString("yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & to_date.ToString("yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture) & "' "
             strsql += " AND	( (h.cash > 0) or (h.inv_no in (SELECT di.inv_no FROM tbl_ser_invoice_det di WHERE h.inv_no=di.inv_no))) "
 
             ' In VB, Nothing equals String.Empty, so a missing code also skips this filter.
@@ -121,7 +121,7 @@ Public Class clsIntegration
             strsql += "	o.wksp_code = sa.wksp_code"
             ' Used only by the qty or labour filter below.
             strsql += " left join tbl_ser_ord_estimate_hdr eh on  eh.ord_no=o.ord_no "
-            strsql += " where	CONVERT(varchar(10),h.trn_dt,111) Between '" & from_date.ToString("yyyy/MM/dd") & "' AND '" & to_date.ToString("yyyy/MM/dd") & "' "
+            strsql += " where	CONVERT(varchar(10),h.trn_dt,111) Between '" & from_date.ToString("yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & to_date.ToString("yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture) & "' "
             strsql += " AND	( (h.cash > 0) or (h.inv_no in (SELECT di.inv_no FROM tbl_ser_invoice_det di WHERE h.inv_no=di.inv_no))) "
 
             If Not wksp_code = String.Empty Then
@@ -157,11 +157,11 @@ Public Class clsIntegration
             'new add 31 mar 2011
             strsql += "(select sahli_store_code from tbl_sahli_store where loc_code = h.loc_code) L_loc_code,"
 
-            ' decimal(8) has scale 0, so the rate is rounded to a whole number first. A rate of
-            ' 7.6 becomes 8, and 800 becomes 100. A rate that rounds to 0 makes the query fail.
-            strsql += " h.inv_no,h.ord_no,h.trn_dt,h.maintenance_disc/convert(decimal(8),hes.dolarValue) maintenance_disc,h.shw_disc/convert(decimal(8),hes.dolarValue) shw_disc,h.wksp_charge/convert(decimal(8),hes.dolarValue) wksp_charge,"
-            strsql += " h.labour_charge/convert(decimal(8),hes.dolarValue) labour_charge,h.loaner_phone_cost/convert(decimal(8),hes.dolarValue) loaner_phone_cost,h.spare_charge_total/convert(decimal(8),hes.dolarValue) spare_charge_total,h.cash/convert(decimal(8),hes.dolarValue) cash,"
-            strsql += " d.stk_code,d.qty,d.price/convert(decimal(8),hes.dolarValue) price,d.chargeable ,isnull((select brand_code from tbl_mst_model where model_code =h.model_code),'00') brand_code,isnull((select cat_code from tbl_mst_stock where stk_code=o.stk_code),'00') cat_code "
+            ' The rate is converted to float, so its fractional part is kept. A rate of 0 makes
+            ' the query fail.
+            strsql += " h.inv_no,h.ord_no,h.trn_dt,h.maintenance_disc/convert(float,hes.dolarValue) maintenance_disc,h.shw_disc/convert(float,hes.dolarValue) shw_disc,h.wksp_charge/convert(float,hes.dolarValue) wksp_charge,"
+            strsql += " h.labour_charge/convert(float,hes.dolarValue) labour_charge,h.loaner_phone_cost/convert(float,hes.dolarValue) loaner_phone_cost,h.spare_charge_total/convert(float,hes.dolarValue) spare_charge_total,h.cash/convert(float,hes.dolarValue) cash,"
+            strsql += " d.stk_code,d.qty,d.price/convert(float,hes.dolarValue) price,d.chargeable ,isnull((select brand_code from tbl_mst_model where model_code =h.model_code),'00') brand_code,isnull((select cat_code from tbl_mst_stock where stk_code=o.stk_code),'00') cat_code "
 
             strsql += " FROM"
             strsql += " tbl_sahli_store ss"
@@ -190,7 +190,7 @@ Public Class clsIntegration
             ' Repeating the day match here makes the rate join act as an inner join, so invoices
             ' on a day with no rate row are left out.
             strsql += " and CONVERT(varchar(10), h.trn_dt, 120) =CONVERT(varchar(10), hes.created_dt, 120) "
-            strsql += " AND	CONVERT(varchar(10),h.trn_dt,111) Between '" & from_date.ToString("yyyy/MM/dd") & "' AND '" & to_date.ToString("yyyy/MM/dd") & "' "
+            strsql += " AND	CONVERT(varchar(10),h.trn_dt,111) Between '" & from_date.ToString("yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & to_date.ToString("yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture) & "' "
             strsql += " AND	( (h.cash > 0) or (h.inv_no in (SELECT di.inv_no FROM tbl_ser_invoice_det di WHERE h.inv_no=di.inv_no))) "
 
             If Not wksp_code = String.Empty Then
