@@ -81,6 +81,7 @@ Public Class clsLoyaltyMasterDefHandler
             rsrdr = SqlHelper.ExecuteReader(ConfigurationSettings.AppSettings.Get( _
                                             HttpContext.Current.Session("DBConnection").ToString), _
                                             CommandType.Text, strSQL, parms)
+            Try
             While rsrdr.Read()
                 objClassData.cat_code = rsrdr("cat_code")
                 objClassData.lty_per = rsrdr("lty_per")
@@ -91,7 +92,9 @@ Public Class clsLoyaltyMasterDefHandler
                 objClassData.active = rsrdr("active")
                 bReturn = True
             End While
-            rsrdr.Close()
+            Finally
+                rsrdr.Close()
+            End Try
             Return bReturn
         Catch exp As Exception
             Dim ClsErr As New fccException
