@@ -9,6 +9,7 @@ Public Class clsMenuMasterHandler
         Dim strSQL As String
         Dim arParams(0) As SqlParameter
         Dim srdReader As SqlDataReader
+        Dim blnFound As Boolean = False
         strSQL = "SELECT module_id,menu_id,menu_name,order_id" & _
                  " FROM tbl_umt_menu" & _
                  " WHERE menu_id = " & intId
@@ -17,16 +18,20 @@ Public Class clsMenuMasterHandler
 
         srdReader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "sp_ResSelect", arParams)
 
-        While srdReader.Read()
-            objClassData.module_id = CType(srdReader("module_id"), Integer)
-            objClassData.menu_id = CType(srdReader("menu_id"), Integer)
-            objClassData.menu_name = CType(srdReader("menu_name"), String)
-            objClassData.order_id = CType(srdReader("order_id"), Integer)
+        Try
+            While srdReader.Read()
+                blnFound = True
+                objClassData.module_id = CType(srdReader("module_id"), Integer)
+                objClassData.menu_id = CType(srdReader("menu_id"), Integer)
+                objClassData.menu_name = CType(srdReader("menu_name"), String)
+                objClassData.order_id = CType(srdReader("order_id"), Integer)
 
-        End While
-        srdReader.Close()
+            End While
+        Finally
+            srdReader.Close()
+        End Try
 
-        Return True
+        Return blnFound
 
     End Function
 
