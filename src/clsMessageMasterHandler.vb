@@ -120,6 +120,7 @@ Public Class clsMessageMasterHandler
              CommandType.StoredProcedure, _
                                                      "sp_ResSelect", myParams)
 
+            Try
             While objDataReader.Read
                 objClassData.msg_id = objDataReader("msg_id")
                 objClassData.msg = objDataReader("msg")
@@ -134,7 +135,9 @@ Public Class clsMessageMasterHandler
 
                 bolflag = True
             End While
-            objDataReader.Close()
+            Finally
+                objDataReader.Close()
+            End Try
 
             Return bolflag
 
