@@ -163,10 +163,11 @@ Public Class clsModelMasterHandler
             End If
 
             dtrDataReader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings.Get(Web.HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, objStrBuild.ToString(), lstParams.ToArray())
+            Try
             While dtrDataReader.Read()
                 objClassData.model_code = CType(dtrDataReader("model_code"), String)
                 objClassData.model_desc = CType(dtrDataReader("model_desc"), String)
-                objClassData.model_cross_sel = CType(dtrDataReader("model_cross_sel"), String)
+                objClassData.model_cross_sel = dtrDataReader("model_cross_sel").ToString()
                 objClassData.prmt_code = CType(-1, String)
                 If Not IsDBNull(dtrDataReader("prmt_code")) Then
                     objClassData.prmt_code = CType(dtrDataReader("prmt_code"), String)
@@ -197,7 +198,9 @@ Public Class clsModelMasterHandler
                 objClassData.active = CType(dtrDataReader("active"), String)
                 blnFound = True
             End While
+            Finally
             dtrDataReader.Close()
+            End Try
 
             Return blnFound
         Catch ex As Exception
