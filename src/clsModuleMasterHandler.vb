@@ -17,11 +17,14 @@ Public Class clsModuleMasterHandler
 
         srdReader = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "sp_ResSelect", arParams)
 
-        While srdReader.Read()
-            objClassData.module_id = CType(srdReader("module_id"), Integer)
-            objClassData.module_name = CType(srdReader("module_name"), String)
-        End While
-        srdReader.Close()
+        Try
+            While srdReader.Read()
+                objClassData.module_id = CType(srdReader("module_id"), Integer)
+                objClassData.module_name = CType(srdReader("module_name"), String)
+            End While
+        Finally
+            srdReader.Close()
+        End Try
 
         Return True
 
