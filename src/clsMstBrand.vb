@@ -20,7 +20,7 @@ Public Class clsMstBrand
             Dim i As Integer = 0
             For i = 0 To ds.Tables(0).Rows.Count - 1
 
-                If brands.IndexOf(ds.Tables(0).Rows(i)("brand_code")) = -1 Then
+                If Not containsCode(brands, ds.Tables(0).Rows(i)("brand_code").ToString()) Then
                     ds.Tables(0).Rows(i).Delete()
                 End If
             Next
@@ -30,6 +30,19 @@ Public Class clsMstBrand
             ClsErr.GetErrorMessage(exp, " :- Listing Brands ")
             Throw exp
         End Try
+    End Function
+
+    Private Function containsCode(ByVal list As String, ByVal code As String) As Boolean
+        If code.Length = 0 Then Return True
+        Dim pos As Integer = list.IndexOf(code)
+        While pos <> -1
+            Dim afterIdx As Integer = pos + code.Length
+            Dim okBefore As Boolean = (pos = 0) OrElse Not Char.IsLetterOrDigit(list(pos - 1))
+            Dim okAfter As Boolean = (afterIdx >= list.Length) OrElse Not Char.IsLetterOrDigit(list(afterIdx))
+            If okBefore AndAlso okAfter Then Return True
+            pos = list.IndexOf(code, pos + 1)
+        End While
+        Return False
     End Function
 
     Public Function listBrand() As DataSet
