@@ -125,7 +125,7 @@ Public Class clsPromotionMasterHandler
     End Function
 
     Public Function LoadData(ByRef objClassData As clsPromotionMaster) As Boolean
-        Dim rsData As SqlDataReader
+        Dim rsData As SqlDataReader = Nothing
         Dim sQuery As New StringBuilder
         Dim strCode As String = objClassData.prmt_code
         Dim bResult As Boolean = False
@@ -181,6 +181,8 @@ Public Class clsPromotionMasterHandler
             strMsg = " loadData in clsPromotionMaster in masterbusinessrules.vb"
             Call fccxp.GetErrorMessage(ex, strMsg)
             Throw ex
+        Finally
+            If rsData IsNot Nothing AndAlso Not rsData.IsClosed Then rsData.Close()
         End Try
     End Function
 
