@@ -21,9 +21,9 @@ Public Class clsPurchaseOrderHandler
             Dim params(9) As SqlParameter
             params(0) = New SqlParameter("@strPONum", strPONum)
             ' CDate parses the text with the current culture, and unparseable text throws an
-            ' InvalidCastException. The "/" in the format is replaced by the culture's date
-            ' separator.
-            params(1) = New SqlParameter("@strPODate", CDate(strPODate).ToString("MM/dd/yyyy"))
+            ' InvalidCastException. The date is formatted with the invariant culture, so the
+            ' separator is always "/".
+            params(1) = New SqlParameter("@strPODate", CDate(strPODate).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture))
             params(2) = New SqlParameter("@strStockCodes", strStockCodes)
             params(3) = New SqlParameter("@strModelCodes", strModelCodes)
             params(4) = New SqlParameter("@strPOData", strPOData)
