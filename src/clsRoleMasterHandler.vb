@@ -346,7 +346,7 @@ Public Class clsRoleMasterHandler
         ' place only when a row is found.
         Dim varid As Integer = objClassData.role_id()
         Dim arParamList(0) As SqlParameter
-        Dim drResult As SqlDataReader
+        Dim drResult As SqlDataReader = Nothing
         Dim strSQL As String
 
         Try
@@ -374,6 +374,8 @@ Public Class clsRoleMasterHandler
             strMessage = "LoadData"
             objep.GetErrorMessage(ex, strMessage)
             Throw ex
+        Finally
+            If drResult IsNot Nothing Then drResult.Close()
         End Try
 
     End Function
