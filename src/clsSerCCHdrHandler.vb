@@ -73,6 +73,7 @@ Public Class clsSerCCHdrHandler
 
             Dim dr As SqlDataReader
             dr = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "sp_ResSelect", params)
+            Try
             If dr.Read() Then
                 objClassData.ord_no = dr.Item("ord_no")
                 objClassData.trn_dt = dr.Item("trn_dt")
@@ -84,7 +85,9 @@ Public Class clsSerCCHdrHandler
                 objClassData.loc_code = dr.Item("loc_code")
                 objClassData.user_code = dr.Item("user_code")
             End If
-            dr.Close()
+            Finally
+                dr.Close()
+            End Try
             Return True
         Catch ex As Exception
             Dim theError As New fccException
