@@ -18,6 +18,7 @@ Partial Public Class clsSerOrderHandler
 
         arParams(0) = New SqlParameter("@strSQL", strSQL)
         sqlRead = SqlHelper.ExecuteReader(AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "sp_ResSelect", arParams)
+        Try
         While sqlRead.Read
             objClassData.ord_no = sqlRead("ord_no")
             objClassData.trn_dt = sqlRead("trn_dt")
@@ -93,7 +94,9 @@ Partial Public Class clsSerOrderHandler
             End If
 
         End While
-        sqlRead.Close()
+        Finally
+            sqlRead.Close()
+        End Try
         Return True
 
     End Function
@@ -108,7 +111,7 @@ Partial Public Class clsSerOrderHandler
         strSQL = strSQL & " tbl_ser_order ON tbl_mst_model.model_code = tbl_ser_order.model_code"
         strSQL = strSQL & " where  ord_no='" & serOrd & "'"
         brandcode = SqlHelper.ExecuteScalar(AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQL)
-        Return brandcode.ToString()
+        Return If(brandcode Is Nothing, String.Empty, brandcode)
     End Function
 
     Public Function listData() As DataSet
