@@ -180,14 +180,18 @@ uptoerror:
             ' whatever the time.
             str = str + "  AND CONVERT(VARCHAR(10),created_dt,120)>='" + DateTime.Today.Subtract(New TimeSpan(30, 0, 0, 0, 0)).ToString("yyyy-MM-dd") + "'"
             dronasrl = SqlHelper.ExecuteReader(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session.Item("DBConnection").ToString), CommandType.Text, str, New SqlParameter("@mobile_slno", sno.Trim))
-            ' HasRows must be read before Close. Any error, including a null sno, returns False,
-            ' the same answer as no recent order.
+            ' HasRows must be read before Close. Any error, including a null sno, is logged
+            ' and rethrown.
             Dim hasRows As Boolean = dronasrl.HasRows
             dronasrl.Close()
             Return hasRows
 
         Catch ex As Exception
-            Return False
+            Dim objfccException As fccException = New fccException
+            objfccException.ErrorNumber = ""
+            Dim functionName As String = "chekc_mobl_slno in clsSerOrderHandler"
+            objfccException.GetErrorMessage(ex, functionName)
+            Throw ex
         End Try
 
     End Function
