@@ -227,7 +227,7 @@ Public Class clsSerSparesReqIsuHandler
         ' Rows are kept only if their req_dt equals the latest req_dt recorded for @ord_no, and
         ' only if their order has no row in the general spare request table. The estimate join is
         ' a left join, so lines without an estimate line still appear, with null estimate columns.
-        strSQL += " WHERE ISU.ord_no not in (select [asked_ord_no] from [tbl_ser_general_spare_request]) and ISU.req_dt=(SELECT CONVERT(datetime,MAX(req_Dt))FROM tbl_ser_spares_req_isu WHERE ord_no=@ord_no) "
+        strSQL += " WHERE ISU.ord_no=@ord_no and ISU.ord_no not in (select [asked_ord_no] from [tbl_ser_general_spare_request] where [asked_ord_no] is not null) and ISU.req_dt=(SELECT CONVERT(datetime,MAX(req_Dt))FROM tbl_ser_spares_req_isu WHERE ord_no=@ord_no) "
         dsSOD = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, strSQL, New SqlParameter("@ord_no", sOrdNo))
         Return dsSOD
     End Function
@@ -412,7 +412,7 @@ Public Class clsSerSparesReqIsuHandler
         Dim intline_no As Integer
         Dim strreq_no As String
         Dim strord_no As String
-        Dim drSOD As SqlDataReader
+        Dim drSOD As SqlDataReader = Nothing
         Dim strWhere As String
         intline_no = objClassData.line_no
         strreq_no = objClassData.req_no
@@ -444,6 +444,7 @@ Public Class clsSerSparesReqIsuHandler
             Return True
 
         Catch ErrorObj As Exception
+            If Not drSOD Is Nothing AndAlso Not drSOD.IsClosed Then drSOD.Close()
             Dim FCCError As New fccException
             Dim Src As String
             Src = "InsertData"
