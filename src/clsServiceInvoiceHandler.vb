@@ -294,6 +294,7 @@ Public Class clsServiceInvoiceHandler
 
             objSRHdr = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sbSQLString.ToString, arParams)
             ' Only the first row is read, since inv_no is expected to identify one invoice.
+            Try
             If objSRHdr.Read() Then
                 'Fill the header retaled fields
                 With oClsData
@@ -335,7 +336,9 @@ Public Class clsServiceInvoiceHandler
 
                 bResult = True
             End If
+            Finally
             objSRHdr.Close()
+            End Try
             Return bResult
         Catch ex As Exception
             Throw ex
