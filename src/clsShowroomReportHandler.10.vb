@@ -552,7 +552,7 @@ Partial Public Class clsShowroomReportHandler
             Dim sqlParams(2) As SqlParameter
             sqlParams(0) = New SqlParameter("@fromDate", clsCommonFunctions.InvertDateMonth(dateFrom))
             sqlParams(1) = New SqlParameter("@toDate", clsCommonFunctions.InvertDateMonth(dateTo))
-            sqlParams(2) = New SqlParameter("@user_code", branches)
+            sqlParams(2) = New SqlParameter("@branches", branches)
 
             Dim dsResult As DataSet
             dsResult = SqlHelper.ExecuteDataset(System.Configuration.ConfigurationSettings.AppSettings.Get(System.Web.HttpContext.Current.Session("DBConnection").ToString),

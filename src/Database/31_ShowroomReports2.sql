@@ -1309,7 +1309,6 @@ GO
 CREATE PROCEDURE spr_shw_Visits_Durs
     @fromDate varchar(20),
     @toDate varchar(20),
-    @user_code varchar(4000) = NULL,
     @branches varchar(4000) = NULL
 AS
     SET NOCOUNT ON
@@ -1320,7 +1319,6 @@ AS
          LEFT OUTER JOIN tbl_mst_location l ON (l.loc_code = u.loc_code)
          LEFT OUTER JOIN tbl_mst_province p ON (p.province_code = l.province_code)
     WHERE v.visit_dt >= CONVERT(datetime, @fromDate) AND v.visit_dt < DATEADD(day, 1, CONVERT(datetime, @toDate))
-      AND dbo.fn_shw_in_list(v.user_code, @user_code) = 1
       AND dbo.fn_shw_in_list(p.branch_code, @branches) = 1
     GROUP BY v.user_code, u.user_name
     ORDER BY v.user_code

@@ -440,7 +440,7 @@ Public Class ShowroomReportsTwoVisitTests
                         Dim report As New clsShowroomReportHandler("")
                         Dim byBranch As DataRow = report.visitsDurs2008("1/4/2033", "30/4/2033", "'S2BR1'").Tables(0).Rows(0)
                         Assert.Equal(New Object() {"S2SM1", 2, 1}, New Object() {byBranch("user_code"), CInt(byBranch("visits")), CInt(byBranch("customers"))})
-                        Assert.Equal(1, report.visitsDurs("1/4/2033", "30/4/2033", "S2SM1").Tables(0).Rows.Count)
+                        Assert.Equal(1, report.visitsDurs("1/4/2033", "30/4/2033", "'S2BR1'").Tables(0).Rows.Count)
                         Dim stats As DataRow = report.visitsSalesStatistics("1/4/2033", "30/4/2033", "'S2R2'").Tables(0).Rows(0)
                         Assert.Equal(New Object() {1, 80D}, New Object() {CInt(stats("invoices")), CDec(stats("amount"))})
                         Assert.Equal(2, CInt(report.visitsSalesWatch("1/4/2033", "30/4/2033", "'S2R2'").Tables(0).Rows(0)("visits")))
