@@ -393,7 +393,7 @@ Partial Public Class clsShowroomReportHandler
 
             strSQL &= "from (	SELECT 	hdr.loc_code,	 model.model_code,   "
             strSQL &= "stock.stk_code	stk_code,  "
-            strSQL &= "det.qty,(det.final_price-det.offer_save) ,"
+            strSQL &= "det.qty,isnull((det.final_price) - (case hdr.offer_no when 0 then 0 when -1 then 0 else det.offer_save end),0) ,"
             strSQL &= "stock.stk_desc  stk_desc,model.brand_code   	"
 
             strSQL &= "FROM	tbl_sal_invoice_hdr hdr,    	"
@@ -418,7 +418,7 @@ Partial Public Class clsShowroomReportHandler
             strSQL &= "SELECT 	hdr.loc_code,  stock.model_code,  "
             strSQL &= "stock.stk_code  stk_code,  "
             strSQL &= "invDet.qty * -1,  "
-            strSQL &= "(invDet.final_price-invDet.offer_save) * -1 final_price ,  "
+            strSQL &= "isnull((invDet.final_price) - (case invHdr.offer_no when 0 then 0 when -1 then 0 else invDet.offer_save end),0) * -1 final_price ,  "
             strSQL &= "stock.stk_desc  stk_desc ,model.brand_code  	"
             strSQL &= "FROM	tbl_sal_invoice_hdr invHdr,      	"
             strSQL &= "tbl_sal_invoice_det invDet,      	"
