@@ -39,6 +39,10 @@ Partial Public Class clsShowroomReportHandler
         End Try
 
     End Function
+    Private Function isCategoryAllowed(ByVal constraintCategories As String, ByVal cat_code As String) As Boolean
+        Dim l_items As String() = constraintCategories.Split(New Char() {"'"c, ","c, " "c}, StringSplitOptions.RemoveEmptyEntries)
+        Return Array.IndexOf(l_items, cat_code) <> -1
+    End Function
     Function acerSalesDetails(ByVal userCode As String, ByVal userRole As String, ByVal dateFrom As String, ByVal dateTo As String, ByVal cat_code As String, ByVal brand_code As String, ByVal userType As String)
         Dim objAuth As New AuthorizationManager
         Try
@@ -49,10 +53,10 @@ Partial Public Class clsShowroomReportHandler
             ' this escaped text, not the raw list.
             l_constraintCategories = "'" & l_CategoryMasterHandler.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
-            ' Access depends on a plain text search for cat_code anywhere in the whole quoted list
-            ' string, not on comparing list items one by one. Any change to the text format
+            ' Access depends on cat_code equalling one whole item of the quoted list string, split
+            ' on quotes, commas and spaces. Any change to the text format
             ' returned by getCategoryConstraintsCond changes which codes get through.
-            If (l_constraintCategories.IndexOf(cat_code) <> -1) Then
+            If isCategoryAllowed(l_constraintCategories, cat_code) Then
                 Dim p(3) As SqlParameter
                 p(0) = New SqlParameter("@fromDate", clsCommonFunctions.InvertDateMonth(dateFrom))
                 p(1) = New SqlParameter("@toDate", clsCommonFunctions.InvertDateMonth(dateTo))
@@ -64,7 +68,7 @@ Partial Public Class clsShowroomReportHandler
             Else
                 ' A category not found in the list ends the call with an exception instead of an
                 ' empty DataSet, so pages that show this report have to catch it.
-                Dim l_Exception As Exception
+                Dim l_Exception As New UnauthorizedAccessException("Access to the requested category is not allowed.")
                 Throw l_Exception
             End If
         Catch ex As Exception
@@ -88,7 +92,7 @@ Partial Public Class clsShowroomReportHandler
 
             ' Same category check as acerSalesDetails. Keep this method, the region variants and
             ' acerSalesDetails in step.
-            If (l_constraintCategories.IndexOf(cat_code) <> -1) Then
+            If isCategoryAllowed(l_constraintCategories, cat_code) Then
 
                 Dim p(3) As SqlParameter
                 p(0) = New SqlParameter("@fromDate", clsCommonFunctions.InvertDateMonth(dateFrom))
@@ -99,7 +103,7 @@ Partial Public Class clsShowroomReportHandler
                 Return ds
 
             Else
-                Dim l_Exception As Exception
+                Dim l_Exception As New UnauthorizedAccessException("Access to the requested category is not allowed.")
                 Throw l_Exception
             End If
         Catch ex As Exception
@@ -117,7 +121,7 @@ Partial Public Class clsShowroomReportHandler
             l_constraintCategories = "'" & l_CategoryMasterHandler.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
             ' Same category check as acerSalesDetails, made before any database call.
-            If (l_constraintCategories.IndexOf(cat_code) <> -1) Then
+            If isCategoryAllowed(l_constraintCategories, cat_code) Then
                 Dim p(4) As SqlParameter
                 p(0) = New SqlParameter("@fromDate", clsCommonFunctions.InvertDateMonth(dateFrom))
                 p(1) = New SqlParameter("@toDate", clsCommonFunctions.InvertDateMonth(dateTo))
@@ -128,7 +132,7 @@ Partial Public Class clsShowroomReportHandler
                 Return ds
 
             Else
-                Dim l_Exception As Exception
+                Dim l_Exception As New UnauthorizedAccessException("Access to the requested category is not allowed.")
                 Throw l_Exception
             End If
 
@@ -150,7 +154,7 @@ Partial Public Class clsShowroomReportHandler
             Dim l_constraintCategories As String
             l_constraintCategories = "'" & l_CategoryMasterHandler.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
-            If (l_constraintCategories.IndexOf(cat_code) <> -1) Then
+            If isCategoryAllowed(l_constraintCategories, cat_code) Then
                 Dim p(4) As SqlParameter
                 p(0) = New SqlParameter("@fromDate", clsCommonFunctions.InvertDateMonth(dateFrom))
                 p(1) = New SqlParameter("@toDate", clsCommonFunctions.InvertDateMonth(dateTo))
@@ -161,7 +165,7 @@ Partial Public Class clsShowroomReportHandler
                 Return ds
 
             Else
-                Dim l_Exception As Exception
+                Dim l_Exception As New UnauthorizedAccessException("Access to the requested category is not allowed.")
                 Throw l_Exception
             End If
 
