@@ -186,20 +186,18 @@ Partial Public Class clsShowroomReportHandler
     ''' </summary>
     Public Function acerStockOnHandDetails(ByVal userCode As String, ByVal userRole As String, ByVal discard As String, ByVal cat_code As String, ByVal user_locs As String, ByVal brand_code As String, ByVal userType As String)
         Dim authMgr As New AuthorizationManager
-        Dim notAllowed As Exception
+        Dim notAllowed As Exception = New UnauthorizedAccessException("The category is not allowed for this user type.")
         Try
 
             Dim catMaster As New clsCategoryMasterHandler
             ' The category list from getCategoryConstraintsCond has each single quote doubled and
-            ' is then wrapped in one pair of quotes. For example, X1','X2 becomes 'X1'',''X2'. The
-            ' search below runs on this transformed text, not on the raw list.
+            ' is then wrapped in one pair of quotes. For example, 'X1','X2' becomes '''X1'',''X2'''.
             Dim allowedCat As String = "'" & catMaster.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
-            ' The check is a substring search over the whole quoted string, so any cat_code that
-            ' appears anywhere in it passes. With the example above, X1 is found at position 1. An
-            ' empty cat_code is found at position 0 and passes. A Nothing cat_code makes IndexOf
-            ' throw before any query runs.
-            If (allowedCat.IndexOf(cat_code) <> -1) Then
+            ' The check splits the quoted string at its quotes and commas, so only a cat_code equal
+            ' to one whole entry passes. With the example above, X1 and X2 pass, while an empty,
+            ' partial or Nothing code is refused before any query runs.
+            If (isCategoryAllowed(allowedCat, cat_code)) Then
                 Dim sqlParam(3) As SqlClient.SqlParameter
                 ' A Nothing argument leaves the parameter value null, and SqlClient does not send
                 ' such a parameter. The procedure then uses its declared default, or fails if it
@@ -228,13 +226,13 @@ Partial Public Class clsShowroomReportHandler
     ''' </summary>
     Public Function acerStockOnHandDetailsReady(ByVal userCode As String, ByVal userRole As String, ByVal discard As String, ByVal cat_code As String, ByVal user_locs As String, ByVal brand_code As String, ByVal userType As String)
         Dim authMgr As New AuthorizationManager
-        Dim notAllowed As Exception
+        Dim notAllowed As Exception = New UnauthorizedAccessException("The category is not allowed for this user type.")
         Try
 
             Dim catMaster As New clsCategoryMasterHandler
             Dim allowedCat As String = "'" & catMaster.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
-            If (allowedCat.IndexOf(cat_code) <> -1) Then
+            If (isCategoryAllowed(allowedCat, cat_code)) Then
                 Dim sqlParam(3) As SqlClient.SqlParameter
                 sqlParam(0) = New SqlClient.SqlParameter("@discard", discard)
                 sqlParam(1) = New SqlClient.SqlParameter("@cat_code", cat_code)
@@ -257,13 +255,13 @@ Partial Public Class clsShowroomReportHandler
     ''' </summary>
     Public Function acerStockOnHandDetails2008(ByVal userCode As String, ByVal userRole As String, ByVal discard As String, ByVal cat_code As String, ByVal user_locs As String, ByVal brand_code As String, ByVal userType As String)
         Dim authMgr As New AuthorizationManager
-        Dim notAllowed As Exception
+        Dim notAllowed As Exception = New UnauthorizedAccessException("The category is not allowed for this user type.")
         Try
 
             Dim catMaster As New clsCategoryMasterHandler
             Dim allowedCat As String = "'" & catMaster.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
-            If (allowedCat.IndexOf(cat_code) <> -1) Then
+            If (isCategoryAllowed(allowedCat, cat_code)) Then
                 Dim sqlParam(3) As SqlClient.SqlParameter
                 sqlParam(0) = New SqlClient.SqlParameter("@discard", discard)
                 sqlParam(1) = New SqlClient.SqlParameter("@cat_code", cat_code)
@@ -292,12 +290,12 @@ Partial Public Class clsShowroomReportHandler
     Public Function PivotReportDetails(ByVal userCode As String, ByVal userRole As String, ByVal discard As String, ByVal cat_code As String, ByVal user_locs As String, ByVal brand_code As String, ByVal userType As String)
 
         Dim authMgr As New AuthorizationManager
-        Dim notAllowed As Exception
+        Dim notAllowed As Exception = New UnauthorizedAccessException("The category is not allowed for this user type.")
         Try
             Dim catMaster As New clsCategoryMasterHandler
             Dim allowedCat As String = "'" & catMaster.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
-            If (allowedCat.IndexOf(cat_code) <> -1) Then
+            If (isCategoryAllowed(allowedCat, cat_code)) Then
                 Dim sqlParam(3) As SqlClient.SqlParameter
                 sqlParam(0) = New SqlClient.SqlParameter("@discard", discard)
                 sqlParam(1) = New SqlClient.SqlParameter("@cat_code", cat_code)
@@ -323,12 +321,12 @@ Partial Public Class clsShowroomReportHandler
     Public Function PivotReportDetails2008(ByVal userCode As String, ByVal userRole As String, ByVal discard As String, ByVal cat_code As String, ByVal user_locs As String, ByVal brand_code As String, ByVal userType As String)
 
         Dim authMgr As New AuthorizationManager
-        Dim notAllowed As Exception
+        Dim notAllowed As Exception = New UnauthorizedAccessException("The category is not allowed for this user type.")
         Try
             Dim catMaster As New clsCategoryMasterHandler
             Dim allowedCat As String = "'" & catMaster.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
-            If (allowedCat.IndexOf(cat_code) <> -1) Then
+            If (isCategoryAllowed(allowedCat, cat_code)) Then
                 Dim sqlParam(3) As SqlClient.SqlParameter
                 sqlParam(0) = New SqlClient.SqlParameter("@discard", discard)
                 sqlParam(1) = New SqlClient.SqlParameter("@cat_code", cat_code)
@@ -359,12 +357,12 @@ Partial Public Class clsShowroomReportHandler
     Public Function acerStockOnHandDetailsByProvince(ByVal userCode As String, ByVal userRole As String, ByVal discard As String, ByVal cat_code As String, ByVal user_locs As String, ByVal brand_code As String, ByVal userType As String)
 
         Dim authMgr As New AuthorizationManager
-        Dim notAllowed As Exception
+        Dim notAllowed As Exception = New UnauthorizedAccessException("The category is not allowed for this user type.")
         Try
             Dim catMaster As New clsCategoryMasterHandler
             Dim allowedCat As String = "'" & catMaster.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
-            If (allowedCat.IndexOf(cat_code) <> -1) Then
+            If (isCategoryAllowed(allowedCat, cat_code)) Then
                 Dim sqlParam(3) As SqlClient.SqlParameter
                 sqlParam(0) = New SqlClient.SqlParameter("@discard", discard)
                 sqlParam(1) = New SqlClient.SqlParameter("@cat_code", cat_code)
@@ -390,12 +388,12 @@ Partial Public Class clsShowroomReportHandler
     Public Function acerStockOnHandDetailsByProvince2008(ByVal userCode As String, ByVal userRole As String, ByVal discard As String, ByVal cat_code As String, ByVal user_locs As String, ByVal brand_code As String, ByVal userType As String)
 
         Dim authMgr As New AuthorizationManager
-        Dim notAllowed As Exception
+        Dim notAllowed As Exception = New UnauthorizedAccessException("The category is not allowed for this user type.")
         Try
             Dim catMaster As New clsCategoryMasterHandler
             Dim allowedCat As String = "'" & catMaster.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
-            If (allowedCat.IndexOf(cat_code) <> -1) Then
+            If (isCategoryAllowed(allowedCat, cat_code)) Then
                 Dim sqlParam(3) As SqlClient.SqlParameter
                 sqlParam(0) = New SqlClient.SqlParameter("@discard", discard)
                 sqlParam(1) = New SqlClient.SqlParameter("@cat_code", cat_code)
