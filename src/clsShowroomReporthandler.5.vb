@@ -350,7 +350,7 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim ds As DataSet
             Dim param(3) As SqlParameter
-            Dim noPermission As Exception = Nothing
+            Dim noPermission As Exception = New UnauthorizedAccessException("The requested category is not permitted.")
 
             ' The category must be listed in categorySecurity. Otherwise no parameters are built,
             ' the procedure is never called, and the method ends in an exception.
@@ -387,7 +387,7 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim ds As DataSet
             Dim param(3) As SqlParameter
-            Dim noPermission As Exception = Nothing
+            Dim noPermission As Exception = New UnauthorizedAccessException("The requested category is not permitted.")
 
             If isCategoryPermitted(cat_code) Then
 
@@ -716,7 +716,7 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim ds As DataSet
             Dim param(4) As SqlParameter
-            Dim noPermission As Exception = Nothing
+            Dim noPermission As Exception = New UnauthorizedAccessException("The requested category is not permitted.")
 
             ' Same category gate as acerSales: an unlisted category never reaches
             ' spr_shw_Acer_Sales_by_region.
@@ -752,7 +752,7 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim ds As DataSet
             Dim param(4) As SqlParameter
-            Dim noPermission As Exception = Nothing
+            Dim noPermission As Exception = New UnauthorizedAccessException("The requested category is not permitted.")
 
             If isCategoryPermitted(cat_code) Then
 
