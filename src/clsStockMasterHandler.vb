@@ -26,7 +26,11 @@ Public Class clsStockMasterHandler
             cmd.CommandType = CommandType.StoredProcedure
             cmd.Parameters.AddRange(parms)
             conn.Open()
-            cmd.ExecuteNonQuery()
+            Try
+                cmd.ExecuteNonQuery()
+            Finally
+                conn.Dispose()
+            End Try
 
 
 
@@ -34,6 +38,7 @@ Public Class clsStockMasterHandler
             Return parms(2)
 
         Catch ex As Exception
+            Throw ex
         End Try
     End Function
     Public Function GetSoftwareCharge(ByVal model_code As String) As SqlParameter
@@ -53,6 +58,7 @@ Public Class clsStockMasterHandler
             Return parms(1)
 
         Catch ex As Exception
+            Throw ex
         End Try
     End Function
     Shared Sub New()
@@ -513,6 +519,7 @@ Public Class clsStockMasterHandler
                     loc_type = dr("loc_type2")
                 End If
             End While
+            dr.Close()
 
             Return loc_type.Trim
 
@@ -660,6 +667,7 @@ Public Class clsStockMasterHandler
             Return strLoadStatus
 
         Catch ex As Exception
+            If dr IsNot Nothing Then dr.Close()
             Throw ex
         End Try
     End Function
@@ -801,6 +809,7 @@ Public Class clsStockMasterHandler
             Return strLoadStatus
 
         Catch ex As Exception
+            If dr IsNot Nothing Then dr.Close()
             Throw ex
         End Try
     End Function
@@ -828,7 +837,7 @@ Public Class clsStockMasterHandler
 
         result = SqlHelper.ExecuteScalar(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, sqlQ, New SqlParameter("@stkCode", If(stkCode, "")))
 
-        If result Is System.DBNull.Value Or result.ToString.ToLower = "n" Then
+        If result Is Nothing OrElse result Is System.DBNull.Value OrElse result.ToString.ToLower = "n" Then
             Return False
         Else
             Return True
