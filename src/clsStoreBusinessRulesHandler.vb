@@ -104,6 +104,7 @@ Public Class clsStoreBusinessRulesHandler
             Dim reader As SqlDataReader
             reader = SqlHelper.ExecuteReader(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, str, stockParams)
 
+            Try
             While reader.Read()
                 For intCount = 0 To UBound(arrStockCode)
                     ' Matching ignores case and surrounding spaces, and every position is checked,
@@ -113,7 +114,9 @@ Public Class clsStoreBusinessRulesHandler
                     End If
                 Next
             End While
-            reader.Close()
+            Finally
+                reader.Close()
+            End Try
             Return Receipt
         Catch ex As Exception
             Dim objException As New fccException()
