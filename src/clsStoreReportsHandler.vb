@@ -276,6 +276,10 @@ Public Class clsStoreReportsHandler
             Dim objclsException As fccException = New fccException
             objclsException.GetErrorMessage(ex, " :- Getting Model Transfer Report Data Set ")
             Throw ex
+        Finally
+            If Not dr Is Nothing Then
+                dr.Close()
+            End If
         End Try
 
     End Function
