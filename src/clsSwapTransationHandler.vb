@@ -203,9 +203,9 @@ Public Class clsSwapTransationHandler
                 .strSerModelCode = params(2).Value.ToString
                 .strSerStockCode = params(3).Value.ToString
                 .strSerOrdStatus = params(4).Value.ToString
-                ' CChar has no DBNull fallback. If the procedure leaves the swap status NULL, this
-                ' throws an InvalidCastException, which is logged and rethrown.
-                .strSwapStatus = CChar(params(5).Value)
+                ' CChar has no DBNull fallback. If the procedure leaves the swap status NULL, the
+                ' field keeps its default Char value.
+                If Not IsDBNull(params(5).Value) Then .strSwapStatus = CChar(params(5).Value)
                 .strSwappedMobileSlno = params(6).Value.ToString
                 .strSwappedModelCode = params(7).Value.ToString
                 .strSwappedDt = params(8).Value.ToString
