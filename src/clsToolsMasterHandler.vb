@@ -153,6 +153,7 @@ Public Class clsToolsMasterHandler
                             CommandType.StoredProcedure, _
                             "sp_ResSelect", myParams)
 
+            Try
             If objDataReader.Read Then
 
                 objClassData.equip_no = objDataReader("equip_no")
@@ -164,7 +165,9 @@ Public Class clsToolsMasterHandler
 
                 bolflag = True
             End If
-            objDataReader.Close()
+            Finally
+                objDataReader.Close()
+            End Try
 
             Return bolflag
 
