@@ -101,9 +101,9 @@ Public Class clsgenWarrantyHandler
     ''' </summary>
     Public Function LoadData(ByRef objClassData As clsgenWarranty) As Boolean
         '****************************************************
+        Dim drDetails As SqlDataReader = Nothing
         Try
             Dim strPrm As String = objClassData.mobile_slno
-            Dim drDetails As SqlDataReader
             Dim SQLPrams(0) As SqlParameter
             Dim strSQL As String
 
@@ -173,6 +173,8 @@ Public Class clsgenWarrantyHandler
             Dim strMessage As String
             strMessage = ex.Message
             Throw ex
+        Finally
+            If Not drDetails Is Nothing Then drDetails.Close()
         End Try
     End Function
 
@@ -195,6 +197,7 @@ Public Class clsgenWarrantyHandler
         SQLPrams(0) = New SqlParameter("@strSQL", strSQL)
 
         drDetails = SqlHelper.ExecuteReader(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.StoredProcedure, "sp_ResSelect", SQLPrams)
+        Try
         If Not drDetails.HasRows Then Return False
         While drDetails.Read
             objClassData.mobile_slno = drDetails.Item("mobile_slno")
@@ -226,6 +229,9 @@ Public Class clsgenWarrantyHandler
         End While
         drDetails.Close()
         Return True
+        Finally
+            drDetails.Close()
+        End Try
     End Function
 
     Public Function GetWarrantyData(ByVal sSlNo As String) As DataSet
