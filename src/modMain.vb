@@ -768,7 +768,7 @@ Public Class clsGSMHeader
     Private m_earned_lty_pts As Integer = 0
     Private m_total_lty_pts As Integer = 0
     Private m_redeem_pts As Integer = 0
-    Private m_avail_kd As Double = 0
+    Private m_avail_kd As Decimal = 0
     Private m_pmt_mode As String = String.Empty
     Private m_src_code As String = String.Empty
     Private m_src_gp_code As String = String.Empty
