@@ -83,7 +83,7 @@ Public Class clsGenCategoryHandler
             Dim i As Integer = 0
             For i = 0 To ds.Tables(0).Rows.Count - 1
 
-                If arr.IndexOf(ds.Tables(0).Rows(i)("cat_code")) = -1 Then
+                If arr.IndexOf("'" & ds.Tables(0).Rows(i)("cat_code") & "'") = -1 Then
                     ds.Tables(0).Rows(i).Delete()
                 End If
             Next

@@ -21,10 +21,8 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim myCatHandler As New clsCategoryMasterHandler
             Dim strCategory As String = myCatHandler.getCategoryConstraintsCond(userType)
-            ' IndexOf is a substring test on the condition text, so category only has to appear
-            ' somewhere inside it. A Nothing category throws ArgumentNullException, and an empty
-            ' one is found at position 0 and is passed on as it is.
-            If (strCategory.IndexOf(category) = -1) Then
+            ' Only a category that is a whole entry of the condition text is passed on alone.
+            If Not isCategoryAllowed(strCategory, category) Then
                 Dim arParams(4) As SqlParameter
                 arParams(0) = New SqlClient.SqlParameter("@strStockCode", strStockCode)
                 arParams(1) = New SqlClient.SqlParameter("@strModelCode", strModelCode)
@@ -472,7 +470,7 @@ Partial Public Class clsShowroomReportHandler
             Dim myCatHandler As New clsCategoryMasterHandler
             Dim strCategory As String = myCatHandler.getCategoryConstraintsCond(userType)
             ' Uses the same category rule as listTotalStkOnHandReport.
-            If (strCategory.IndexOf(category) = -1) Then
+            If Not isCategoryAllowed(strCategory, category) Then
                 arParams(0) = New SqlClient.SqlParameter("@strStockCode", strStockCode)
                 arParams(1) = New SqlClient.SqlParameter("@strModelCode", strModelCode)
                 arParams(2) = New SqlClient.SqlParameter("@strLocation", strLocation)
@@ -504,7 +502,7 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim myCatHandler As New clsCategoryMasterHandler
             Dim strCategory As String = myCatHandler.getCategoryConstraintsCond(userType)
-            If (strCategory.IndexOf(category) = -1) Then
+            If Not isCategoryAllowed(strCategory, category) Then
                 arParams(0) = New SqlClient.SqlParameter("@strStockCode", strStockCode)
                 arParams(1) = New SqlClient.SqlParameter("@strModelCode", strModelCode)
                 arParams(2) = New SqlClient.SqlParameter("@strLocation", strLocation)
@@ -542,7 +540,7 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim myCatHandler As New clsCategoryMasterHandler
             Dim strCategory As String = myCatHandler.getCategoryConstraintsCond(userType)
-            If (strCategory.IndexOf(category) = -1) Then
+            If Not isCategoryAllowed(strCategory, category) Then
                 arParams(0) = New SqlClient.SqlParameter("@strStockCode", strStockCode)
                 arParams(1) = New SqlClient.SqlParameter("@strModelCode", strModelCode)
                 arParams(2) = New SqlClient.SqlParameter("@strLocation", strLocation)
@@ -574,7 +572,7 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim myCatHandler As New clsCategoryMasterHandler
             Dim strCategory As String = myCatHandler.getCategoryConstraintsCond(userType)
-            If (strCategory.IndexOf(category) = -1) Then
+            If Not isCategoryAllowed(strCategory, category) Then
                 arParams(0) = New SqlClient.SqlParameter("@strStockCode", strStockCode)
                 arParams(1) = New SqlClient.SqlParameter("@strModelCode", strModelCode)
                 arParams(2) = New SqlClient.SqlParameter("@strLocation", strLocation)

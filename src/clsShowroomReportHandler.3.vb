@@ -21,11 +21,9 @@ Partial Public Class clsShowroomReportHandler
 
             Dim catHand As New clsCategoryMasterHandler
             catCodes = catHand.getCategoryConstraintsCond(userType)
-            ' IndexOf is a substring test against the constraint string. A category found anywhere
-            ' in it, even inside a longer code, takes the Else branch and is sent alone. An empty
-            ' category returns 0 and also takes the Else branch. A Nothing category throws
-            ' ArgumentNullException.
-            If catCodes.IndexOf(category) = -1 Then
+            ' Only a category that is a whole entry of the constraint string takes the Else branch
+            ' and is sent alone.
+            If Not isCategoryAllowed(catCodes, category) Then
 
                 objParam(0) = New SqlParameter("@strStockCode", strStockCode)
                 objParam(1) = New SqlParameter("@strModelCode", strModelCode)
@@ -78,7 +76,7 @@ Partial Public Class clsShowroomReportHandler
 
             Dim catHand As New clsCategoryMasterHandler
             catCodes = catHand.getCategoryConstraintsCond(userType)
-            If catCodes.IndexOf(category) = -1 Then
+            If Not isCategoryAllowed(catCodes, category) Then
 
                 objParam(0) = New SqlParameter("@strStockCode", strStockCode)
                 objParam(1) = New SqlParameter("@strModelCode", strModelCode)

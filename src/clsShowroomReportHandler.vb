@@ -208,10 +208,9 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim brandCode As String
             brandCode = Me.categorySecurity
-            ' IndexOf is a substring test on the categorySecurity text. A category found anywhere
-            ' in it is sent on its own. Otherwise the whole categorySecurity text is sent as
-            ' @catCode. An empty category is always found, because IndexOf("") is 0.
-            If brandCode.IndexOf(category) = -1 Then
+            ' A category that is a whole entry of categorySecurity is sent on its own. Otherwise,
+            ' an empty category included, the whole categorySecurity text is sent as @catCode.
+            If Not isCategoryPermitted(category) Then
 
                 sqlParams(0) = New SqlParameter("@strStockCode", strStockCode)
                 sqlParams(1) = New SqlParameter("@strModelCode", strModelCode)
@@ -252,7 +251,7 @@ Partial Public Class clsShowroomReportHandler
             Dim brandCode As String
             brandCode = Me.categorySecurity
             ' Uses the same category choice as listShwStockOnHand.
-            If brandCode.IndexOf(category) = -1 Then
+            If Not isCategoryPermitted(category) Then
 
                 sqlParams(0) = New SqlParameter("@strStockCode", strStockCode)
                 sqlParams(1) = New SqlParameter("@strModelCode", strModelCode)
@@ -518,7 +517,7 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim brandCode As String
             brandCode = Me.categorySecurity
-            If brandCode.IndexOf(category) = -1 Then
+            If Not isCategoryPermitted(category) Then
 
                 sqlParams(0) = New SqlParameter("@strStockCode", strStockCode)
                 sqlParams(1) = New SqlParameter("@strModelCode", strModelCode)
@@ -558,7 +557,7 @@ Partial Public Class clsShowroomReportHandler
         Try
             Dim brandCode As String
             brandCode = Me.categorySecurity
-            If brandCode.IndexOf(category) = -1 Then
+            If Not isCategoryPermitted(category) Then
 
                 sqlParams(0) = New SqlParameter("@strStockCode", strStockCode)
                 sqlParams(1) = New SqlParameter("@strModelCode", strModelCode)
