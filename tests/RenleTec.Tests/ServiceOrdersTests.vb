@@ -561,6 +561,8 @@ Public Class ServiceOrdersReturnLogisticsTests
                         Assert.Equal(2, handler.listAllocatedReturnDrivers("W12A", "D12", Date.Today.ToString()).Tables(0).Rows.Count)
                         SqlHelper.ExecuteNonQuery(OrdersDb(), CommandType.Text, "update tbl_ser_order set logistic_out_dt = @p0 where ord_no = @p1", _
                             New SqlParameter("@p0", Date.Today.AddHours(21)), New SqlParameter("@p1", b))
+                        SqlHelper.ExecuteNonQuery(OrdersDb(), CommandType.Text, "update tbl_ser_order set logistic_out_dt = @p0 where ord_no = @p1", _
+                            New SqlParameter("@p0", Date.Today.AddHours(9)), New SqlParameter("@p1", a))
                         rows = handler.listAllocatedReturnDriversInterval("W12A", "D12", Date.Today.ToString(), Date.Today.ToString()).Tables(0).Rows
                         Assert.Equal(a, rows(0)("ord_no"))
                         Assert.Equal(2, handler.listDatatoacceptDriverShowroom("S12A", "D12").Tables(0).Rows.Count)
