@@ -14,6 +14,7 @@ Public Class CategoryMasterTests
                         Assert.Equal(2, rows.Length)
                         Assert.Equal("Accessories", rows(0)("cat_desc"))
                         Assert.Equal("Phones", rows(1)("cat_desc"))
+                        Assert.Equal("Phones", handler.listDataNew("where cat_code = 'CT1'").Tables(0).Rows(0)("cat_desc"))
                         Assert.Equal("U2", handler.listData("where cat_code = 'CT2'").Tables(0).Rows(0)("upd_by"))
                         Assert.Equal("1", handler.DeleteCategoryData("CT1"))
                         Assert.Equal("0", handler.DeleteCategoryData("CT1"))

@@ -288,6 +288,7 @@ Public Class ShowroomReportsOneCompanyStockTests
                         Dim report As New clsShowroomReportHandler("'C1'")
                         Dim total As DataTable = report.listTotalStkOnHandReport("", "R", "", "", "", "C1", "CST").Tables(0)
                         Assert.Equal({"CS-A/7", "CS-B/1"}, (From r As DataRow In total.Rows Select r("stk_code") & "/" & r("qty")).ToArray())
+                        Assert.DoesNotContain("CS-C", ShowroomReportsOneData.Column(report.listTotalStkOnHandReport("", "R", "", "", "", "", "CST").Tables(0), "stk_code"))
                         Assert.Equal({"CS2/CS-A/5", "CS2/CS-B/1"}, (From r As DataRow In report.ListStkOnHandDataSet("CSU", "R", "", "", "", "C1", "CST").Tables(0).Rows Select r("loc_code") & "/" & r("stk_code") & "/" & r("qty")).ToArray())
                         Dim listed As New DataTable
                         Using reader As SqlDataReader = report.ListStkOnHandReader("CSU", "R", "", "", "CS1", "C1", "CST")

@@ -84,6 +84,8 @@ Public Class ShowroomReportsTwoInventoryTests
                         Insert("tbl_umt_usertype_category", "user_type, cat_code", "SR2X", "S2C9")
                         Dim report As New clsShowroomReportHandler("'S2C9'")
                         Assert.ThrowsAny(Of Exception)(Function() report.acerStockOnHandDetails("U", "R", "N", "S2C8", "", "S2B1", "SR2X"))
+                        Assert.Throws(Of UnauthorizedAccessException)(Function() report.acerStockOnHandDetails("U", "R", "N", "S2C", "", "S2B1", "SR2X"))
+                        Assert.Throws(Of UnauthorizedAccessException)(Function() report.acerSalesDetails("U", "R", "1/6/2031", "1/6/2031", "", "S2B1", "SR2X"))
                     End Sub)
     End Sub
 

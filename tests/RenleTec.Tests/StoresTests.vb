@@ -769,6 +769,9 @@ Public Class StoresServiceInvoiceExportTests
                             Assert.Equal("SP22", rows(1)("stk_code"))
                         Next
                         Assert.Equal(0, integration.GetServiceInvoicesToSahli(#8/1/2026#, #8/31/2026#, "W22").Tables(0).Rows.Count)
+                        run("insert into tbl_mst_dolar_history_ser (dolarValue, created_dt) values (0.3, '2026-07-07')")
+                        Dim dollars As DataRow = integration.GetServiceInvoicesToSahli2008DollarValue(#7/1/2026#, #7/31/2026#, "W22").Tables(0).Select("", "inv_no")(0)
+                        Assert.Equal(10.0, CDbl(dollars("labour_charge")), 3)
                     End Sub)
     End Sub
 
