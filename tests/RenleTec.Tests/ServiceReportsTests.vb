@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 
 ''' <summary>
 ''' Rows the service-report tests share. Service orders and their part lines are made by
-''' parameterised INSERTs (the order jobs are another issue's); stock and models through the
+''' parameterised INSERTs (the order jobs have tests of their own); stock and models through the
 ''' product jobs (ProductsData).
 ''' </summary>
 Friend Module ServiceReportsData
