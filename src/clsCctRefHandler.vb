@@ -170,7 +170,6 @@ Public Class clsCctRefHandler
 
             ' The timestamp is written as the first column, ahead of the seven row values.
             fsin.WriteLine("{0},{1},{2},{3},{4},{5},{6},{7}", strTime, cct_ref, model_code, cct_desc, stk_code, repair_module, ser_code, created_dt)
-            fsin.Close()
         Catch exp As Exception
             Dim ex As New fccException
             ex.GetErrorMessage(exp, "in writeErrorFile() of clsCctRefHandler")

@@ -99,7 +99,6 @@ Public Class clsFunctionalityMasterHandler
                 objClassData.order_id = CType(srdReader("order_id"), Integer)
                 objClassData.upd_dt = CType(srdReader("upd_dt"), Date)
             End If
-            srdReader.Close()
 
             Return True
 

@@ -171,7 +171,6 @@ Public Class clsPromotionMasterHandler
                 objClassData.created_dt = rsData("created_dt")
                 bResult = True
             End If
-            rsData.Close()
             sQuery = Nothing
             Return bResult
         Catch ex As System.Exception
@@ -182,7 +181,7 @@ Public Class clsPromotionMasterHandler
             Call fccxp.GetErrorMessage(ex, strMsg)
             Throw ex
         Finally
-            If rsData IsNot Nothing AndAlso Not rsData.IsClosed Then rsData.Close()
+            If rsData IsNot Nothing Then rsData.Close()
         End Try
     End Function
 

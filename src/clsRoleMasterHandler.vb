@@ -366,7 +366,6 @@ Public Class clsRoleMasterHandler
                 objClassData.upd_dt = drResult("upd_dt")
 
             End If
-            drResult.Close()
             Return True
         Catch ex As Exception
             Dim strMessage As String

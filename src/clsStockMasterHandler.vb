@@ -34,7 +34,6 @@ Public Class clsStockMasterHandler
 
 
 
-            conn.Dispose()
             Return parms(2)
 
         Catch ex As Exception

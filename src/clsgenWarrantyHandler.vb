@@ -166,7 +166,6 @@ Public Class clsgenWarrantyHandler
                 objClassData.upd_by = drDetails.Item("upd_by")
                 objClassData.upd_dt = drDetails.Item("upd_dt")
             End While
-            drDetails.Close()
             Return True
         Catch ex As Exception
             ' Only the message is captured, and the original exception is rethrown.
