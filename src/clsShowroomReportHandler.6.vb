@@ -39,10 +39,6 @@ Partial Public Class clsShowroomReportHandler
         End Try
 
     End Function
-    Private Function isCategoryAllowed(ByVal constraintCategories As String, ByVal cat_code As String) As Boolean
-        Dim l_items As String() = constraintCategories.Split(New Char() {"'"c, ","c, " "c}, StringSplitOptions.RemoveEmptyEntries)
-        Return Array.IndexOf(l_items, cat_code) <> -1
-    End Function
     Function acerSalesDetails(ByVal userCode As String, ByVal userRole As String, ByVal dateFrom As String, ByVal dateTo As String, ByVal cat_code As String, ByVal brand_code As String, ByVal userType As String)
         Dim objAuth As New AuthorizationManager
         Try
@@ -54,7 +50,7 @@ Partial Public Class clsShowroomReportHandler
             l_constraintCategories = "'" & l_CategoryMasterHandler.getCategoryConstraintsCond(userType).Replace("'", "''") & "'"
 
             ' Access depends on cat_code equalling one whole item of the quoted list string, split
-            ' on quotes, commas and spaces. Any change to the text format
+            ' on quotes and commas, each item trimmed. Any change to the text format
             ' returned by getCategoryConstraintsCond changes which codes get through.
             If isCategoryAllowed(l_constraintCategories, cat_code) Then
                 Dim p(3) As SqlParameter

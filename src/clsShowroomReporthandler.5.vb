@@ -16,9 +16,17 @@ Partial Public Class clsShowroomReportHandler
         If String.IsNullOrEmpty(cat_code) OrElse categorySecurity Is Nothing Then
             Return False
         End If
+        Return isCategoryAllowed(categorySecurity, cat_code)
+    End Function
+
+    ''' <summary>
+    ''' True when cat_code is a whole entry of a quoted category list, such as categorySecurity or
+    ''' the text built from getCategoryConstraintsCond.
+    ''' </summary>
+    Private Function isCategoryAllowed(ByVal constraintCategories As String, ByVal cat_code As String) As Boolean
         ' Commas and apostrophes both act as separators, so a quoted list splits cleanly.
         ' RemoveEmptyEntries drops the empty pieces left between adjacent quotes and commas.
-        For Each allowed As String In categorySecurity.Split(New Char() {","c, "'"c}, StringSplitOptions.RemoveEmptyEntries)
+        For Each allowed As String In constraintCategories.Split(New Char() {","c, "'"c}, StringSplitOptions.RemoveEmptyEntries)
             ' Only the list entry is trimmed; cat_code is compared as given, ordinally and
             ' case-sensitively.
             If String.Equals(allowed.Trim(), cat_code, StringComparison.Ordinal) Then
