@@ -27,6 +27,7 @@ Public Class clsSerReportHandler
         Try
             Dim comCls As New clsCommonFunctions
             Dim strsql As String
+            Dim prams As New List(Of SqlParameter)
             strsql = " SELECT so1.mobile_slno, so1.ord_no AS so, so2.ord_no AS sts_so,so2.sympt_code1,   "
             strsql += " (SELECT loc_name FROM tbl_mst_location WHERE loc_code = so2.wksp_code ) AS ws, "
             strsql += " (SELECT user_name FROM tbl_mst_user WHERE user_code = so1.tech_code ) AS tech, "
@@ -35,13 +36,13 @@ Public Class clsSerReportHandler
             strsql += " WHERE(so1.mobile_slno = so2.mobile_slno)"
             strsql += " AND so1.ord_no <> so2.ord_no"
             strsql += " AND so1.status = 15"
-            strsql += " AND so1.tech_code in (" & techCode & ")"
+            strsql += " AND so1.tech_code in (" & clsShowroomReportHandler.BuildCodeInList(techCode, "@tech_code", prams) & ")"
             strsql += " AND (so1.qlty_approved_status <> 'A' and so1.qlty_approved_status <> 'C')"
             strsql += " AND DATEDIFF(DAY, so1.trn_dt, so2.trn_dt) BETWEEN 0 AND 30"
             strsql += " AND so1.trn_dt < so2.trn_dt"
             strsql += " AND so2.trn_dt BETWEEN '" & clsCommonFunctions.InvertDateMonth(dateFrom) & "' AND DATEADD(DAY, 1, '" & clsCommonFunctions.InvertDateMonth(dateTo) & "') "
 
-            Dim ds As DataSet = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strsql)
+            Dim ds As DataSet = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strsql, prams.ToArray())
             Return ds
 
         Catch ex As Exception
@@ -55,6 +56,7 @@ Public Class clsSerReportHandler
         Try
             Dim comCls As New clsCommonFunctions
             Dim strsql As String
+            Dim prams As New List(Of SqlParameter)
             strsql = " SELECT so1.mobile_slno, so1.ord_no AS so, so2.ord_no AS sts_so,so2.sympt_code1,   "
             strsql += " (SELECT loc_name FROM tbl_mst_location WHERE loc_code = so2.wksp_code ) AS ws, "
             strsql += " (SELECT user_name FROM tbl_mst_user WHERE user_code = so1.tech_code ) AS tech, "
@@ -63,13 +65,13 @@ Public Class clsSerReportHandler
             strsql += " WHERE(so1.mobile_slno = so2.mobile_slno)"
             strsql += " AND so1.ord_no <> so2.ord_no"
             strsql += " AND so1.status = 15"
-            strsql += " AND so1.tech_code in (" & techCode & ")"
+            strsql += " AND so1.tech_code in (" & clsShowroomReportHandler.BuildCodeInList(techCode, "@tech_code", prams) & ")"
             strsql += " AND (so1.qlty_approved_status <> 'A' and so1.qlty_approved_status <> 'C')"
             strsql += " AND DATEDIFF(DAY, so1.trn_dt, so2.trn_dt) BETWEEN 0 AND 30"
             strsql += " AND so1.trn_dt < so2.trn_dt"
             strsql += " AND so2.trn_dt BETWEEN '" & clsCommonFunctions.InvertDateMonth(dateFrom) & "' AND DATEADD(DAY, 1, '" & clsCommonFunctions.InvertDateMonth(dateTo) & "') "
 
-            Dim ds As DataSet = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strsql)
+            Dim ds As DataSet = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strsql, prams.ToArray())
             Return ds
 
         Catch ex As Exception
@@ -82,6 +84,7 @@ Public Class clsSerReportHandler
         Try
             Dim comCls As New clsCommonFunctions
             Dim strsql As String
+            Dim prams As New List(Of SqlParameter)
             strsql = " SELECT so1.mobile_slno slno, so1.ord_no AS so1, so1.rpt_problem problem1, so1.sympt_code1 so1_symt_code1, "
             strsql += " so1.sympt_code2 so1_symt_code2, so1.sympt_code3 so1_symt_code3, so1.sympt_code4 so1_symt_code4, "
             strsql += " so1.wksp_rmk wksp_rmk1, so1.qlty_approved_status so1_app_status,so2.remarks so2_remarks, so2.ord_no AS sts_so, "
@@ -108,7 +111,7 @@ Public Class clsSerReportHandler
             strsql += " AND   so1.ord_no <> so2.ord_no  "
             strsql += " AND   so1.status = 15  "
             strsql += " AND   not (so2.status = 18 and so2.ord_no_new is not null) "
-            strsql += " AND   so1.tech_code in (" & techCode & ") "
+            strsql += " AND   so1.tech_code in (" & clsShowroomReportHandler.BuildCodeInList(techCode, "@tech_code", prams) & ") "
             strsql += " AND   (so1.qlty_approved_status <> 'A' and so1.qlty_approved_status <> 'C') "
             strsql += " AND   DATEDIFF(DAY, so1.trn_dt, so2.trn_dt) BETWEEN 0 AND @bounceDays"
             strsql += " AND   convert(datetime,so2.trn_dt,102) BETWEEN convert(datetime,@dateFrom,102) AND DATEADD(DAY, 1,convert(datetime, @dateTo,102))"
@@ -119,8 +122,9 @@ Public Class clsSerReportHandler
             sqlparams(0) = New SqlParameter("@bounceDays", If(bounceDays, ""))
             sqlparams(1) = New SqlParameter("@dateFrom", If(clsCommonFunctions.InvertDateMonth(dateFrom), ""))
             sqlparams(2) = New SqlParameter("@dateTo", If(clsCommonFunctions.InvertDateMonth(dateTo), ""))
+            prams.AddRange(sqlparams)
 
-            Dim ds As DataSet = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strsql, sqlparams)
+            Dim ds As DataSet = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strsql, prams.ToArray())
             Return ds
 
         Catch ex As Exception

@@ -515,7 +515,7 @@ Partial Public Class clsShowroomReportHandler
     End Function
 #End Region
 
-    Private Shared Function BuildCodeInList(ByVal values As String, ByVal prefix As String, ByVal prams As List(Of SqlParameter)) As String
+    Friend Shared Function BuildCodeInList(ByVal values As String, ByVal prefix As String, ByVal prams As List(Of SqlParameter)) As String
         Dim names As New List(Of String)
         For Each item As String In If(values, "").Split(","c)
             Dim v As String = item.Trim()
