@@ -181,11 +181,11 @@ Partial Public Class clsShowroomReportHandler
             ' Both the stored trn_dt and the caller's strings are parsed with style 103, so
             ' dateFrom and dateTo must be dd/mm/yyyy. Unlike the stored-procedure calls, they are
             ' not passed through InvertDateMonth.
-            strSql = strSql + " and   convert(datetime,trn_dt,103) between "
-            ' Adding 1 moves the upper bound to midnight after dateTo, so sales at any time on
-            ' dateTo are included. BETWEEN is inclusive at both ends. Example: 01/03/2010 to
-            ' 31/03/2010 covers 2010-03-01 00:00 through 2010-04-01 00:00.
-            strSql = strSql + " convert(datetime,@dateFrom,103) and convert(datetime,@dateTo,103) + 1 "
+            strSql = strSql + " and   convert(datetime,trn_dt,103) >= "
+            ' Adding 1 moves the upper bound to midnight after dateTo, which is left out, so sales
+            ' at any time on dateTo are included and none of the next day. Example: 01/03/2010 to
+            ' 31/03/2010 covers 2010-03-01 00:00 up to, not including, 2010-04-01 00:00.
+            strSql = strSql + " convert(datetime,@dateFrom,103) and convert(datetime,trn_dt,103) < convert(datetime,@dateTo,103) + 1 "
             strSql = strSql + " group by location.loc_code "
             strSql = strSql + " order by location.loc_code "
 
@@ -239,8 +239,8 @@ Partial Public Class clsShowroomReportHandler
             strSql = strSql + " where   invoiceDetails.cat_code IN ( " + BuildCodeInList(cat_code, "@cat_code", prams) + " )"
             strSql = strSql + " and   invoiceDetails.model_code IN (select model_code from tbl_mst_model where brand_code IN ( " + BuildCodeInList(brand_code, "@brand_code", prams) + " )) "
             strSql = strSql + " and   location.loc_type = 's' "
-            strSql = strSql + " and   convert(datetime,trn_dt,103) between "
-            strSql = strSql + " convert(datetime,@dateFrom,103) and convert(datetime,@dateTo,103) + 1 "
+            strSql = strSql + " and   convert(datetime,trn_dt,103) >= "
+            strSql = strSql + " convert(datetime,@dateFrom,103) and convert(datetime,trn_dt,103) < convert(datetime,@dateTo,103) + 1 "
             strSql = strSql + " group by location.loc_code "
             strSql = strSql + " order by location.loc_code "
 

@@ -224,6 +224,7 @@ Public Class ShowroomReportsTwoNokiaTests
                         AddItem("S2K2", "S2C7", "S2B8")
                         AddSale("S2INV8", "S2N1", #8/3/2031#, "S2K1", "S2C7", 3, 30D)
                         AddSale("S2INV9", "S2N1", #8/4/2031#, "S2K2", "S2C7", 7, 70D)
+                        AddSale("S2INV8A", "S2N1", #9/1/2031#, "S2K1", "S2C7", 4, 40D)
                         Dim report As New clsShowroomReportHandler("")
                         Dim byLoc As DataTable = report.nokiaSalesDetails2("01/08/2031", "31/08/2031", "'S2C7'", "'NOKIA'").Tables(0)
                         Assert.Equal(3, CInt(byLoc.Select("loc_code = 'S2N1'")(0)("qty")))
