@@ -256,8 +256,8 @@ Partial Public Class clsSerOrderHandler
         'Add parameters
 
         myParam(0) = New SqlParameter("@ord_no", objDClass.ord_no)
-        ' trn_dt and the other Date fields here are passed unchanged, without the midnight-to-NULL
-        ' rule used by the inserts.
+        ' trn_dt is passed unchanged. The driver and logistics dates follow the inserts' rule: an
+        ' unset (year-one midnight) date is sent as NULL.
         myParam(1) = New SqlParameter("@trn_dt", objDClass.trn_dt)
         myParam(2) = New SqlParameter("@custm_code", objDClass.custm_code)
         myParam(3) = New SqlParameter("@billing_type", objDClass.billing_type)
@@ -279,14 +279,14 @@ Partial Public Class clsSerOrderHandler
         myParam(19) = New SqlParameter("@sympt_desc4", objDClass.sympt_desc4)
         myParam(20) = New SqlParameter("@loc_code_deliv", objDClass.loc_code_deliv)
         myParam(21) = New SqlParameter("@wksp_code", objDClass.wksp_code)
-        myParam(22) = New SqlParameter("@fwd_drv_alloc_dt", objDClass.fwd_drv_alloc_dt)
+        myParam(22) = New SqlParameter("@fwd_drv_alloc_dt", If(objDClass.fwd_drv_alloc_dt <> CDate("12:00:00 AM"), CObj(objDClass.fwd_drv_alloc_dt), DBNull.Value))
         myParam(23) = New SqlParameter("@fwd_drv", objDClass.fwd_drv)
         myParam(24) = New SqlParameter("@ret_drv", objDClass.ret_drv)
         myParam(25) = New SqlParameter("@atchmt", objDClass.atchmt)
         myParam(26) = New SqlParameter("@logistic_rmk", objDClass.logistic_rmk)
 
-        myParam(27) = New SqlParameter("@logistic_in_dt", objDClass.logistic_in_dt)
-        myParam(28) = New SqlParameter("@logistic_out_dt", objDClass.logistic_out_dt)
+        myParam(27) = New SqlParameter("@logistic_in_dt", If(objDClass.logistic_in_dt <> CDate("12:00:00 AM"), CObj(objDClass.logistic_in_dt), DBNull.Value))
+        myParam(28) = New SqlParameter("@logistic_out_dt", If(objDClass.logistic_out_dt <> CDate("12:00:00 AM"), CObj(objDClass.logistic_out_dt), DBNull.Value))
 
         myParam(29) = New SqlParameter("@remarks", objDClass.remarks)
         myParam(30) = New SqlParameter("@qlty_approved_status", objDClass.qlty_approved_status)

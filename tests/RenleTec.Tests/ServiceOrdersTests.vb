@@ -163,9 +163,7 @@ Public Class ServiceOrdersRecordTests
                         Assert.True(handler.LoadData(order))
                         Assert.Equal("SN2A1", order.mobile_slno)
                         order.remarks = "Screen cracked"
-                        order.fwd_drv_alloc_dt = Date.Now
                         order.logistic_in_dt = Date.Now
-                        order.logistic_out_dt = Date.Now
                         Assert.True(handler.UpdateData(order))
                         Assert.True(handler.update_deliv_date(ordNo, New Date(2026, 3, 7).ToString()))
                         Assert.Equal(1, handler.ChangeBillingType(ordNo, "C"))
