@@ -140,7 +140,7 @@ Public Class FileSystemHandler
 
     ''' <summary>
     ''' OpenOrCreate does not truncate and the position starts at 0, so the text overwrites from the
-    ''' start. Saving "abc" over a 10-byte file leaves bytes 4 to 10 of the old content in place.
+    ''' start. The file is then cut at the end of the text, so no old content is left after it.
     ''' </summary>
     Public Function SaveFile(ByVal pi_strPath As String, ByVal pi_strValue As String, ByVal pi_EncodingType As System.Text.Encoding) As Boolean
         Dim l_bolResult As Boolean = True
@@ -153,6 +153,7 @@ Public Class FileSystemHandler
             l_swStreamWriter.BaseStream.Seek(0, IO.SeekOrigin.Current)
             l_swStreamWriter.Write(pi_strValue)
             l_swStreamWriter.Flush()
+            l_fsWriteFile.SetLength(l_fsWriteFile.Position)
             l_swStreamWriter.Close()
             l_fsWriteFile.Close()
             l_swStreamWriter = Nothing

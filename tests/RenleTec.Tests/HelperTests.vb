@@ -86,6 +86,8 @@ Public Class FileSystemHandlerTests
                         Dim file As String = Path.Combine(TestLog.NewFolder(), "saved.txt")
                         Assert.True(New FileSystemHandler().SaveFile(file, "KD 12.500", Encoding.ASCII))
                         Assert.Equal("KD 12.500", IO.File.ReadAllText(file))
+                        Assert.True(New FileSystemHandler().SaveFile(file, "KD 9", Encoding.ASCII))
+                        Assert.Equal("KD 9", IO.File.ReadAllText(file))
                     End Sub)
     End Sub
 
