@@ -18,14 +18,15 @@ Public Class clsStoreBusinessRulesHandler
 
     ''' <summary>
     ''' Result shared by validation and receipt generation. strReceiptNo is set only by the Generate
-    ''' methods and arrMobileReceipt only by ValidateMobileReceiptData; the member that is not set
-    ''' stays Nothing.
+    ''' methods, strAccReceiptNo only by GenerateReceiptNoWithAcc and arrMobileReceipt only by
+    ''' ValidateMobileReceiptData; a member that is not set stays Nothing.
     ''' </summary>
     Public Structure MobileReceiptValidateResult
         Dim arrMobileReceipt() As String
         Dim strMobileSnoResult As String
         Dim strStockCodeResult As String
         Dim strReceiptNo As String
+        Dim strAccReceiptNo As String
     End Structure
 
     ''' <summary>
@@ -198,6 +199,7 @@ Public Class clsStoreBusinessRulesHandler
             objMobileReceipt.strMobileSnoResult = paramList(6).Value.ToString()
             objMobileReceipt.strStockCodeResult = paramList(7).Value.ToString()
             objMobileReceipt.strReceiptNo = strReceiptNo
+            objMobileReceipt.strAccReceiptNo = strAccReceiptNo
             Return objMobileReceipt
         Catch ex As Exception
             Dim objException As New fccException()

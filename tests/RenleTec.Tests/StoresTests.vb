@@ -359,6 +359,7 @@ Public Class StoresPhoneReceiptTests
                         Assert.StartsWith("RC", res.strReceiptNo)
                         Assert.Equal(2, StoresData.OnHand("P9A", "P9PH"))
                         Assert.Equal(2, StoresData.OnHand("P9A", "P9AC"))
+                        Assert.Equal("P9AC", StoresData.Scalar("select stk_code from tbl_str_receipt_det where rec_no = @no", New SqlParameter("@no", res.strAccReceiptNo)))
                         Assert.Equal(3, CInt(StoresData.Scalar("select customs_info from tbl_gen_warranty where mobile_slno = 'P9S2'")))
                         Assert.Equal(1, rules.UpdateCashValue(res.strReceiptNo, "12.5"))
                         Assert.Equal(12.5D, CDec(StoresData.Scalar("select cash from tbl_str_receipt_hdr where rec_no = @no", New SqlParameter("@no", res.strReceiptNo))))
