@@ -529,6 +529,7 @@ Public NotInheritable Class clsShowroom
                 End If
 
             End While
+            _SR.Close()
             If result.Length > 0 Then
                 result = result.Remove(result.Length - 1, 1)
             End If
