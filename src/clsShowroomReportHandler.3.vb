@@ -378,7 +378,7 @@ Partial Public Class clsShowroomReportHandler
 
             qryListAll = qryListAll & "  GROUP by h.loc_code,l.loc_name,DATEPART(WW,h.trn_dt)"
             qryListAll = qryListAll & "  having SUM((h.spare_charge_total + h.wksp_charge + h.labour_charge - h.maintenance_disc)-h.shw_disc)>0 "
-            qryListAll = qryListAll & "  ORDER by l.loc_name,DATEPART(WW,h.trn_dt)"
+            qryListAll = qryListAll & "  ORDER by loc_name,DATEPART(WW,h.trn_dt)"
 
             Return SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, qryListAll)
         Catch ex As Exception

@@ -40,7 +40,7 @@ Partial Public Class clsShowroomReportHandler
             strSQLQuery = strSQLQuery & " AND tbl_mst_model.brand_code not in ('00','02')"
             strSQLQuery = strSQLQuery & " GROUP by l.loc_name"
 
-            strSQLQuery = strSQLQuery & " ORDER by l.loc_name"
+            strSQLQuery = strSQLQuery & " ORDER by loc_name"
 
             ds = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString()), CommandType.Text, strSQLQuery)
             Return ds

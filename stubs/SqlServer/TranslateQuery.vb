@@ -119,7 +119,9 @@ Partial Friend Class Translator
             Dim pos = -1
             Dim text = Norm(el.Expression)
             Dim nm As String = Nothing
-            If TypeOf el.Expression Is ColumnReferenceExpression AndAlso DirectCast(el.Expression, ColumnReferenceExpression).MultiPartIdentifier IsNot Nothing Then
+            ' Only a bare name may stand for an output column; a table-qualified one names the table's column.
+            If TypeOf el.Expression Is ColumnReferenceExpression AndAlso DirectCast(el.Expression, ColumnReferenceExpression).MultiPartIdentifier IsNot Nothing AndAlso
+               DirectCast(el.Expression, ColumnReferenceExpression).MultiPartIdentifier.Identifiers.Count = 1 Then
                 nm = DirectCast(el.Expression, ColumnReferenceExpression).MultiPartIdentifier.Identifiers.Last().Value
             End If
             For i = 0 To spec.SelectElements.Count - 1
@@ -134,7 +136,8 @@ Partial Friend Class Translator
                     If outName IsNot Nothing AndAlso String.Equals(outName, nm, StringComparison.OrdinalIgnoreCase) Then pos = i : Exit For
                 Next
             End If
-            Dim s = If(pos >= 0, (pos + 1).ToString(), Expr(el.Expression))
+            If pos < 0 Then Throw New SqlServerException(104, "ORDER BY items must appear in the select list if the statement contains a UNION, INTERSECT or EXCEPT operator.")
+            Dim s = (pos + 1).ToString()
             If el.SortOrder = SortOrder.Descending Then s &= " DESC NULLS LAST" Else s &= " NULLS FIRST"
             items.Add(s)
         Next
