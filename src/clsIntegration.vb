@@ -34,8 +34,7 @@ Public Class clsIntegration
             strsql += " FROM 	tbl_sahli_store ss,tbl_sahli_account sa,tbl_sahli_customer sc,"
             strsql += " tbl_ser_invoice_hdr h,tbl_ser_invoice_det d , tbl_ser_order o "
             strsql += " WHERE	h.ord_no=o.ord_no "
-            ' *= keeps the header even when it has no detail lines, but the qty filter further
-            ' down still drops such rows.
+            ' *= keeps the header even when it has no detail lines.
             strsql += " AND	h.inv_no *=d.inv_no"
             ' =* keeps every order even when no store row matches the mapped location. Only W107,
             ' W001 and W021 match on the order location. W001 and W021 map S001 and S037 back to
@@ -58,8 +57,9 @@ Public Class clsIntegration
                 sqlParams.Add(New SqlParameter("@wksp_code", wksp_code))
             End If
 
-            ' Because this sits in WHERE, it excludes any invoice with no detail line of positive
-            ' quantity, whatever its cash amount.
+            ' With the *= join above, this filter on the inner table is applied in the join, not
+            ' after it: an invoice with no detail line of positive quantity stays, with empty detail
+            ' columns.
             strsql += " AND	 d.qty > 0 "
             strsql += " ORDER BY h.inv_no"
 
