@@ -230,6 +230,9 @@ Public Class SalesReportsVisitTests
                         Dim visitedOnly As DataTable = whs.Visited_Not_Sold_Rep2008("2025/07/01", "2025/07/05", "SALESREP", "FV-U", "1601").Tables(0)
                         Assert.Equal(New Object() {"Customer 16203"}, visitedOnly.Select().Select(Function(r) r("custm_name")).ToArray())
                         Assert.Equal(#5/4/2025#, CDate(visitedOnly.Rows(0)("last_sold_dt")))
+                        Assert.Equal(2, whs.AnyVisited("2025/07/01", "2025/07/05", "CLUSTER", "FV-C", "1601").Tables(0).Rows.Count)
+                        Assert.Equal(1, whs.Sold_Not_Visited_Rep("2025/07/01", "2025/07/05", "CLUSTER", "FV-C", "1601").Tables(0).Rows.Count)
+                        Assert.Equal(1, whs.Visited_Not_Sold_Rep("2025/07/01", "2025/07/05", "CLUSTER", "FV-C", "1601").Tables(0).Rows.Count)
                     End Sub)
     End Sub
 
