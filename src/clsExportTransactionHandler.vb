@@ -165,9 +165,7 @@ Public Class clsExportTransactionHandler
             Dim drows As DataRow
             Dim dsRows As DataTable = dsTrnDet.Tables(0)
             Dim lineNo As Integer
-            ' net_value is held in an Integer, so a fractional value is rounded to even. For
-            ' example, 12.5 becomes 12 and 13.5 becomes 14.
-            Dim netValue As Integer
+            Dim netValue As Decimal
             Dim qty As Integer
             Dim trnNo As String
             Dim stkCode As String

@@ -220,6 +220,14 @@ Public Class clsSerReportHandler
                 strSql = strSql & " and user_code=@user_code"
                 sqlParams.Add(New SqlParameter("@user_code", strTechCode))
             End If
+            If Not strWkspLoc = "" Then
+                strSql = strSql & " and usr.loc_code=@loc_code"
+                sqlParams.Add(New SqlParameter("@loc_code", strWkspLoc))
+            End If
+            If Not locType = "" Then
+                strSql = strSql & " and location.loc_type=@loc_type"
+                sqlParams.Add(New SqlParameter("@loc_type", locType))
+            End If
             Dim dr As SqlDataReader = SqlHelper.ExecuteReader(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSql, sqlParams.ToArray())
             Return dr
         Catch ex As Exception

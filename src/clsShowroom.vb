@@ -1193,7 +1193,7 @@ Public NotInheritable Class clsShowroom
         ByVal intTotalPoints As Integer) As Integer
         Dim intNewPoints As Integer = intTotalPoints
         If decRedeemValue > 0 Then
-            intNewPoints = Convert.ToInt32(Math.Round(intTotalPoints - CDec((decKDAvailable - _
+            intNewPoints = Convert.ToInt32(Math.Round(CDec((decKDAvailable - _
             decRedeemValue) / decConversion)))
         End If
         Return intNewPoints

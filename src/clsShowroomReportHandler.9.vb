@@ -256,7 +256,10 @@ Partial Public Class clsShowroomReportHandler
     Public Function nokiaSoldLocs(ByVal dateFrom As String, ByVal dateTo As String)
         Try
             Dim ds As DataSet
-            ds = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_shw_sold_nokia_loc")
+            Dim prams(1) As SqlParameter
+            prams(0) = New SqlParameter("@fromDate", clsCommonFunctions.InvertDateMonth(dateFrom))
+            prams(1) = New SqlParameter("@toDate", clsCommonFunctions.InvertDateMonth(dateTo))
+            ds = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_shw_sold_nokia_loc", prams)
             Return ds
         Catch ex As Exception
             Throw ex
@@ -265,7 +268,10 @@ Partial Public Class clsShowroomReportHandler
     Public Function nokiaSoldLocs2008(ByVal dateFrom As String, ByVal dateTo As String)
         Try
             Dim ds As DataSet
-            ds = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_shw_sold_nokia_loc")
+            Dim prams(1) As SqlParameter
+            prams(0) = New SqlParameter("@fromDate", clsCommonFunctions.InvertDateMonth(dateFrom))
+            prams(1) = New SqlParameter("@toDate", clsCommonFunctions.InvertDateMonth(dateTo))
+            ds = SqlHelper.ExecuteDataset(ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.StoredProcedure, "spr_shw_sold_nokia_loc", prams)
             Return ds
         Catch ex As Exception
             Throw ex

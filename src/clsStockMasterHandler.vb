@@ -508,7 +508,7 @@ Public Class clsStockMasterHandler
 
             Dim strSQLQuery As String
             Dim dr As SqlDataReader
-            Dim loc_type As String
+            Dim loc_type As String = ""
 
             strSQLQuery = " select loc_type2 from tbl_mst_location where loc_code=@loc_code"
             dr = SqlHelper.ExecuteReader(System.Configuration.ConfigurationSettings.AppSettings.Get(HttpContext.Current.Session("DBConnection").ToString), CommandType.Text, strSQLQuery, New SqlParameter("@loc_code", loc_code.Trim))

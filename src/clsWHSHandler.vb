@@ -707,6 +707,8 @@ Public Class clsWHSHandler
 
             If zone_type.Equals(region) Then
                 custmSQL = custmSQL & " and  r.region_code= @zone_code "
+            ElseIf zone_type.Equals(SalesRep) Then
+                custmSQL = custmSQL & " and r.salesrep_code= @zone_code "
             ElseIf zone_type.Equals(province) Then
                 custmSQL = custmSQL & " and  r.province_code= @zone_code "
             ElseIf zone_type.Equals(branch) Then
@@ -780,6 +782,8 @@ Public Class clsWHSHandler
 
             If zone_type.Equals(region) Then
                 custmSQL = custmSQL & " and  r.region_code= @zone_code "
+            ElseIf zone_type.Equals(SalesRep) Then
+                custmSQL = custmSQL & " and r.salesrep_code= @zone_code "
             ElseIf zone_type.Equals(province) Then
                 custmSQL = custmSQL & " and  r.province_code= @zone_code "
             ElseIf zone_type.Equals(branch) Then

@@ -643,12 +643,17 @@ AS
     EXEC spr_shw_sold_acer_stk @fromDate, @toDate, @cat_code, @brand_code
 GO
 
--- Matrix columns: every active showroom (nokiaSoldLocs)
+-- Matrix columns: the locations that sold Nokia items in the range (nokiaSoldLocs)
 CREATE PROCEDURE spr_shw_sold_nokia_loc
+    @fromDate varchar(20),
+    @toDate varchar(20)
 AS
     SET NOCOUNT ON
-    SELECT loc_code, loc_name FROM tbl_mst_location
-    WHERE loc_type = 'S' AND ISNULL(active, 'Y') = 'Y'
+    SELECT loc_code, loc_name
+    FROM view_shw_sales_lines
+    WHERE trn_dt >= CONVERT(datetime, @fromDate) AND trn_dt < DATEADD(day, 1, CONVERT(datetime, @toDate))
+      AND brand_code = 'NOKIA'
+    GROUP BY loc_code, loc_name
     ORDER BY loc_code
 GO
 

@@ -23,9 +23,9 @@ Public Class ExportTests
                         detail.Tables.Add().Columns.AddRange(New DataColumn() {New DataColumn("trn_no"), New DataColumn("line_no", GetType(Integer)),
                             New DataColumn("stk_code"), New DataColumn("qty", GetType(Integer)), New DataColumn("net_value", GetType(Decimal))})
                         detail.Tables(0).Rows.Add("I0001", 1, "NK6600", 2, 120D)
-                        detail.Tables(0).Rows.Add("I0001", 2, "CHG01", 1, 7D)
+                        detail.Tables(0).Rows.Add("I0001", 2, "CHG01", 1, 7.25D)
                         handler.createTrnDetFile(detail, "renletec_trndet", "renletec_trndet_hist")
-                        expected = {"I0001,1,NK6600,2,120", "I0001,2,CHG01,1,7"}
+                        expected = {"I0001,1,NK6600,2,120", "I0001,2,CHG01,1,7.25"}
                         Assert.Equal(expected, File.ReadAllLines("C:\renletec_trndet.csv"))
                         Assert.Equal(expected, File.ReadAllLines("C:\renletec_trndet_hist.csv"))
                     End Sub)

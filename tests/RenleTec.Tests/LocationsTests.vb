@@ -158,6 +158,8 @@ Public Class LocationsMasterTests
                         Assert.True(handler.UpdateData(location))
                         Assert.False(handler.CheckAllocatedToWorkshop("M7W"))
                         Assert.True(handler.CheckAllocatedToWorkshop("M7S"))
+                        Assert.Equal("R", New clsStockMasterHandler().check_loc_type("M7S"))
+                        Assert.Equal("", New clsStockMasterHandler().check_loc_type("M7X"))
                         Assert.Equal("M7S,M7W", Codes(handler.listData().Tables(0), "loc_code in ('M7S','M7W')"))
                         Assert.Equal(0, handler.listDataNew().Tables(0).Select("loc_code = 'M7S'").Length)
                         Assert.Equal(0, handler.listDataCombo().Tables(0).Select("loc_code = 'M7S'").Length)

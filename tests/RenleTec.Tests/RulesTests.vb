@@ -107,6 +107,7 @@ Public Class LoyaltyTests
                         Dim total As Integer = clsShowroom.TotalPoints(120, earned)
                         Assert.Equal(122, total)
                         Assert.Equal(1.22D, clsShowroom.RedeemKD(total, 0.01D))
+                        Assert.Equal(72, clsShowroom.LoyaltyPointsAccured(clsShowroom.KDAvailable(total, 0.01D), 0.5D, 0.01D, total))
                     End Sub)
     End Sub
 

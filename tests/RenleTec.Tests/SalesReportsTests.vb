@@ -233,6 +233,9 @@ Public Class SalesReportsVisitTests
                         Assert.Equal(2, whs.AnyVisited("2025/07/01", "2025/07/05", "CLUSTER", "FV-C", "1601").Tables(0).Rows.Count)
                         Assert.Equal(1, whs.Sold_Not_Visited_Rep("2025/07/01", "2025/07/05", "CLUSTER", "FV-C", "1601").Tables(0).Rows.Count)
                         Assert.Equal(1, whs.Visited_Not_Sold_Rep("2025/07/01", "2025/07/05", "CLUSTER", "FV-C", "1601").Tables(0).Rows.Count)
+                        Assert.Equal(2, whs.NotVisited("2025/07/01", "2025/07/05", "CLUSTER", "FV-C", "1601").Tables(0).Rows.Count)
+                        Assert.Empty(whs.AnyVisited("2025/07/01", "2025/07/05", "SALESREP", "FV-X", "1601").Tables(0).Rows)
+                        Assert.Empty(whs.AnyVisited2008("2025/07/01", "2025/07/05", "SALESREP", "FV-X", "1601").Tables(0).Rows)
                     End Sub)
     End Sub
 

@@ -89,6 +89,13 @@ Public Class ServiceReportsBounceTests
                             Assert.Equal("RBT2 name", techs("user_name"))
                             Assert.False(techs.Read())
                         End Using
+                        Using techs As SqlDataReader = handler.GetTech4Bounce(strWkspLoc:="RB1W")
+                            Assert.True(techs.Read() AndAlso techs.Read())
+                            Assert.False(techs.Read())
+                        End Using
+                        Using techs As SqlDataReader = handler.GetTech4Bounce("RBT2", "RB1W", "S")
+                            Assert.False(techs.Read())
+                        End Using
                     End Sub)
     End Sub
 

@@ -232,6 +232,8 @@ Public Class ShowroomReportsTwoNokiaTests
                         Assert.Equal(7, CInt(report.NokiaSoldStocks("1/8/2031", "31/8/2031", "S2C7", "S2B8").Tables(0).Rows(0)("qty")))
                         Assert.Equal(1, Rows(report.NokiaSoldLocs2("S2N1", "1/8/2031", "31/8/2031"), "stk_code = 'S2K1'").Length)
                         Assert.Equal(1, Rows(report.nokiaSoldLocs("1/8/2031", "31/8/2031"), "loc_code = 'S2N1'").Length)
+                        Assert.Empty(Rows(report.nokiaSoldLocs("1/7/2031", "31/7/2031"), "loc_code = 'S2N1'"))
+                        Assert.Empty(Rows(report.nokiaSoldLocs2008("1/7/2031", "31/7/2031"), "loc_code = 'S2N1'"))
                     End Sub)
     End Sub
 
